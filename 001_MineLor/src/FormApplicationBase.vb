@@ -1,0 +1,196 @@
+Imports System.Threading
+
+Public Class FormApplicationBase
+    Public Event Starting As StartingHandler
+    Public Event ArgumentsReceived As ArgumentsReceivedHandler
+    Public Event Exited As EventHandler
+    Public Event ThreadException As ThreadExceptionHandler
+    Public Event UnhandledException As UnhandledExceptionHandler
+
+    Private _args As String()
+    Private _startupArgs As String()
+
+    Public MainFormType As Type
+    Public SecondaryFormType As Type
+
+    Private _backgroundForm As Form
+
+    Public UseSingleInstance As Boolean
+    ''' <summary>
+    ''' Enable VisualStyles based on Themes (Visual Themes) of Windows.<br/>
+    ''' Default: true.
+    ''' </summary>
+    Public EnableVisualStyles As Boolean = True
+
+    Public ExitBehavior As YesNo
+
+    Private _appContext As ApplicationContext
+
+    Public _onUiThread As Boolean
+
+    Private _synchronizer As UiSynchronizer
+
+    Sub New(arguments As String())
+        _args = arguments
+        _startupArgs = arguments
+    End Sub
+
+    Sub New(arguments As String(), formType As Type)
+        _args = arguments
+        MainFormType = formType
+    End Sub
+
+    Public ReadOnly Property Args As String()
+        Get
+            Return _args
+        End Get
+    End Property
+
+    Public ReadOnly Property StartupArgs As String()
+        Get
+            Return _startupArgs
+        End Get
+    End Property
+
+    Public ReadOnly Property GetAppContext As ApplicationContext
+        Get
+            Return _appContext
+        End Get
+    End Property
+
+    Public Overridable Sub Run()
+        If Prepare() Then
+            If UseSingleInstance Then
+                SingleInstanceGuard.a(_args, New MainCallback(AddressOf RunApplication), New MainCallback(AddressOf Runner))
+            Else
+                RunApplication(Args)
+            End If
+        End If
+    End Sub
+
+    Protected Overridable Function Prepare() As Boolean
+        If EnableVisualStyles Then Application.EnableVisualStyles()
+        Application.SetCompatibleTextRenderingDefault(False)
+        Return True
+    End Function
+
+    Private Sub RunApplication(arguments As String())
+        AddHandler Application.ThreadException, AddressOf OnThreadException
+        AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf OnUnhandledException
+
+        If Not _onUiThread AndAlso _synchronizer Is Nothing AndAlso UseSingleInstance Then
+            _synchronizer = New UiSynchronizer
+        End If
+
+        Dim af As New CancellablePathEventArgs(arguments)
+        OnStarting(af)
+
+        Dim withForm As Form
+        Dim backgroundFormLoadThread As Thread
+        If Not af.Cancel AndAlso MainFormType IsNot Nothing Then
+            If _appContext Is Nothing Then _appContext = New ApplicationContext
+
+            If SecondaryFormType IsNot Nothing Then
+                backgroundFormLoadThread = New Thread(AddressOf _backgroundFormLoadThread_DoWork)
+                backgroundFormLoadThread.Start()
+            End If
+
+            withForm = UtilityHelper.CreateInstance(Of Form)(MainFormType)
+            If SecondaryFormType IsNot Nothing Then AddHandler withForm.Shown, AddressOf WithForm_Shown
+            SetMainForm(withForm)
+            Application.Run(_appContext)
+            SetMainForm(Nothing)
+        End If
+
+        RaiseEvent Exited(Me, EventArgs.Empty)
+
+        RemoveHandler Application.ThreadException, AddressOf OnThreadException
+        RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf OnUnhandledException
+    End Sub
+
+    Private Sub _backgroundFormLoadThread_DoWork()
+        _backgroundForm = UtilityHelper.CreateInstance(Of Form)(SecondaryFormType)
+        Application.Run(_backgroundForm)
+    End Sub
+
+    Private Sub WithForm_Shown(sender As Object, e As EventArgs)
+        RemoveHandler DirectCast(sender, Form).Shown, AddressOf WithForm_Shown
+        BackgroundForm.Invoke(New ActionCallback(AddressOf _backgroundForm.Dispose))
+        _backgroundForm = Nothing
+        GetMainForm.Activate()
+    End Sub
+
+    Protected Overridable Sub OnStarting(e As CancellablePathEventArgs)
+        RaiseEvent Starting(Me, e)
+    End Sub
+
+    Private Sub Runner(arguments As String())
+        _args = arguments
+        If _onUiThread Then
+            ProcessArguments()
+        Else
+            _synchronizer.Invoke(New ActionCallback(AddressOf ProcessArguments), New Object() {})
+        End If
+    End Sub
+
+    Private Sub ProcessArguments()
+        Dim a As New PathEventArgs(_args)
+        OnArgumentsReceived(a)
+
+        If _appContext.MainForm IsNot Nothing Then
+            Dim ac As New Window2(_appContext.MainForm)
+            If a.AllowUndo Then
+                ac.Activate()
+                ac.Flash()
+            End If
+
+            If a.AllowCancel AndAlso ac.IsMinimized() Then
+                ac.SetShowState(ShowCommands.e)
+            End If
+            If a.ShowProgress AndAlso Not ac.GetTopWindow() Then
+                ac.SetVisible(True)
+            End If
+        End If
+    End Sub
+
+    Protected Overridable Sub OnArgumentsReceived(e As PathEventArgs)
+        RaiseEvent ArgumentsReceived(Me, e)
+    End Sub
+
+    Protected Overridable Sub OnThreadException(sender As Object, e As ThreadExceptionEventArgs)
+        RaiseEvent ThreadException(Me, e)
+    End Sub
+
+    Protected Overridable Sub OnUnhandledException(sender As Object, e As UnhandledExceptionEventArgs)
+        RaiseEvent UnhandledException(Me, e)
+    End Sub
+
+    Public ReadOnly Property BackgroundForm As Form
+        Get
+            Return _backgroundForm
+        End Get
+    End Property
+
+    Public ReadOnly Property GetMainForm As Form
+        Get
+            Return _appContext.MainForm
+        End Get
+    End Property
+
+    Public Sub SetMainForm(a1 As Form)
+        If _appContext.MainForm IsNot Nothing Then RemoveHandler _appContext.MainForm.FormClosed, AddressOf MainForm_FormClosed
+        _appContext.MainForm = a1
+        If _appContext.MainForm IsNot Nothing Then AddHandler _appContext.MainForm.FormClosed, AddressOf MainForm_FormClosed
+    End Sub
+
+    Private Sub MainForm_FormClosed(sender As Object, e As FormClosedEventArgs)
+        If ExitBehavior = YesNo.b AndAlso Application.OpenForms.Count > 0 Then
+            SetMainForm(Application.OpenForms(0))
+        End If
+    End Sub
+
+    Public Delegate Sub StartingHandler(sender As Object, e As CancellablePathEventArgs)
+    Public Delegate Sub UnhandledExceptionHandler(sender As Object, e As UnhandledExceptionEventArgs)
+    Public Delegate Sub ArgumentsReceivedHandler(sender As Object, e As PathEventArgs)
+    Public Delegate Sub ThreadExceptionHandler(sender As Object, e As ThreadExceptionEventArgs)
+End Class

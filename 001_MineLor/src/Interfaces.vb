@@ -1,0 +1,38 @@
+Imports System.Runtime.InteropServices
+
+''' <summary>
+''' COM calls go by vtable slot in declaration order. Reordering, removing or inserting methods
+''' breaks every later call.
+''' </summary>
+<ComImport(), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), Guid("000214E3-0000-0000-C000-000000000046")>
+Public Interface IShellExtension
+    Sub GetWindow(<Out()> ByRef windowHandle As IntPtr)
+    Sub ContextSensitiveHelp(ByVal enterMode As Boolean)
+    ''' <summary>
+    ''' PreserveSig returns the HRESULT to the caller instead of throwing on failure.
+    ''' </summary>
+    <PreserveSig()>
+    Function TranslateAccelerator(ByVal message As IntPtr) As Long
+    Sub EnableModeless(ByVal enable As Boolean)
+    Sub UIActivate(ByVal state As UInteger)
+    Sub Refresh()
+    Sub CreateViewWindow(ByVal previousView As IntPtr, ByRef settings As Dimensions, ByVal browser As IShellBrowser, ByRef viewRect As NativeRect, ByRef viewHandle As IntPtr)
+    Sub DestroyViewWindow()
+    Sub GetCurrentInfo(ByRef settings As Dimensions)
+    Sub AddPropertySheetPages(ByVal reserved As Long, ByRef addPageCallback As IntPtr, ByVal lParam As Integer)
+    Sub SaveViewState()
+    Sub SelectItem(ByVal itemId As IntPtr, ByVal flags As UInteger)
+    <PreserveSig()>
+    Function GetItemObject(ByVal item As UInteger, ByRef riid As Guid, ByRef ppv As IntPtr) As Long
+End Interface
+
+<ComImport(), Guid("000214f4-0000-0000-c000-000000000046")>
+Public Interface IShellMenuHandler
+    Inherits IContextMenu
+
+    ''' <summary>
+    ''' The return value is the raw HRESULT; failures are not turned into exceptions.
+    ''' </summary>
+    <PreserveSig()>
+    Function HandleMenuMsg(ByVal message As WindowMessage, ByVal wParam As IntPtr, ByVal lParam As IntPtr) As Integer
+End Interface

@@ -1,0 +1,21 @@
+Public NotInheritable Class SoundPlayer
+
+    ''' <summary>
+    ''' Private so the class cannot be created.
+    ''' </summary>
+    Private Sub New()
+    End Sub
+
+    ''' <summary>
+    ''' Returns True when the sound request succeeded.
+    ''' </summary>
+    <System.Runtime.InteropServices.DllImport(
+        "Winmm.dll", EntryPoint:="PlaySound",
+        CharSet:=System.Runtime.InteropServices.CharSet.Auto,
+        SetLastError:=True)>
+    Public Shared Function PlaySound(ByVal A_0 As System.IntPtr,
+                                     ByVal A_1 As System.IntPtr,
+                                     ByVal A_2 As SoundModuleHandle) _
+    As Boolean
+    End Function
+End Class
