@@ -24,6 +24,12 @@ Public Class FormApplicationBase
 
     Public ExitBehavior As YesNo
 
+    ''' <summary>
+    ''' Window state and taskbar button of the main form, applied when it is created.
+    ''' </summary>
+    Public DisplayMode As DisplayMode
+    Public ShowInTaskbar As Boolean = True
+
     Private _appContext As ApplicationContext
 
     Public _onUiThread As Boolean
@@ -96,6 +102,8 @@ Public Class FormApplicationBase
             End If
 
             withForm = UtilityHelper.CreateInstance(Of Form)(MainFormType)
+            withForm.ShowInTaskbar = ShowInTaskbar
+            If DisplayMode <> DisplayMode.Hidden Then withForm.WindowState = CType(DisplayMode, FormWindowState)
             If SecondaryFormType IsNot Nothing Then AddHandler withForm.Shown, AddressOf WithForm_Shown
             SetMainForm(withForm)
             Application.Run(_appContext)

@@ -334,6 +334,27 @@ Public NotInheritable Class GradientPanel
         Return CInt(Decimal.Floor(Decimal.Parse(value.ToString())))
     End Function
 
+    Private _expandedHeight As Integer
+
+    ''' <summary>
+    ''' A click on the caption strip then collapses the panel to that strip, and the next click
+    ''' restores the height it had when this was called.
+    ''' </summary>
+    Public Sub MakeExpandable()
+        Me._expandedHeight = Me.Height
+        AddHandler Me.MouseClick, AddressOf Me.ToggleExpanded
+    End Sub
+
+    Private Sub ToggleExpanded(ByVal sender As Object, ByVal e As MouseEventArgs)
+        Dim captionHeight As Integer = Math.Max(Me._captionRect.Height, Me.Font.Height) + Me.Padding.Top
+        If e.Y > captionHeight Then Return
+        If Me.Height = Me._expandedHeight Then
+            Me.Height = captionHeight
+        Else
+            Me.Height = Me._expandedHeight
+        End If
+    End Sub
+
     Protected Overrides Sub OnTextChanged(ByVal e As EventArgs)
         MyBase.OnTextChanged(e)
         Me.CalculateLayout()

@@ -2,7 +2,7 @@ Imports MineLor.RegToy
 
 Friend NotInheritable Class ScreenSaverLauncher
 
-    Private Shared l As ScreenSaverHost
+    Private Shared l As LauncherApp
 
     Public Sub New()
     End Sub
@@ -10,7 +10,7 @@ Friend NotInheritable Class ScreenSaverLauncher
     ''' <summary>
     ''' Returns Nothing until Main has created the host.
     ''' </summary>
-    Public Shared Function GetHost() As ScreenSaverHost
+    Public Shared Function GetHost() As LauncherApp
         Return l
     End Function
 
@@ -33,9 +33,9 @@ Friend NotInheritable Class ScreenSaverLauncher
             End If
         End If
 
-        l = New ScreenSaverHost(args, formType, ApplicationName.RandomScreenSaver)
+        l = New LauncherApp(args, formType, ApplicationName.RandomScreenSaver)
 
-        l.DisplayMode = WindowMode.FullScreen
+        l.DisplayMode = DisplayMode.Maximized
         l.ShowInTaskbar = showTaskbar
         l.Run()
 

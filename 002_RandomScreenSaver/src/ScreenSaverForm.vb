@@ -41,9 +41,9 @@ Friend Partial Class ScreenSaverForm
     End Sub
 
     Private Function GetScreenSaversList() As Boolean
-        Dim SettingKey As Microsoft.Win32.RegistryKey = ScreenSaverLauncher.GetHost().Registry.Setting
+        Dim SettingKey As Microsoft.Win32.RegistryKey = ScreenSaverLauncher.GetHost().Settings.GetUserRegistryKey
 
-        If RegistryHelper.CheckValue(SettingKey, RandomScreenSaver.Setting.SelectedScreenSavers.ToString, Microsoft.Win32.RegistryValueKind.MultiString) Then
+        If RegistryHelper2.HasValueOfKind(SettingKey, RandomScreenSaver.Setting.SelectedScreenSavers.ToString, Microsoft.Win32.RegistryValueKind.MultiString) Then
             Dim tempList As New List(Of String)
             For Each value As String In CType(SettingKey.GetValue(RandomScreenSaver.Setting.SelectedScreenSavers.ToString.ToString), String())
                 ' Paths whose file no longer exists are dropped.
@@ -61,20 +61,20 @@ Friend Partial Class ScreenSaverForm
             showFrom.Show()
             Return False
         Else
-            If RegistryHelper.CheckValue(SettingKey, RandomScreenSaver.Setting.NextScreenSavers.ToString, Microsoft.Win32.RegistryValueKind.MultiString) Then
+            If RegistryHelper2.HasValueOfKind(SettingKey, RandomScreenSaver.Setting.NextScreenSavers.ToString, Microsoft.Win32.RegistryValueKind.MultiString) Then
                 For Each value As String In CType(SettingKey.GetValue(RandomScreenSaver.Setting.NextScreenSavers.ToString), String())
                     ' Saved queue entries that are no longer selected or present are discarded.
-                    If ListHelper.Exists(screenSavers, value) Then
+                    If StringListUtils.ContainsIgnoreCase(screenSavers, value) Then
                         drawList.Add(value)
                     End If
                 Next
             End If
 
-            Interval = RegistryHelper.CheckValue(Of Integer)(SettingKey, RandomScreenSaver.Setting.Interval.ToString, 1)
+            Interval = RegistryHelper2.GetValue(Of Integer)(SettingKey, RandomScreenSaver.Setting.Interval.ToString, 1)
             ' Clamped so the timer interval is at least one minute.
             If Interval < 1 Then Interval = 1
 
-            Me.IsRandom = RegistryHelper.CheckValue(Of Boolean)(SettingKey, RandomScreenSaver.Setting.Random.ToString, False)
+            Me.IsRandom = RegistryHelper2.GetValue(Of Boolean)(SettingKey, RandomScreenSaver.Setting.Random.ToString, False)
             SettingKey = Nothing
             Return True
         End If
@@ -86,7 +86,7 @@ Friend Partial Class ScreenSaverForm
         Try
             ' The remaining queue is saved so the next run resumes it; write errors are ignored
             ' and the form closes regardless.
-            ScreenSaverLauncher.GetHost().Registry.Setting.SetValue(RandomScreenSaver.Setting.NextScreenSavers.ToString, Me.drawList.ToArray)
+            ScreenSaverLauncher.GetHost().Settings.GetUserRegistryKey.SetValue(RandomScreenSaver.Setting.NextScreenSavers.ToString, Me.drawList.ToArray)
         Catch
         Finally
             Me.Close()

@@ -1,16 +1,16 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class ScreenSaverForm2
-    Inherits BaseForm
+    Inherits CommonForm
 
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _
-    Protected Overrides Sub Dispose2(ByVal disposing As Boolean)
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         Try
             If disposing AndAlso components IsNot Nothing Then
                 components.Dispose()
             End If
         Finally
-            MyBase.Dispose2(disposing)
+            MyBase.Dispose(disposing)
         End Try
     End Sub
 
@@ -37,7 +37,7 @@ Partial Class ScreenSaverForm2
         Me.ButUp = New ComponentFactory.Krypton.Toolkit.KryptonButton()
         Me.ButConfig = New ComponentFactory.Krypton.Toolkit.KryptonButton()
         Me.ButPreview = New ComponentFactory.Krypton.Toolkit.KryptonButton()
-        Me.CPOptions = New OptionsPanel()
+        Me.CPOptions = New GradientPanel()
         Me.LbInterval = New ComponentFactory.Krypton.Toolkit.KryptonLabel()
         Me.CBRandom = New ComponentFactory.Krypton.Toolkit.KryptonCheckBox()
         Me.NUD = New System.Windows.Forms.NumericUpDown()
@@ -45,7 +45,7 @@ Partial Class ScreenSaverForm2
         Me.ButOK = New ComponentFactory.Krypton.Toolkit.KryptonButton()
         Me.ButDel = New ComponentFactory.Krypton.Toolkit.KryptonButton()
         Me.ButAdd = New ComponentFactory.Krypton.Toolkit.KryptonButton()
-        Me.TTH = New ToolTipHelper()
+        Me.TTH = New CommonTextProvider()
         Me.LbIntro = New ComponentFactory.Krypton.Toolkit.KryptonHeader()
         Me.HP = New HelpProvider()
         Me.CPOptions.SuspendLayout()
@@ -351,13 +351,13 @@ Partial Class ScreenSaverForm2
     Private WithEvents OFD As System.Windows.Forms.OpenFileDialog
     Private WithEvents ButOK As ComponentFactory.Krypton.Toolkit.KryptonButton
     Private WithEvents ButCancel As ComponentFactory.Krypton.Toolkit.KryptonButton
-    Private WithEvents CPOptions As OptionsPanel
+    Private WithEvents CPOptions As GradientPanel
     Private WithEvents ButPreview As ComponentFactory.Krypton.Toolkit.KryptonButton
     Private WithEvents ButConfig As ComponentFactory.Krypton.Toolkit.KryptonButton
     Private WithEvents Msg As System.Windows.Forms.ColumnHeader
     Private WithEvents ColFilepath As System.Windows.Forms.ColumnHeader
     Private WithEvents ColFromConfig As System.Windows.Forms.ColumnHeader
-    Private WithEvents TTH As ToolTipHelper
+    Private WithEvents TTH As CommonTextProvider
     Private WithEvents ButDown As ComponentFactory.Krypton.Toolkit.KryptonButton
     Private WithEvents ButUp As ComponentFactory.Krypton.Toolkit.KryptonButton
     Private WithEvents LbIntro As ComponentFactory.Krypton.Toolkit.KryptonHeader

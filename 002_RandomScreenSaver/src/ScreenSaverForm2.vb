@@ -1,8 +1,8 @@
 Imports System.IO
 Imports Microsoft.Win32
 
-Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits BaseForm
-    Implements ILocalizable
+Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits CommonForm
+    Implements ITranslatable
 
 #Region " Members "
     ''' <summary>
@@ -24,7 +24,7 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits BaseForm
     ''' <summary>
     ''' List view item checker
     ''' </summary>
-    Private WithEvents Checker As ListViewItemChecker
+    Private WithEvents Checker As ListViewSorter
 #End Region
 
 #Region " Construction & Destruction "
@@ -35,11 +35,11 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits BaseForm
         Me.InitializeComponent()
         ' Sorting and checking are attached before any item exists, so the items that Reload adds
         ' are handled by the checker from the start.
-        Me.Checker = ListViewItemChecker.Attach(Me.LV, New ListViewItemChecker.ListViewOption() {ListViewItemChecker.ListViewOption.Sortable, ListViewItemChecker.ListViewOption.Checkable})
-        Me.Checker.Sort()
+        Me.Checker = ListViewSorter.Create(Me.LV)
+        Me.LV.Sort()
         Me.CPOptions.MakeExpandable()
-        FormLocalizer.Register(Me)
-        FormLocalizer.Localize(Me)
+        TranslationManager.RegisterComponent(Me)
+        TranslationManager.TranslateComponent(Me)
 
         ' This runs last so the settings and list load into controls that are already localized.
         Me.Reload()
@@ -63,8 +63,8 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits BaseForm
         Me.IML.Images.Clear()
         ' Folder items come first and the hand-added paths from Aas come last, so the numbering
         ' follows this order.
-        Me.PopulateScreenSaversIn(AppConstants.ScreenSaversFolder)
-        Me.PopulateScreenSaversIn(AppConstants.SystemFolder)
+        Me.PopulateScreenSaversIn(AppEnvironment.WindowsDirectory)
+        Me.PopulateScreenSaversIn(ShellHelper.GetSpecialFolderPath(MineLor.Interop.Enums.CSIDL.System))
         Me.LoadItems(Me.Aas, False)
     End Sub
 
@@ -73,10 +73,10 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits BaseForm
     ''' </summary>
     Private Sub ReadSettings()
         ' BEGIN >> Read from registry
-        Me.CBInstall.Checked = String.Compare(CStr(RegistryReader.GetValue(
+        Me.CBInstall.Checked = String.Compare(CStr(RegistryHelper.GetRawValue(
             ScreenSaverForm2.RsSSviaR,
             ScreenSaverForm2.RsSSKey
-            )), AppConstants.ScreenSaverFile, True) = 0
+            )), AppEnvironment.ExecutablePath, True) = 0
         ' END >> Read from registry
 
         ' BEGIN >> Validate settings
@@ -85,9 +85,9 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits BaseForm
         ' from an earlier Reload.
         Me.Sss = {}
 
-        With ScreenSaverLauncher.GetHost().Access.Load
+        With ScreenSaverLauncher.GetHost().Settings.GetUserRegistryKey
             ' BEGIN >> Validate existence for screen savers
-            If .Exists(
+            If .HasValueOfKind(
                 RandomScreenSaver.Setting.ScreenSavers.ToString,
                 Microsoft.Win32.RegistryValueKind.MultiString
                 ) Then
@@ -105,7 +105,7 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits BaseForm
             ' END >> Validate existence for screen savers
 
             ' BEGIN >> Validate existence for selected screen savers
-            If .Exists(
+            If .HasValueOfKind(
                 RandomScreenSaver.Setting.SelectedScreenSavers.ToString,
                 Microsoft.Win32.RegistryValueKind.MultiString
                 ) Then
@@ -122,14 +122,14 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits BaseForm
             End If
             ' END >> Validate existence for selected screen savers
 
-            Me.NUD.Value = .ReadValue(Of Integer)(
+            Me.NUD.Value = .GetValue(Of Integer)(
                 RandomScreenSaver.Setting.Interval.ToString,
                 1
                 )
 
             If Me.NUD.Value < 1 Then Me.NUD.Value = 1
 
-            Me.CBRandom.Checked = .ReadValue(Of Boolean)(
+            Me.CBRandom.Checked = .GetValue(Of Boolean)(
                 RandomScreenSaver.Setting.Random.ToString,
                 False
                 )
@@ -156,7 +156,7 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits BaseForm
         ' savers it rotates.
         For Each File$ In Fs
             ' BEGIN >> Check if file is valid
-            If String.Compare(File, AppConstants.ScreenSaverFile, True) = 0 Then Continue For
+            If String.Compare(File, AppEnvironment.ExecutablePath, True) = 0 Then Continue For
             ' END >> Check if file is valid
 
             ' BEGIN >> Add items
@@ -193,7 +193,7 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits BaseForm
             End If
             I.Tag = cI
             ' The item is ticked only if its path is in the saved selection.
-            I.Checked = ListHelper.InList(Me.Sss, File)
+            I.Checked = StringListUtils.ContainsIgnoreCase(Me.Sss, File)
             ' END >> Add items
         Next
     End Sub
@@ -258,7 +258,7 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits BaseForm
     ''' </summary>
     Private Sub ButOK_Click(ByVal sender As Object, ByVal e As EventArgs) _
     Handles ButOK.Click
-        With ScreenSaverLauncher.GetHost().Access.Load
+        With ScreenSaverLauncher.GetHost().Settings.GetUserRegistryKey
             .SetValue(
                 RandomScreenSaver.Setting.SelectedScreenSavers.ToString,
                 ListHelper.CheckedItemsAsStrings(Me.LV, ListHelper.ListFormat.Checked, 3))
@@ -317,7 +317,7 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits BaseForm
         ' This takes effect as soon as the box is toggled, not on OK. ReadSettings also fires it
         ' whenever the loaded state differs from the current one.
         If Me.CBInstall.Checked Then
-            Registry.SetValue(ScreenSaverForm2.RsSSviaR, ScreenSaverForm2.RsSSKey, AppConstants.ScreenSaverFile)
+            Registry.SetValue(ScreenSaverForm2.RsSSviaR, ScreenSaverForm2.RsSSKey, AppEnvironment.ExecutablePath)
         Else
             ' Unticking does not restore an earlier choice. It always writes scrnsave.scr.
             Registry.SetValue(ScreenSaverForm2.RsSSviaR, ScreenSaverForm2.RsSSKey, "scrnsave.scr")
@@ -330,8 +330,8 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits BaseForm
     ''' <summary>
     ''' Renumber the items when the list changes
     ''' </summary>
-    Private Sub Checker_ItemCheck(ByVal sender As Object, ByVal e As ListViewItemChecker.ItemCheckEventArgs) _
-    Handles Checker.ItemCheck, Checker.ItemChange
+    Private Sub Checker_ItemCheck(ByVal sender As Object, ByVal e As Object) _
+    Handles LV.ItemChecked, Checker.ColumnSorted
         Me.UpdateIndex()
     End Sub
 
@@ -366,13 +366,13 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits BaseForm
 #End Region
 
 #Region " Localization "
-    Private Sub ApplyTexts(ByVal context As LocalizationContext) Implements ILocalizable.ApplyTexts
+    Private Sub ApplyTexts(ByVal context As ConfigNode) Implements ITranslatable.OnTranslated
     End Sub
 
-    Private Sub CollectTexts(ByVal context As LocalizationContext) Implements ILocalizable.CollectTexts
+    Private Sub CollectTexts(ByVal context As ConfigNode) Implements ITranslatable.OnTranslating
     End Sub
 
-    Private Function GetLocalizationKey() As String Implements ILocalizable.GetLocalizationKey
+    Private Function GetLocalizationKey() As String Implements ITranslatable.TranslationKey
         Return "RandomScreenSaver.MainForm"
     End Function
 #End Region
