@@ -86,7 +86,7 @@ Public NotInheritable Class AppRegistry
                 A_Storage = ConfigNode.RegistryTree.FromRegistryPath(UserRegistryRoot)
                 If A_Storage Is Nothing Then
                     Dim a As New ConfigNode
-                    a.GetTypedValue("RegToy")
+                    a.GetTypedValue(Of String)("RegToy")
                     A_Storage = a
                 End If
             End If
@@ -103,7 +103,7 @@ Public NotInheritable Class AppRegistry
 
     Public Shared ReadOnly Property GetGlobalSettingsNode() As ConfigNode
         Get
-            If A_GlobalNode Is Nothing Then A_GlobalNode = Storage.a().akf(GlobalKeyName)
+            If A_GlobalNode Is Nothing Then A_GlobalNode = Storage.Nodes.GetOrAddChild(GlobalKeyName)
             Return A_GlobalNode
         End Get
     End Property

@@ -26,7 +26,7 @@ Public NotInheritable Class AppSettings
 
     Public ReadOnly Property Config As ConfigNode
         Get
-            If _config Is Nothing Then _config = AppRegistry.Storage.a().akf(Name)
+            If _config Is Nothing Then _config = AppRegistry.Storage.Nodes.GetOrAddChild(Name)
             Return _config
         End Get
     End Property

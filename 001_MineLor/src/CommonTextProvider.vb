@@ -36,7 +36,7 @@ Public NotInheritable Class CommonTextProvider
 
     Public Sub New()
         Control2Element = New Dictionary(Of Object, ExtenderEntry)
-        TranslationManager.b(New TranslationManager.LanguageChangingHandler(AddressOf OnInvalidate))
+        AddHandler TranslationManager.LanguageChanging, AddressOf OnInvalidate
     End Sub
 
     Public Function CanExtend(ByVal extendee As Object) As Boolean Implements IExtenderProvider.CanExtend
@@ -394,8 +394,8 @@ Public NotInheritable Class CommonTextProvider
 
     Private Sub OnInvalidate()
         ' Same pass as ApplyTexts, but it returns without touching any control when
-        ' TranslationManager.a() is True.
-        If TranslationManager.a() Then Return
+        ' TranslationManager.UseDefaultLanguage is True.
+        If TranslationManager.UseDefaultLanguage Then Return
         For Each info As KeyValuePair(Of Object, ExtenderEntry) In Control2Element
             If info.Value.EnableText Then
                 SetText(info.Key)
@@ -405,7 +405,7 @@ Public NotInheritable Class CommonTextProvider
 
     Public Sub ApplyTextsIfRuntime()
         ' Same guard as OnInvalidate.
-        If TranslationManager.a() Then Return
+        If TranslationManager.UseDefaultLanguage Then Return
         ApplyTexts()
     End Sub
 

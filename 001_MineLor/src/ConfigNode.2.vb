@@ -589,6 +589,26 @@ Partial Public NotInheritable Class ConfigNode
             Return False
         End Function
 
+        ''' <summary>
+        ''' The child named nodeName, compared as Add compares names, or Nothing.
+        ''' </summary>
+        Public Function Find(ByVal nodeName As String) As ConfigNode
+            Dim index As Integer = Me.IndexOfChild(nodeName)
+            If index >= 0 Then Return Me.Item(index)
+
+            Return Nothing
+        End Function
+        ''' <summary>
+        ''' The index of the child named nodeName, compared as Add compares names, or -1.
+        ''' </summary>
+        Public Function IndexOfChild(ByVal nodeName As String) As Integer
+            For i As Integer = 0 To Me.Count - 1
+                If String.Compare(Me.Item(i).Name, nodeName, StringComparison.CurrentCultureIgnoreCase) = 0 Then Return i
+            Next i
+
+            Return -1
+        End Function
+
     End Class
 
     Public NotInheritable Class SettingCollection

@@ -2,7 +2,7 @@
 ''' A named section in the settings tree, holding child sections and named settings. Parent is set
 ''' only when a ChildNodeCollection adds the node, so a node built on its own has no parent.
 ''' </summary>
-Public NotInheritable Class ConfigNode
+Partial Public NotInheritable Class ConfigNode
     Public Property Name As String
     Public ReadOnly Property Nodes As New ChildNodeCollection(Me)
     Private m_Parent As ConfigNode

@@ -150,7 +150,7 @@ Public NotInheritable Class TranslationManager
     End Sub
 
     Public Shared Sub LoadCurrentLanguage()
-        _CurrentLanguage = AppRegistry.GetLanguage()
+        _CurrentLanguage = AppRegistry.Language
         If String.Compare(_CurrentLanguage, "Việt Nam") = 0 Then
             Exit Sub
         End If
@@ -377,7 +377,7 @@ Public NotInheritable Class TranslationManager
     Public Shared Sub TryTranslate(ByVal manage As ConfigNode, ByRef output As String, ByVal key As String)
         ' output is left unchanged when the key is missing, so callers set the default text before
         ' the call.
-        Dim value As ConfigNode.Setting = manage.Settings.Find(key)
+        Dim value As ConfigNode.Setting = manage.Settings.FindSetting(key)
         If value IsNot Nothing Then output = GetEntryText(value)
     End Sub
 
@@ -400,7 +400,7 @@ Public NotInheritable Class TranslationManager
         ElseIf TypeOf ctrl Is ITranslatable Then
             TranslateComponent(DirectCast(ctrl, ITranslatable))
         Else
-            Dim value As ConfigNode.Setting = manage.Settings.Find(ctrl.Name)
+            Dim value As ConfigNode.Setting = manage.Settings.FindSetting(ctrl.Name)
             If value IsNot Nothing Then ctrl.Text = GetEntryText(value)
             For Each child As Control In ctrl.Controls
                 TranslateControl(child, manage)
@@ -425,7 +425,7 @@ Public NotInheritable Class TranslationManager
             ElseIf TypeOf ctrl Is ITranslatable Then
                 TranslateComponent(DirectCast(ctrl, ITranslatable))
             Else
-                Dim value As ConfigNode.Setting = manage.Settings.Find(ctrl.Name)
+                Dim value As ConfigNode.Setting = manage.Settings.FindSetting(ctrl.Name)
                 If value IsNot Nothing Then ctrl.Text = GetEntryText(value)
                 For Each child As Control In ctrl.Controls
                     TranslateControl(child, manage)
@@ -436,7 +436,7 @@ Public NotInheritable Class TranslationManager
 
     Public Shared Sub TranslateComboBox(ByVal box As ComboBox, ByVal manage As ConfigNode)
         Dim oldIndex As Integer = box.SelectedIndex
-        Dim value As ConfigNode.Setting = manage.Settings.Find(box.Name)
+        Dim value As ConfigNode.Setting = manage.Settings.FindSetting(box.Name)
         If value IsNot Nothing Then
             Dim items() As String = UtilityHelper.SplitByString(GetEntryText(value), AppEnvironment.NewLine)
             ' Only the first Min(items, lines) entries are replaced. For example, 3 items and the
@@ -454,7 +454,7 @@ Public NotInheritable Class TranslationManager
 
     Public Shared Sub TranslateToolStripComboBox(ByVal box As ToolStripComboBox, ByVal manage As ConfigNode)
         Dim oldIndex As Integer = box.SelectedIndex
-        Dim value As ConfigNode.Setting = manage.Settings.Find(box.Name)
+        Dim value As ConfigNode.Setting = manage.Settings.FindSetting(box.Name)
         If value IsNot Nothing Then
             Dim items() As String = UtilityHelper.SplitByString(GetEntryText(value), AppEnvironment.NewLine)
             Dim count As Integer = Math.Min(box.Items.Count, items.Length) - 1
@@ -467,7 +467,7 @@ Public NotInheritable Class TranslationManager
 
     Public Shared Sub TranslateKryptonComboBox(ByVal box As KryptonComboBox, ByVal manage As ConfigNode)
         Dim oldIndex As Integer = box.SelectedIndex
-        Dim value As ConfigNode.Setting = manage.Settings.Find(box.Name)
+        Dim value As ConfigNode.Setting = manage.Settings.FindSetting(box.Name)
         If value IsNot Nothing Then
             Dim items() As String = UtilityHelper.SplitByString(GetEntryText(value), AppEnvironment.NewLine)
             Dim count As Integer = Math.Min(box.ComboBox.Items.Count, items.Length) - 1
@@ -481,7 +481,7 @@ Public NotInheritable Class TranslationManager
     Public Shared Sub TranslateTreeView(ByVal tree As TreeView, ByVal manage As ConfigNode)
         Dim value As ConfigNode.Setting
         For Each node As TreeNode In UtilityHelper.GetAllNodes(tree)
-            value = manage.Settings.Find(node.Name)
+            value = manage.Settings.FindSetting(node.Name)
             If value IsNot Nothing Then node.Text = GetEntryText(value)
         Next node
     End Sub
@@ -493,7 +493,7 @@ Public NotInheritable Class TranslationManager
         For Each Column As ColumnHeader In list.Columns
             ' Column keys are "<list name>.CH<column index>" and item keys are "<list name>.I<item
             ' index>", for example "lvFiles.CH0" and "lvFiles.I2".
-            value = manage.Settings.Find(list.Name & ".CH" & Column.Index)
+            value = manage.Settings.FindSetting(list.Name & ".CH" & Column.Index)
             If value IsNot Nothing Then Column.Text = GetEntryText(value)
         Next Column
 
@@ -502,7 +502,7 @@ Public NotInheritable Class TranslationManager
         ' This is reached only when VirtualMode is off, so a virtual list never has its items
         ' translated. Only an item's own Text is set; subitems are not touched.
         For Each item As ListViewItem In list.Items
-            value = manage.Settings.Find(list.Name & ".I" & item.Index)
+            value = manage.Settings.FindSetting(list.Name & ".I" & item.Index)
             If value IsNot Nothing Then item.Text = GetEntryText(value)
         Next item
     End Sub
@@ -513,7 +513,7 @@ Public NotInheritable Class TranslationManager
         For Each column As DataGridViewColumn In grid.Columns
             ' Only header text is translated, keyed "<grid name>.CH<column index>"; cell values
             ' are not touched.
-            value = manage.Settings.Find(grid.Name & ".CH" & column.Index)
+            value = manage.Settings.FindSetting(grid.Name & ".CH" & column.Index)
             If value IsNot Nothing Then column.HeaderText = GetEntryText(value)
         Next column
     End Sub
@@ -528,7 +528,7 @@ Public NotInheritable Class TranslationManager
         For Each Item As ToolStripItem In items
             ' A ToolStripComboBox gets both its Text and its item list from the entry under its
             ' Name. Drop-down items are walked recursively through every level.
-            value = manage.Settings.Find(Item.Name)
+            value = manage.Settings.FindSetting(Item.Name)
             If value IsNot Nothing Then Item.Text = GetEntryText(value)
 
             If TypeOf Item Is ToolStripDropDownItem Then
@@ -546,7 +546,7 @@ Public NotInheritable Class TranslationManager
             ' Entries are keyed by element index: "0", "1", and so on. The array is changed in
             ' place, so every holder of the same reference sees the new text; elements without an
             ' entry keep theirs.
-            value = manage.Settings.Find(i.ToString)
+            value = manage.Settings.FindSetting(i.ToString)
             If value IsNot Nothing Then strArr(i) = GetEntryText(value)
         Next i
     End Sub
@@ -561,7 +561,7 @@ Public NotInheritable Class TranslationManager
         ' _commonWords is Nothing under the built-in language and when the file has no #CommonWord
         ' section, so these lookups need a loaded translation with that section. Common words are
         ' used as stored, without turning {ET} into a line break.
-        Dim value As ConfigNode.Setting = _commonWords.Settings.Find(textId.ToString)
+        Dim value As ConfigNode.Setting = _commonWords.Settings.FindSetting(textId.ToString)
         If value IsNot Nothing Then
             ctrl.Text = CStr(value.Value)
         End If
@@ -572,7 +572,7 @@ Public NotInheritable Class TranslationManager
         Dim sb As New StringBuilder
         Dim value As ConfigNode.Setting
         For Each Item As CommonText In texts
-            value = _commonWords.Settings.Find(Item.ToString)
+            value = _commonWords.Settings.FindSetting(Item.ToString)
             If value Is Nothing Then
                 sb.Append(Item.ToString)
             Else
@@ -588,7 +588,7 @@ Public NotInheritable Class TranslationManager
 
     ' Tìm (Chỉ áp dụng cho phiên dịch thông thường)
     Public Shared Sub SetItemText(ByVal item As ToolStripItem, ByVal textId As CommonText)
-        Dim value As ConfigNode.Setting = _commonWords.Settings.Find(textId.ToString)
+        Dim value As ConfigNode.Setting = _commonWords.Settings.FindSetting(textId.ToString)
         If value IsNot Nothing Then
             item.Text = CStr(value.Value)
         End If
@@ -596,7 +596,7 @@ Public NotInheritable Class TranslationManager
 
     ' Tìm (Chỉ áp dụng cho phiên dịch thông thường)
     Public Shared Sub SetListItemText(ByVal item As ListViewItem, ByVal textId As CommonText)
-        Dim value As ConfigNode.Setting = _commonWords.Settings.Find(textId.ToString)
+        Dim value As ConfigNode.Setting = _commonWords.Settings.FindSetting(textId.ToString)
         If value IsNot Nothing Then
             item.Text = CStr(value.Value)
         End If
@@ -604,21 +604,21 @@ Public NotInheritable Class TranslationManager
 
     ' Tìm (Chỉ áp dụng cho phiên dịch thông thường)
     Public Shared Sub SetColumnText(ByVal header As ColumnHeader, ByVal textId As CommonText)
-        Dim value As ConfigNode.Setting = _commonWords.Settings.Find(textId.ToString)
+        Dim value As ConfigNode.Setting = _commonWords.Settings.FindSetting(textId.ToString)
         If value IsNot Nothing Then
             header.Text = CStr(value.Value)
         End If
     End Sub
 
     Public Shared Sub TryGetText(ByRef output As String, ByVal textId As CommonText)
-        Dim value As ConfigNode.Setting = _commonWords.Settings.Find(textId.ToString)
+        Dim value As ConfigNode.Setting = _commonWords.Settings.FindSetting(textId.ToString)
         If value IsNot Nothing Then
             output = CStr(value.Value)
         End If
     End Sub
 
     Public Shared Sub SetObjectText(ByVal obj As Object, ByVal textId As CommonText)
-        Dim v As ConfigNode.Setting = _commonWords.Settings.Find(textId.ToString)
+        Dim v As ConfigNode.Setting = _commonWords.Settings.FindSetting(textId.ToString)
         If v Is Nothing Then Exit Sub
 
         If TypeOf obj Is Control Then
@@ -639,7 +639,7 @@ Public NotInheritable Class TranslationManager
     End Sub
 
     Public Shared Function GetText(ByVal textId As CommonText) As String
-        Dim value As ConfigNode.Setting = _commonWords.Settings.Find(textId.ToString)
+        Dim value As ConfigNode.Setting = _commonWords.Settings.FindSetting(textId.ToString)
         If value Is Nothing Then
             ' Falls back to the name of the textId member, so a missing entry still yields
             ' readable text.
@@ -650,7 +650,7 @@ Public NotInheritable Class TranslationManager
     End Function
 
     Public Shared Function GetTextOrDefault(ByVal textId As CommonText, ByVal default_value As String) As String
-        Dim value As ConfigNode.Setting = _commonWords.Settings.Find(textId.ToString)
+        Dim value As ConfigNode.Setting = _commonWords.Settings.FindSetting(textId.ToString)
         If value Is Nothing Then
             Return default_value
         Else

@@ -5,8 +5,8 @@ Public Class NodeSettings
         Me.RootProperty = RootProperty
     End Sub
     Public Overrides Function OpenSection(ByVal name As String) As SettingsBinder
-        ' The returned binder wraps the node from Add and starts with no bindings of its own.
-        Return New NodeSettings(RootProperty.GetChildren().Add(name))
+        ' The returned binder wraps the child node, found or added, and starts with no bindings of its own.
+        Return New NodeSettings(RootProperty.Nodes.GetOrAddChild(name))
     End Function
 
     Public Overrides Function GetValue(Of T)(ByVal name As String, ByVal defaultValue As T) As T

@@ -212,7 +212,7 @@ Public MustInherit Class SettingsBinder
                     Case BindingMode.Raw
                         Item.Target = GetValue(Of Object)(Item.Key, Item.Value)
                     Case BindingMode.Computed
-                        CType(Item.Target, IValueControl).SetValue(GetValue(Of Object)(Item.Key, Item.Value))
+                        CType(Item.Target, IValueControl).Value = GetValue(Of Object)(Item.Key, Item.Value)
                 End Select
             Catch ex As Exception
 
@@ -263,7 +263,7 @@ Public MustInherit Class SettingsBinder
                     Case BindingMode.Raw
                         GetValue(Item.Key, Item.Target)
                     Case BindingMode.Computed
-                        GetValue(Item.Key, CType(Item.Target, IValueControl).GetValue())
+                        GetValue(Item.Key, CType(Item.Target, IValueControl).Value)
                 End Select
             End If
         Next
