@@ -808,7 +808,7 @@ Public NotInheritable Class NativeResourceModule : Implements IDisposable
         For Each res As NativeResourceType In Me.Resources
             ' Only types with a numeric id are compared, so named resource types are never
             ' returned. The first match wins, and Nothing means the module has no such type.
-            If res.IsNumericId AndAlso res.Type = kind Then
+            If res.IsNumericId AndAlso res.ResourcesType = kind Then
                 Return res
             End If
         Next

@@ -104,6 +104,11 @@ Public Enum WindowStyleFlags As Integer
     Flag4096 = 4096
     Flag8192 = 8192
     Flag16384 = 16384
+    FOF_SILENT = 4
+    FOF_NOCONFIRMATION = 16
+    FOF_ALLOWUNDO = 64
+    FOF_NOCONFIRMMKDIR = 512
+    FOF_NOERRORUI = 1024
 End Enum
 
 Public Enum ToggleSetting As Integer
@@ -413,6 +418,9 @@ Public Enum ViewMode As Integer
     Details = 0
     List = 1
     Icons = 2
+    Bitmap = 0
+    Icon = 1
+    Cursor = 2
 End Enum
 
 ''' <summary>
@@ -424,6 +432,7 @@ Public Enum Priority As UInteger
     Normal = 3UI
     AboveNormal = 4UI
     Highest = 5UI
+    OpenExisting = 3UI
 End Enum
 
 Public Enum Quality As Integer

@@ -12,7 +12,7 @@ Public NotInheritable Class NativeResourceType
         m_module = hModule
         ' A type id with zero high 16 bits is an integer id in the Win32 resource convention, not
         ' a pointer to a name, so it is cast rather than read as a string.
-        m_isPredefined = type.ToInt32 >> 16 = 0
+        m_isPredefined = type.ToInt64 >> 16 = 0
         If m_isPredefined Then
             m_Type = CType(type.ToInt32, ResourceKind)
             m_typeString = m_Type.ToString()

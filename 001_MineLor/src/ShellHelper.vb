@@ -41,9 +41,9 @@ Public NotInheritable Class ShellHelper
         parameter = Marshal.PtrToStringUni(ppszCmd)
         directory = Marshal.PtrToStringUni(ppwdCmd)
 
-        NativeMethods.CloseHandle(pszApp)
-        NativeMethods.CloseHandle(ppszCmd)
-        NativeMethods.CloseHandle(ppwdCmd)
+        Marshal.FreeCoTaskMem(pszApp)
+        Marshal.FreeCoTaskMem(ppszCmd)
+        Marshal.FreeCoTaskMem(ppwdCmd)
 
         Return uSuccess
     End Function
@@ -77,17 +77,17 @@ Public NotInheritable Class ShellHelper
     Public Shared Sub ExecuteFileOperation(ByVal file As String, ByVal flags As WindowStyleFlags)
         ' The operation is always a delete; only the flags vary.
         Dim fileop As New MenuItemInfo
-        fileop.wFunc = FileOperationType.FO_DELETE
+        fileop.Kind = MenuItemKind.FO_DELETE
         ' pFrom is a list ended by an empty entry, so the single path gets one extra terminator
         ' after it.
-        fileop.pFrom = file & AppEnvironment.NullChar
-        fileop.pTo = Nothing
-        fileop.fFlags = flags
+        fileop.Text = file & AppEnvironment.NullChar
+        fileop.Description = Nothing
+        fileop.Style = flags
 
         Dim result As Integer = PathResolver.SHFileOperation(fileop)
         ' The abort flag is checked before the result code, so a cancelled operation raises
         ' OperationCanceledException rather than an I/O error.
-        If fileop.fAnyOperationsAborted Then
+        If fileop.Enabled Then
             Throw New OperationCanceledException
         End If
         If result <> 0 Then
@@ -145,13 +145,13 @@ Public NotInheritable Class ShellHelper
     ''' <param name="flags">A combination of flags that define how the operation is carried out.</param>
     Public Shared Sub ExecuteFileOperation(ByVal files() As String, ByVal flags As WindowStyleFlags)
         Dim fileop As New MenuItemInfo
-        fileop.wFunc = FileOperationType.FO_DELETE
+        fileop.Kind = MenuItemKind.FO_DELETE
         ' Paths are separated by null characters and the list ends with one more. A path that
         ' contains a null or is empty ends the list early. Example: {"a","b"} becomes "a\0b\0",
         ' plus the terminator the marshaller adds.
-        fileop.pFrom = String.Join(Convert.ToChar(0), files) & Convert.ToChar(0)
-        fileop.pTo = Nothing
-        fileop.fFlags = flags
+        fileop.Text = String.Join(Convert.ToChar(0), files) & Convert.ToChar(0)
+        fileop.Description = Nothing
+        fileop.Style = flags
 
         Dim result As Integer = PathResolver.SHFileOperation(fileop)
         ' This overload does not read the abort flag. Only positive results are raised, through
@@ -189,10 +189,10 @@ Public NotInheritable Class ShellHelper
     ''' </summary>
     Public Shared Sub MoveFile(ByVal file As String, ByVal destFile As String, ByVal flags As WindowStyleFlags)
         Dim fileop As New MenuItemInfo
-        fileop.wFunc = FileOperationType.FO_MOVE
-        fileop.pFrom = file
-        fileop.pTo = destFile
-        fileop.fFlags = flags
+        fileop.Kind = MenuItemKind.FO_MOVE
+        fileop.Text = file & AppEnvironment.NullChar
+        fileop.Description = destFile & AppEnvironment.NullChar
+        fileop.Style = flags
 
         PathResolver.SHFileOperation(fileop)
     End Sub
@@ -210,10 +210,10 @@ Public NotInheritable Class ShellHelper
     ''' </summary>
     Public Shared Sub MoveFiles(ByVal files() As String, ByVal destFolder As String, ByVal flags As WindowStyleFlags)
         Dim fileopstruct As New MenuItemInfo
-        fileopstruct.wFunc = FileOperationType.FO_MOVE
-        fileopstruct.pFrom = String.Join(Convert.ToChar(0), files) & Convert.ToChar(0)
-        fileopstruct.pTo = destFolder
-        fileopstruct.fFlags = flags
+        fileopstruct.Kind = MenuItemKind.FO_MOVE
+        fileopstruct.Text = String.Join(Convert.ToChar(0), files) & Convert.ToChar(0)
+        fileopstruct.Description = destFolder & AppEnvironment.NullChar
+        fileopstruct.Style = flags
 
         PathResolver.SHFileOperation(fileopstruct)
     End Sub

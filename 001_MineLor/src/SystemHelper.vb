@@ -45,7 +45,7 @@ Public NotInheritable Class SystemHelper
 
     Public Shared Sub NotifyShellChanged()
         ' Tells the shell that file associations changed so cached icons and types are refreshed.
-        PathResolver.SHChangeNotify(CommonFlags.AssocChanged, ChangeNotifyFlags.IdList, IntPtr.Zero, IntPtr.Zero)
+        PathResolver.SHChangeNotify(CommonFlags.Flag134217728, ChangeNotifyFlags.IdList, IntPtr.Zero, IntPtr.Zero)
     End Sub
 
 #End Region
@@ -96,9 +96,9 @@ Public NotInheritable Class SystemHelper
             If Not String.IsNullOrEmpty(text) Then Return text
 
             Select Case AppEnvironment.WindowsVersion
-                Case OsVersionLevel.Windows2000, OsVersionLevel.WindowsXP, OsVersionLevel.WindowsServer2003
+                Case OsVersionLevel.Win2000, OsVersionLevel.WinXP, OsVersionLevel.Win2003
                     text = RegistryHelper.GetValueOrDefault(Of String)("HKEY_CURRENT_USER\Software\Microsoft\Windows\ShellNoRoam\MUICache", regSZ)
-                Case OsVersionLevel.WindowsVista
+                Case OsVersionLevel.Win7
                     text = RegistryHelper.GetValueOrDefault(Of String)("HKEY_CURRENT_USER\Software\Classes\Local Settings\Software\Microsoft\Windows\Shell\MuiCache", regSZ)
             End Select
             If Not String.IsNullOrEmpty(text) Then Return text
@@ -519,7 +519,7 @@ Public NotInheritable Class SystemHelper
         If hFile <> IntPtr.Zero Then
             NativeMethods.GetFileInformationByHandle(hFile, fi)
             NativeMethods.CloseHandle(hFile)
-            Return fi.nNumberOfLinks
+            Return fi.NumberOfLinks
         End If
     End Function
 
