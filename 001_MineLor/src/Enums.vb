@@ -72,6 +72,10 @@ Public Enum DisplayMode As Integer
     Minimized = 1
     Maximized = 2
     Hidden = 3
+    Information = 4
+    Help = 5
+    Note = 6
+    Warning = 7
 End Enum
 
 ''' <summary>

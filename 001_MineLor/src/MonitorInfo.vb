@@ -29,8 +29,8 @@ Public NotInheritable Class MonitorInfo
     End Function
 
     Shared Function ToVirtualPoint(point As Point) As Point
-        Return New Point(point.X + ScreenSnapshot.aiw.a().X,
-                         point.Y + ScreenSnapshot.aiw.a().Y)
+        Return New Point(point.X + ScreenSnapshot.Monitors.Bounds.Location.X,
+                         point.Y + ScreenSnapshot.Monitors.Bounds.Location.Y)
     End Function
 
     Sub New(monitorHandle As IntPtr)
@@ -89,8 +89,8 @@ Public NotInheritable Class MonitorInfo
     ReadOnly Property GetRelativeBounds As Rectangle
         Get
             Dim a = _bounds
-            a.X -= ScreenSnapshot.aiw.a().X
-            a.Y -= ScreenSnapshot.aiw.a().Y
+            a.X -= ScreenSnapshot.Monitors.Bounds.Location.X
+            a.Y -= ScreenSnapshot.Monitors.Bounds.Location.Y
             Return a
         End Get
     End Property

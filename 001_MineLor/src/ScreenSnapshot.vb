@@ -20,6 +20,15 @@ Partial Public NotInheritable Class ScreenSnapshot
     ''' </summary>
     Private Shared _Empty As New ScreenSnapshot()
 
+    ''' <summary>
+    ''' The monitors as enumerated when the type was first used.
+    ''' </summary>
+    Public Shared ReadOnly Property Monitors() As ScreenSnapshot
+        Get
+            Return _Empty
+        End Get
+    End Property
+
 #End Region
 
 #Region "Private Fields"
@@ -42,6 +51,22 @@ Partial Public NotInheritable Class ScreenSnapshot
 #End Region
 
 #Region "Private Methods"
+
+    ''' <summary>
+    ''' Enumerates every monitor of the virtual screen into _Collection, then sizes the screen from
+    ''' the origin (_Left, _Top) to the farthest right and bottom monitor edge.
+    ''' </summary>
+    Private Sub ComputeAllBounds()
+        NativeMethods2.EnumDisplayMonitors(IntPtr.Zero, IntPtr.Zero, AddressOf EnumerateMonitorsCallback, IntPtr.Zero)
+
+        Dim right As Integer = _Left
+        Dim bottom As Integer = _Top
+        For Each monitor As MonitorInfo In _Collection
+            right = Math.Max(right, monitor.GetMonitorBounds().Right)
+            bottom = Math.Max(bottom, monitor.GetMonitorBounds().Bottom)
+        Next
+        _Size = New Size(right - _Left, bottom - _Top)
+    End Sub
 
     ''' <summary>
     ''' Callback for interop when enumerating monitors.

@@ -215,11 +215,11 @@ Public NotInheritable Class Window2
         Get
             Dim info As New y0()
             info.yj = ut.f
-            NativeMethods2.GetScrollInfo(_handle, Quality.b, info)
+            NativeMethods2.GetScrollInfo(_handle, Quality.Normal, info)
             Return info
         End Get
         Set(value As y0)
-            NativeMethods2.SetScrollInfo(_handle, Quality.b, value, True)
+            NativeMethods2.SetScrollInfo(_handle, Quality.Normal, value, True)
         End Set
     End Property
 
@@ -230,7 +230,7 @@ Public NotInheritable Class Window2
     End Property
 
     Public Function IsNotToolWindow() As Boolean
-        Return (TitleBarInfo.aax(0) And AttributeFlags.q) = 0
+        Return (TitleBarInfo.aax(0) And AttributeFlags.Flag32768) = 0
     End Function
 
     Public Property Height As Integer
@@ -494,7 +494,7 @@ Public NotInheritable Class Window2
             ElseIf currentOwner.Handle = HiddenOwner.Handle Then
                 ' Picks the pointer-sized setter on 64-bit. The same split appears in Style and
                 ' ExtendedStyle.
-                If SystemHelper.Is64Bit Then
+                If SystemHelper.Is64BitOperatingSystem Then
                     NativeMethods2.SetWindowLongPtr(_handle, aa7.c, IntPtr.Zero)
                 Else
                     NativeMethods2.SetWindowLong(_handle, aa7.c, 0)
@@ -506,7 +506,7 @@ Public NotInheritable Class Window2
                     SetVisible(True)
                 End If
             End If
-        ElseIf SystemHelper.Is64Bit Then
+        ElseIf SystemHelper.Is64BitOperatingSystem Then
             NativeMethods2.SetWindowLongPtr(_handle, aa7.c, HiddenOwner.Handle)
         Else
             NativeMethods2.SetWindowLong(_handle, aa7.c, HiddenOwner.Handle.ToInt32())
@@ -527,7 +527,7 @@ Public NotInheritable Class Window2
 
     Public Property ExtendedStyle As TooltipOption
         Get
-            If SystemHelper.Is64Bit Then
+            If SystemHelper.Is64BitOperatingSystem Then
                 ' CInt throws OverflowException if the pointer-sized value does not fit in 32
                 ' bits.
                 Return CType(CInt(NativeMethods2.GetWindowLongPtr(_handle, aa7.e).ToInt64()), TooltipOption)
@@ -535,7 +535,7 @@ Public NotInheritable Class Window2
             Return CType(NativeMethods2.GetWindowLong(_handle, aa7.e), TooltipOption)
         End Get
         Set(value As TooltipOption)
-            If SystemHelper.Is64Bit Then
+            If SystemHelper.Is64BitOperatingSystem Then
                 NativeMethods2.SetWindowLongPtr(_handle, aa7.e, New IntPtr(CInt(value)))
             Else
                 NativeMethods2.SetWindowLong(_handle, aa7.e, CInt(value))
@@ -545,13 +545,13 @@ Public NotInheritable Class Window2
 
     Public Property Style As dv
         Get
-            If SystemHelper.Is64Bit Then
+            If SystemHelper.Is64BitOperatingSystem Then
                 Return CType(CInt(NativeMethods2.GetWindowLongPtr(_handle, aa7.a).ToInt64()), dv)
             End If
             Return CType(NativeMethods2.GetWindowLong(_handle, aa7.a), dv)
         End Get
         Set(value As dv)
-            If SystemHelper.Is64Bit Then
+            If SystemHelper.Is64BitOperatingSystem Then
                 NativeMethods2.SetWindowLongPtr(_handle, aa7.a, New IntPtr(CInt(value)))
             Else
                 NativeMethods2.SetWindowLong(_handle, aa7.a, CInt(value))
@@ -622,7 +622,7 @@ Public NotInheritable Class Window2
 
     Public Property TransparencyKey As Color
         Get
-            If ((Not NativeMethods2.a(_handle, dm.a).ToInt32()) And 524288) <> 0 Then
+            If ((Not NativeMethods2.a(_handle, aa7.a).ToInt32()) And 524288) <> 0 Then
                 Return Color.Transparent
             End If
             Dim windowHandle As IntPtr = _handle
@@ -949,8 +949,8 @@ Public NotInheritable Class Window2
         Dim resize As Boolean
         ' The source is the monitor currently holding the window. Relative and Proportional move
         ' the window only, while ProportionalSize also scales its size.
-        Dim source As Rectangle = Capture(MonitorDefaultFlags.a).Bounds
-        target = monitor.Bounds
+        Dim source As Rectangle = Capture(MonitorDefaultFlags.a).GetMonitorBounds
+        target = monitor.GetMonitorBounds
         Select Case mode
             Case ResizeMode.Absolute
                 windowBounds.X = target.X

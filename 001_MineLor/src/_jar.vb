@@ -109,7 +109,7 @@ Public NotInheritable Class GraphicsUtil
     ''' <param name="bitmap">hinh can chuyen</param>
     ''' <param name="color">mau can bo</param>
     Public Shared Sub ProcessBitmapColor(ByVal bitmap As Bitmap, ByVal color As Color)
-        ColorKeyHelper.MakeTransparent(bitmap, color)
+        BitmapColorReplacer.ReplaceColorWithTransparent(bitmap, color)
     End Sub
 
 
