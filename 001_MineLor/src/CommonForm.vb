@@ -82,6 +82,8 @@ Partial Public Class CommonForm
 
   Private Sub ThemeWatcher_ThemeChanged(ByVal sender As Object, ByVal e As EventArgs) _
   Handles ThemeWatcher.ThemeChanged
+    LoadSettings()
+    Me.ApplyPalette()
     Me.OnThemeChanged()
   End Sub
 

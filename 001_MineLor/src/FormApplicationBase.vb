@@ -147,7 +147,7 @@ Public Class FormApplicationBase
             If a.AllowCancel AndAlso ac.IsMinimized() Then
                 ac.SetShowState(ShowCommands.e)
             End If
-            If a.ShowProgress AndAlso Not ac.GetTopWindow() Then
+            If a.ShowProgress AndAlso Not ac.IsVisible() Then
                 ac.SetVisible(True)
             End If
         End If
@@ -184,7 +184,7 @@ Public Class FormApplicationBase
     End Sub
 
     Private Sub MainForm_FormClosed(sender As Object, e As FormClosedEventArgs)
-        If ExitBehavior = YesNo.b AndAlso Application.OpenForms.Count > 0 Then
+        If ExitBehavior = YesNo.Yes AndAlso Application.OpenForms.Count > 0 Then
             SetMainForm(Application.OpenForms(0))
         End If
     End Sub

@@ -559,6 +559,21 @@ Partial Public NotInheritable Class HoverLabel
 	End Sub
 
 	''' <summary>
+	''' Fills a triangle as wide as the rectangle, pointing down or up, centred vertically in it.
+	''' </summary>
+	Private Shared Sub drawUpDownArrow(ByVal graphics As Graphics, ByVal drawingRectangle As Rectangle, ByVal brush As Brush, ByVal imageAlignment As ArrowStyle)
+		Dim half As Integer = drawingRectangle.Width \ 2
+		Dim top As Integer = drawingRectangle.Y + (drawingRectangle.Height - half) \ 2
+		Dim points As Point()
+		If imageAlignment = ArrowStyle.Down Then
+			points = New Point() {New Point(drawingRectangle.Left, top), New Point(drawingRectangle.Left + 2 * half, top), New Point(drawingRectangle.Left + half, top + half)}
+		Else
+			points = New Point() {New Point(drawingRectangle.Left, top + half), New Point(drawingRectangle.Left + 2 * half, top + half), New Point(drawingRectangle.Left + half, top)}
+		End If
+		graphics.FillPolygon(brush, points)
+	End Sub
+
+	''' <summary>
 	''' Raises the <see cref="E:System.Windows.Forms.Control.AutoSizeChanged" /> event.
 	''' </summary>
 	''' <param name="e">An <see cref="T:System.EventArgs" /> that contains the event data.</param>
@@ -580,6 +595,32 @@ Partial Public NotInheritable Class HoverLabel
 		End If
 
 		MyBase.OnVisibleChanged(e)
+	End Sub
+
+	''' <summary>
+	''' Measures the image, the text in each state's font and the arrow strip, then sets the size
+	''' that fits the current state.
+	''' </summary>
+	Private Sub RecalculateSize()
+		' The arrow is a triangle twice CSize wide; the strip adds the CSize gap before it.
+		_textrectC = New Size(2 * CSize, CSize)
+		If _backImageC Is Nothing Then
+			_sizeC.ImageSize = Size.Empty
+		Else
+			_sizeC.ImageSize = _backImageC.Size
+		End If
+		Using measureImage As New Bitmap(1, 1), g As Graphics = Graphics.FromImage(measureImage)
+			_sizeC.NormalTextSize = Size.Ceiling(g.MeasureString(Text, Font, PointF.Empty, _textFormat))
+			_sizeC.HoverTextSize = Size.Ceiling(g.MeasureString(Text, _IdleFontC, PointF.Empty, _textFormat))
+			_sizeC.SelectedTextSize = Size.Ceiling(g.MeasureString(Text, _activeFontC, PointF.Empty, _textFormat))
+		End Using
+		If HasContextMenuStrip Then
+			_sizeC.ArrowSize = New Size(CSize + _textrectC.Width, _textrectC.Height)
+		Else
+			_sizeC.ArrowSize = Size.Empty
+		End If
+		_sizeC.ComputeSizes()
+		RecalculateToFitScroll()
 	End Sub
 
 	''' <summary>

@@ -12,6 +12,16 @@ Public Class InfoIcon
     <ThreadStatic()> _
     Private Shared toolTip As ToolTipForm
 
+    ''' <summary>
+    ''' The kinds of icon, each with its own image.
+    ''' </summary>
+    Public Enum DisplayMode As Integer
+        Information = 0
+        Help = 1
+        Note = 2
+        Warning = 3
+    End Enum
+
 
     Private _themeid As DisplayMode = DisplayMode.Information
     ''' <summary>

@@ -23,6 +23,9 @@ Public NotInheritable Class ProgressForm
     Private _bIsPaused As Boolean
     Private _bCanceled As Boolean
     Private _mouseMovementOffset As Point
+    Private Sub ProgressForm_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
+        _mouseMovementOffset = New Point(-e.X, -e.Y)
+    End Sub
     Private Sub ProgressForm_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
         If e.Button = MouseButtons.Left Then
             Dim pt As Point = System.Windows.Forms.Control.MousePosition

@@ -52,6 +52,8 @@ Public NotInheritable Class ToolTipForm
                     ControlStyles.ResizeRedraw Or _
                     ControlStyles.UserPaint, True)
         Me.BackColor = SystemColors.Info
+        _toolTipInfo = New TipContent
+        AddHandler _toolTipInfo.PropertyChanged, AddressOf OnTipContentPropertyChanged
     End Sub
 
     Private _toolTipInfo As TipContent
