@@ -155,7 +155,7 @@ Public Class FormApplicationBase
             If a.AllowCancel AndAlso ac.IsMinimized() Then
                 ac.SetShowState(ShowCommands.e)
             End If
-            If a.ShowProgress AndAlso Not ac.GetTopWindow() Then
+            If a.ShowProgress AndAlso Not ac.IsVisible() Then
                 ac.SetVisible(True)
             End If
         End If
