@@ -174,7 +174,7 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits CommonForm
             ' Sub item 3 holds the full path. OK, Preview and Config all read it by that index, so
             ' the column order must stay fixed.
             I.SubItems.Add(File)
-            Dim BMP = New IconExtractor(File).GetImage(True)
+            Dim BMP = SystemHelper.ExtractIcon(File, 0, True)
             If BMP IsNot Nothing Then
                 ' If the icon cannot be added, the item stays in the list without an image.
                 Try

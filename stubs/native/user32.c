@@ -1,8 +1,7 @@
 /* Stand-in for the Windows user32.dll on Linux (Mono probes libuser32.so beside the exe).
- * Only what a running job reaches: a broadcast SendMessageTimeout (the settings screen's
- * WM_SETTINGCHANGE after it changes the screen saver) has no other top-level Windows windows
- * to reach here, so it returns success with a zero result, as Windows does once every window
- * has answered. */
+ * Only what a running job reaches: a broadcast SendMessageTimeoutW (the settings screen's
+ * WM_SETTINGCHANGE after it changes the screen saver) has no Windows windows to reach here,
+ * so it returns success with a zero result, as Windows does once every window has answered. */
 #include <stdint.h>
 
 intptr_t SendMessageTimeoutW(void *hwnd, unsigned int msg, uintptr_t wparam, intptr_t lparam,
@@ -12,10 +11,4 @@ intptr_t SendMessageTimeoutW(void *hwnd, unsigned int msg, uintptr_t wparam, int
     if (result != 0)
         *result = 0;
     return 1;
-}
-
-intptr_t SendMessageTimeoutA(void *hwnd, unsigned int msg, uintptr_t wparam, intptr_t lparam,
-                             unsigned int flags, unsigned int timeout, uintptr_t *result)
-{
-    return SendMessageTimeoutW(hwnd, msg, wparam, lparam, flags, timeout, result);
 }
