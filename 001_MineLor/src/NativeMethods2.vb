@@ -404,6 +404,10 @@ Public NotInheritable Class NativeMethods2
     Public Shared Function LoadImage(ByVal hinst As IntPtr, ByVal lpszName As String, ByVal uType As Integer, ByVal cxDesired As Integer, ByVal cyDesired As Integer, ByVal fuLoad As LoadImageFlags) As IntPtr
     End Function
 
+    <DllImport("user32.dll", SetLastError:=True)>
+    Public Shared Function DestroyIcon(ByVal hIcon As IntPtr) As Boolean
+    End Function
+
     <DllImport("user32.dll", CharSet:=CharSet.Unicode, SetLastError:=True)>
     Public Shared Function LoadString(ByVal hInstance As IntPtr, ByVal uID As Integer, ByVal lpBuffer As String, ByVal cchBufferMax As Integer) As Integer
     End Function

@@ -15,7 +15,7 @@ Public NotInheritable Class NativeResourceType
         m_isPredefined = type.ToInt64 >> 16 = 0
         If m_isPredefined Then
             m_Type = CType(type.ToInt32, ResourceKind)
-            m_typeString = m_Type.ToString()
+            m_typeString = "#" & CStr(type.ToInt32)
         Else
             m_typeString = Marshal.PtrToStringAuto(type)
             ' A name of the form "#nnn" also denotes a numeric type. If the digits do not parse,

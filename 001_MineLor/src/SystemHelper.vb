@@ -193,7 +193,7 @@ Public NotInheritable Class SystemHelper
     ''' <param name="small">True to retrieve the small icon, false for the large one.</param>
     Public Shared Function ExtractIcon(ByVal file As String, ByVal index As Integer, ByVal small As Boolean) As Icon
         Dim handle, other As IntPtr
-        ' Only one icon is requested; the other output pointer stays zero.
+        ' ExtractIconEx fills both sizes it is given a place for, so the unwanted one is destroyed.
         If small Then
             other = IntPtr.Zero
             PathResolver.ExtractIconEx(file, index, other, handle, 1)
@@ -201,6 +201,7 @@ Public NotInheritable Class SystemHelper
             other = IntPtr.Zero
             PathResolver.ExtractIconEx(file, index, handle, other, 1)
         End If
+        If other <> IntPtr.Zero Then NativeMethods2.DestroyIcon(other)
         If handle = IntPtr.Zero Then Return Nothing
 
         ' Icon.FromHandle does not own the handle, so disposing the Icon leaves the native icon

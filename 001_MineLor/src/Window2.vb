@@ -427,11 +427,13 @@ Public NotInheritable Class Window2
 
     Public Sub SetRegion(value As Region)
         ' GetHrgn needs a Graphics, so one is built on the window DC.
-        Using g As Graphics = Graphics.FromHdc(GetWindowDeviceContext())
+        Dim hdc As IntPtr = GetWindowDeviceContext()
+        Using g As Graphics = Graphics.FromHdc(hdc)
             Dim regionHandle As IntPtr = value.GetHrgn(g)
             NativeMethods2.SetWindowRgn(_handle, regionHandle, True)
             value.ReleaseHrgn(regionHandle)
         End Using
+        ReleaseDeviceContext(hdc)
     End Sub
 
     ''' <summary>
@@ -849,10 +851,12 @@ Public NotInheritable Class Window2
             regionHandle = GetRegionHandle()
             GdiMethods.SetROP2(hdc, RasterOperation.f)
             ' Draws with the raster operation set on the line above.
-            GdiMethods.FrameRgn(hdc, regionHandle, GdiMethods.CreateSolidBrush(0), borderWidth, borderWidth)
+            Dim brushHandle As IntPtr = GdiMethods.CreateSolidBrush(0)
+            GdiMethods.FrameRgn(hdc, regionHandle, brushHandle, borderWidth, borderWidth)
+            GdiMethods.DeleteObject(brushHandle)
             GdiMethods.DeleteObject(regionHandle)
         End If
-        GdiMethods.DeleteDC(hdc)
+        ReleaseDeviceContext(hdc)
     End Sub
 
     Public Function HitTest(point As Point) As p2
@@ -895,7 +899,7 @@ Public NotInheritable Class Window2
             GdiMethods.InvertRgn(hdc, regionHandle)
             GdiMethods.DeleteObject(regionHandle)
         End If
-        GdiMethods.DeleteDC(hdc)
+        ReleaseDeviceContext(hdc)
     End Sub
 
     Public Function IsDescendantOf(window As Window2) As Boolean

@@ -446,7 +446,7 @@ Public NotInheritable Class GraphicsUtil
         Dim _IntPtrPenHandle As IntPtr
 
         _IntPtrContextDC = graphics.GetHdc
-        _IntPtrPenHandle = GdiMethods.CreatePen(CInt(_IntPtrContextDC), width, 0)
+        _IntPtrPenHandle = GdiMethods.CreatePen(0, width, 0)
         Call GdiMethods.SelectObject(_IntPtrContextDC, _IntPtrPenHandle)
         Call GdiMethods.SetROP2(_IntPtrContextDC, RasterOperation.Invert)
         GraphicsUtil.DrawLineSegments(_IntPtrContextDC, segments)
@@ -509,7 +509,9 @@ Public NotInheritable Class GraphicsUtil
         _IntPtrContextDC = graphics.GetHdc
         Call GdiMethods.SetROP2(_IntPtrContextDC, RasterOperation.Invert)
         ' width is used for both the horizontal and vertical border thickness.
-        Call GdiMethods.FrameRgn(_IntPtrContextDC, _IntPtrRegionHandle, GdiMethods.CreateSolidBrush(0), width, width)
+        Dim _IntPtrBrushHandle As IntPtr = GdiMethods.CreateSolidBrush(0)
+        Call GdiMethods.FrameRgn(_IntPtrContextDC, _IntPtrRegionHandle, _IntPtrBrushHandle, width, width)
+        GdiMethods.DeleteObject(_IntPtrBrushHandle)
         region.ReleaseHrgn(_IntPtrRegionHandle)
         graphics.ReleaseHdc(_IntPtrContextDC)
     End Sub
@@ -776,6 +778,7 @@ Public NotInheritable Class HotKeyWindow : Inherits NativeWindow : Implements ID
             Me._hotKeys.Add(hotKey)
             Return _intHotKeyID
         End If
+        Return _intHotKeyID
 
     End Function
 
@@ -849,7 +852,7 @@ Public NotInheritable Class HotKeyWindow : Inherits NativeWindow : Implements ID
             ElseIf m.WParam = CType(1, IntPtr) Then
                 Dim _IntHotKeyID As Integer = m.LParam.ToInt32()
                 If NativeMethods2.UnregisterHotKey(Me.Handle, _IntHotKeyID) Then
-                    m.Result = New IntPtr(_IntHotKeyID)
+                    m.Result = New IntPtr(1)
                 End If
             End If
         ElseIf m.Msg = 786 Then

@@ -24,8 +24,8 @@ public sealed class SystemParameters
     // Reads a system setting: action 72 fills a SystemFlagsInfo structure, other actions a single boolean
     public static unsafe bool GetSystemFlag(int action)
     {
-        // Value read by single-boolean queries
-        bool enabled;
+        // Value read by single-boolean queries: a Win32 BOOL, four bytes
+        int enabled;
 
         // Structure read by action 72
         SystemParameters.SystemFlagsInfo info = default(SystemParameters.SystemFlagsInfo);
@@ -47,9 +47,9 @@ public sealed class SystemParameters
 
             default:
                 // Sending a pointer to SystemParametersInfo
-                enabled = false;
+                enabled = 0;
                 SystemParametersInfo(uiAction, uiParam, &enabled, fWinIni);
-                return enabled;  // No conversion necessary due to it being a boolean
+                return enabled != 0;  // Return true if it's not 0
         } // action
     } // GetSystemFlag
 
