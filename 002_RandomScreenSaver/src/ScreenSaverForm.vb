@@ -81,8 +81,9 @@ Friend Partial Class ScreenSaverForm
     End Function
 
     Private Sub randomProcess_Exited(sender As Object, e As EventArgs) Handles randomProcess.Exited
-        ' Set while switching, so killing the old saver does not save and close.
-        If _lockChangeScreen Then Return
+        ' Set while switching, so killing the old saver does not save and close. The killed saver's
+        ' event can also arrive after the next one has started: only a saver that has exited counts.
+        If _lockChangeScreen OrElse Not Me.randomProcess.HasExited Then Return
         Try
             ' The remaining queue is saved so the next run resumes it; write errors are ignored
             ' and the form closes regardless.
