@@ -331,7 +331,7 @@ Partial Public NotInheritable Class ConfigNode
             Dim builder As New StringBuilder
             Dim rootName As String = node.Name
             If includeRoot AndAlso Not String.IsNullOrEmpty(rootName) Then
-                Me.AppendNode(builder, node, rootName)
+                Me.AppendNode(builder, node, Nothing)
             Else
                 For Each child As ConfigNode In node.Nodes
                     Me.AppendNode(builder, child, Nothing)

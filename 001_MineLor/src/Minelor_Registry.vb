@@ -902,6 +902,8 @@ Public NotInheritable Class RegistryHelper
     Public Shared Function ValueExists(ByVal p_subKey As RegistryKey, ByVal p_strValueName As String, ByVal p_bThrowException As Boolean) As Boolean
         Try
             Dim regValueKind As RegistryValueKind = p_subKey.GetValueKind(p_strValueName)
+            ' Mono answers Unknown for a missing value where Windows throws IOException.
+            If regValueKind = RegistryValueKind.Unknown AndAlso p_subKey.GetValue(p_strValueName) Is Nothing Then Throw New IOException("ValueName doesn't exist")
             Return True
 
         Catch ioExcept As IOException

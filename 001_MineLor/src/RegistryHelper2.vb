@@ -165,10 +165,10 @@ Public Module RegistryHelper2
         System.ComponentModel.EditorBrowsable(ComponentModel.EditorBrowsableState.Always)> _
     Public Function ValueExists(ByVal key As RegistryKey, ByVal name As String) As Boolean
         Try
-            ' GetValueKind throws IOException when the value does not exist. Other exceptions pass
-            ' through.
+            ' GetValueKind throws IOException when the value does not exist (Mono answers Unknown
+            ' instead). Other exceptions pass through.
             Dim kind As RegistryValueKind = key.GetValueKind(name)
-            Return True
+            Return kind <> RegistryValueKind.Unknown OrElse key.GetValue(name) IsNot Nothing
         Catch ex As IOException
             Return False
         End Try
