@@ -24,14 +24,27 @@ Public Class SettingsTests
             Assert.Equal(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "TX", "RegToy", "RandomScreenSaver"), settings.GetRoamingDataPath)
             Assert.Equal(Path.Combine(AppEnvironment.ExecutableDirectory, "Data", "RandomScreenSaver"), settings.GetCommonDataPath)
 
-            ' The config node is the tool's section of the whole RegToy tree read from the registry.
-            Assert.Equal("regtoy", AppRegistry.Storage.Name.ToLowerInvariant())
-            Assert.Same(AppRegistry.Storage.GetChild("RandomScreenSaver"), settings.Config)
-            Assert.Same(AppRegistry.Storage.GetChild("Global"), AppRegistry.GetGlobalSettingsNode)
+            ' The config node is the tool's section of the whole RegToy tree, read from the registry
+            ' once per process: a fresh application domain reads it anew.
+            key.Flush()
+            Dim domain As AppDomain = AppDomain.CreateDomain("Lib6Settings", Nothing, AppDomain.CurrentDomain.SetupInformation)
+            Try
+                domain.DoCallBack(AddressOf ReadConfig)
+                Assert.Equal("written", domain.GetData("Lib6Probe"))
+                Assert.Equal("regtoy", CStr(domain.GetData("StorageName")).ToLowerInvariant())
+            Finally
+                AppDomain.Unload(domain)
+            End Try
             settings.Settings.GetValue("Lib6Node", CObj(3))
             Assert.Equal(3, settings.Config.GetRawValue("Lib6Node"))
             settings.Config.Settings.RemoveSetting("Lib6Node")
         End Using
+    End Sub
+
+    Public Shared Sub ReadConfig()
+        Dim settings As New AppSettings(ApplicationName.RandomScreenSaver)
+        AppDomain.CurrentDomain.SetData("Lib6Probe", settings.Config.GetRawValue("Lib6Probe"))
+        AppDomain.CurrentDomain.SetData("StorageName", AppRegistry.Storage.Name)
     End Sub
 
     <Fact>
