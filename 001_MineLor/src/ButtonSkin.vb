@@ -541,15 +541,24 @@ Public NotInheritable Class ButtonSkin
             g.DrawImage(partImage, New Rectangle(left + width - Me._cornerSize, top + height - Me._cornerSize, Me._cornerSize, Me._cornerSize), New Rectangle(imageWidth - Me._cornerSize, imageHeight - Me._cornerSize, Me._cornerSize, Me._cornerSize), GraphicsUnit.Pixel)
 
             'Các cạnh.
-            g.DrawImage(partImage, New Rectangle(left + Me._cornerSize, top, width - (2 * Me._cornerSize), Me._cornerSize), New Rectangle(Me._cornerSize, 0, imageWidth - (2 * Me._cornerSize), Me._cornerSize), GraphicsUnit.Pixel)
-            g.DrawImage(partImage, New Rectangle(left, top + Me._cornerSize, Me._cornerSize, height - (2 * Me._cornerSize)), New Rectangle(0, Me._cornerSize, Me._cornerSize, imageHeight - (2 * Me._cornerSize)), GraphicsUnit.Pixel)
+            DrawScaled(g, partImage, New Rectangle(left + Me._cornerSize, top, width - (2 * Me._cornerSize), Me._cornerSize), New Rectangle(Me._cornerSize, 0, imageWidth - (2 * Me._cornerSize), Me._cornerSize))
+            DrawScaled(g, partImage, New Rectangle(left, top + Me._cornerSize, Me._cornerSize, height - (2 * Me._cornerSize)), New Rectangle(0, Me._cornerSize, Me._cornerSize, imageHeight - (2 * Me._cornerSize)))
 
-            g.DrawImage(partImage, New Rectangle(left + Me._cornerSize, top + height - Me._cornerSize, width - (2 * Me._cornerSize), Me._cornerSize), New Rectangle(Me._cornerSize, imageHeight - Me._cornerSize, imageWidth - (2 * Me._cornerSize), Me._cornerSize), GraphicsUnit.Pixel)
-            g.DrawImage(partImage, New Rectangle(left + width - Me._cornerSize, top + Me._cornerSize, Me._cornerSize, height - (2 * Me._cornerSize)), New Rectangle(imageWidth - Me._cornerSize, Me._cornerSize, Me._cornerSize, imageHeight - (2 * Me._cornerSize)), GraphicsUnit.Pixel)
+            DrawScaled(g, partImage, New Rectangle(left + Me._cornerSize, top + height - Me._cornerSize, width - (2 * Me._cornerSize), Me._cornerSize), New Rectangle(Me._cornerSize, imageHeight - Me._cornerSize, imageWidth - (2 * Me._cornerSize), Me._cornerSize))
+            DrawScaled(g, partImage, New Rectangle(left + width - Me._cornerSize, top + Me._cornerSize, Me._cornerSize, height - (2 * Me._cornerSize)), New Rectangle(imageWidth - Me._cornerSize, Me._cornerSize, Me._cornerSize, imageHeight - (2 * Me._cornerSize)))
 
             'Phần giữa.
-            g.DrawImage(partImage, New Rectangle(left + Me._cornerSize, top + Me._cornerSize, width - (2 * Me._cornerSize), height - (2 * Me._cornerSize)), New Rectangle(Me._cornerSize, Me._cornerSize, imageWidth - (2 * Me._cornerSize), imageHeight - (2 * Me._cornerSize)), GraphicsUnit.Pixel)
+            DrawScaled(g, partImage, New Rectangle(left + Me._cornerSize, top + Me._cornerSize, width - (2 * Me._cornerSize), height - (2 * Me._cornerSize)), New Rectangle(Me._cornerSize, Me._cornerSize, imageWidth - (2 * Me._cornerSize), imageHeight - (2 * Me._cornerSize)))
         End SyncLock
+    End Sub
+
+    ''' <summary>
+    ''' Draws the src area of image stretched over dest, given as three corner points: with the
+    ''' rectangle form, Mono's GDI+ drops the stretch along one axis when the other is drawn at its
+    ''' own size, as it is for every edge (and for the center when only one side changes).
+    ''' </summary>
+    Private Shared Sub DrawScaled(ByVal g As Graphics, ByVal image As Image, ByVal dest As Rectangle, ByVal src As Rectangle)
+        g.DrawImage(image, New Point() {dest.Location, New Point(dest.Right, dest.Top), New Point(dest.Left, dest.Bottom)}, src, GraphicsUnit.Pixel)
     End Sub
 
     ''' <summary>

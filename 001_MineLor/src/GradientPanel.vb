@@ -383,7 +383,7 @@ Public NotInheritable Class GradientPanel
             Me._captionRect.X = num
             Me._captionRect.Y = 0
             If (size.Width > (Me._bodyRect.Width - num * 2)) Then
-                Me._captionRect.Width = (size.Width - num * 2)
+                Me._captionRect.Width = (Me._bodyRect.Width - num * 2)
             Else
                 Me._captionRect.Width = size.Width
             End If

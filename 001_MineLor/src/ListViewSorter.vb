@@ -56,11 +56,10 @@ Public NotInheritable Class ListViewSorter : Implements IComparer, IComparer(Of 
     End Sub
 
     ''' <summary>
-    ''' <see cref="ListViewSorter" /> の新しいインスタンスを初期化し, 自身を ListView のソート補助書しとして設定します.
+    ''' <see cref="ListViewSorter" /> の新しいインスタンスを初期化し, ListView の列クリックを処理します (ソート補助は最初のクリックで設定します).
     ''' </summary>
     Public Sub New(ByVal listView As ListView, ByVal ParamArray kinds As SortKind())
         Me.listView = listView
-        listView.ListViewItemSorter = Me
         AddHandler listView.ColumnClick, AddressOf ColumnClick
         Me.ColumnSortKinds = kinds
     End Sub
@@ -132,7 +131,10 @@ Public NotInheritable Class ListViewSorter : Implements IComparer, IComparer(Of 
                 listView.Invalidate()
             End If
         Else
-            ' ListView.Sort uses ListViewItemSorter, which the constructor set to this instance.
+            ' ListView.Sort uses ListViewItemSorter. It is set at the first click, not before: a list
+            ' sorts on every Add while it has a sorter, and with no column yet all rows compare equal,
+            ' which an unstable sort (Mono's) would shuffle.
+            listView.ListViewItemSorter = Me
             listView.Sort()
         End If
         RaiseEvent ColumnSorted(Me, New ColumnSortedEventArgs(e.Column, CurrentSortKind))

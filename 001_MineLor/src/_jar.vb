@@ -66,9 +66,8 @@ Public NotInheritable Class GraphicsUtil
         Return _rect
     End Function
     ''' <summary>
-    ''' Builds a region of all pixels that differ from transparentColor, one row at a time, as runs
-    ''' one pixel high. Color.Equals also compares whether a color is named, while GetPixel returns
-    ''' unnamed colors. Pass a color made with Color.FromArgb, or nothing matches.
+    ''' Builds a region of all pixels whose ARGB value differs from transparentColor, one row at a
+    ''' time, as runs one pixel high.
     ''' </summary>
     Public Shared Function BitmapToRegion(ByVal bitmap As Bitmap, ByVal transparentColor As Color) As Region
         Dim _GraphicsPath As Drawing2D.GraphicsPath
@@ -85,11 +84,11 @@ Public NotInheritable Class GraphicsUtil
         _GraphicsPath = New Drawing2D.GraphicsPath
         For _intY = 0 To _intHeight - 1
             For _intX = 0 To _intWidth - 1
-                If Not bitmap.GetPixel(_intX, _intY).Equals(transparentColor) Then
+                If bitmap.GetPixel(_intX, _intY).ToArgb() <> transparentColor.ToArgb() Then
                     _intX1 = _intX
                     ' This loop moves _intX past the run. The For then skips one more pixel, which
                     ' is either transparent or past the edge, so no pixel is lost.
-                    While (_intX < _intWidth) AndAlso Not bitmap.GetPixel(_intX, _intY).Equals(transparentColor)
+                    While (_intX < _intWidth) AndAlso bitmap.GetPixel(_intX, _intY).ToArgb() <> transparentColor.ToArgb()
                         _intX += 1
                     End While
                     _intX2 = _intX
@@ -208,14 +207,13 @@ Public NotInheritable Class GraphicsUtil
         _intWidth = rect.Width : _intHeight = rect.Height
         _intDiameter = radius << 1
         With _GraphicsPathResult
-            ' The top has no arcs, so the path joins the top line to the right edge by a straight
-            ' segment. The top corners are cut diagonally by radius, not square.
-            .AddLine(_intLeft + radius, _intTop, _intLeft + _intWidth - radius, _intTop)
-            .AddLine(_intLeft + _intWidth, _intTop + radius, _intLeft + _intWidth, _intTop + _intHeight - radius)
+            ' The top has no arcs: its corners are square.
+            .AddLine(_intLeft, _intTop, _intLeft + _intWidth, _intTop)
+            .AddLine(_intLeft + _intWidth, _intTop, _intLeft + _intWidth, _intTop + _intHeight - radius)
             .AddArc(_intLeft + _intWidth - _intDiameter, _intTop + _intHeight - _intDiameter, _intDiameter, _intDiameter, 0, 90)
             .AddLine(_intLeft + _intWidth - radius, _intTop + _intHeight, _intLeft + radius, _intTop + _intHeight)
             .AddArc(_intLeft, _intTop + _intHeight - _intDiameter, _intDiameter, _intDiameter, 90, 90)
-            .AddLine(_intLeft, _intTop + _intHeight - radius, _intLeft, _intTop + radius)
+            .AddLine(_intLeft, _intTop + _intHeight - radius, _intLeft, _intTop)
             .CloseFigure()
         End With
         Return _GraphicsPathResult
