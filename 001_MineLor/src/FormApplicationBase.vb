@@ -103,7 +103,7 @@ Public Class FormApplicationBase
 
             withForm = UtilityHelper.CreateInstance(Of Form)(MainFormType)
             withForm.ShowInTaskbar = ShowInTaskbar
-            If DisplayMode <> DisplayMode.Hidden Then withForm.WindowState = CType(DisplayMode, FormWindowState)
+            If DisplayMode <> DisplayMode.Hidden Then AddHandler withForm.Load, AddressOf ApplyDisplayMode
             If SecondaryFormType IsNot Nothing Then AddHandler withForm.Shown, AddressOf WithForm_Shown
             SetMainForm(withForm)
             Application.Run(_appContext)
@@ -114,6 +114,13 @@ Public Class FormApplicationBase
 
         RemoveHandler Application.ThreadException, AddressOf OnThreadException
         RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf OnUnhandledException
+    End Sub
+
+    ''' <summary>
+    ''' Runs when the main form raises Load, so a form that closes itself while loading keeps its state.
+    ''' </summary>
+    Private Sub ApplyDisplayMode(sender As Object, e As EventArgs)
+        DirectCast(sender, Form).WindowState = CType(DisplayMode, FormWindowState)
     End Sub
 
     Private Sub _backgroundFormLoadThread_DoWork()

@@ -37,6 +37,8 @@ Friend NotInheritable Class ScreenSaverLauncher
 
         l.DisplayMode = DisplayMode.Maximized
         l.ShowInTaskbar = showTaskbar
+        ' The rotator opens the settings form when nothing is selected: that form then carries on.
+        l.ExitBehavior = YesNo.Yes
         l.Run()
 
     End Sub
