@@ -199,8 +199,11 @@ Public Class FormApplicationBase
     End Sub
 
     Private Sub MainForm_FormClosed(sender As Object, e As FormClosedEventArgs)
-        If ExitBehavior = YesNo.Yes AndAlso Application.OpenForms.Count > 0 Then
-            SetMainForm(Application.OpenForms(0))
+        ' The form that closes may still be listed (or, on Mono, one closed while it loaded): the
+        ' next main form is an open one that is neither.
+        Dim nextForm As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f IsNot sender AndAlso Not f.IsDisposed)
+        If ExitBehavior = YesNo.Yes AndAlso nextForm IsNot Nothing Then
+            SetMainForm(nextForm)
         End If
     End Sub
 
