@@ -49,7 +49,9 @@ Public NotInheritable Class ProgressForm
         If t IsNot Nothing Then
             Me._t = t
             ' The work starts before the form is shown because ShowDialog blocks until the form
-            ' closes.
+            ' closes. The handle comes first, so that the watcher can Invoke even when the work
+            ' ends before the form is shown.
+            If Not IsHandleCreated Then CreateHandle()
             t.Start()
             Dim watcher As New Thread(New ThreadStart(AddressOf Me.WatchThread))
             watcher.Start()
