@@ -20,9 +20,9 @@ Public NotInheritable Class ToolTipForm
 
     Protected Overrides Sub SetVisibleCore(ByVal value As Boolean)
         If value Then
-            ' Showing goes through ShowWindow with a no-activate command instead of the base call,
-            ' which would activate the form. Hiding still uses the base path.
-            NativeMethods2.ShowWindow(Me.Handle, ShowCommands.ShowNoActivate)
+            ' ShowWithoutActivation makes the base call show the form with a no-activate command
+            ' (SW_SHOWNOACTIVATE), and the form records that it is visible.
+            MyBase.SetVisibleCore(value)
         Else
             MyBase.SetVisibleCore(value)
         End If
