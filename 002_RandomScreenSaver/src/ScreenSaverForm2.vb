@@ -38,6 +38,9 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits CommonForm
         Me.Checker = ListViewSorter.Create(Me.LV)
         Me.LV.Sort()
         Me.CPOptions.MakeExpandable()
+        ' The standard captions come first, as on a change of language, so the form's own section
+        ' can still override them.
+        Me.TTH.ApplyTextsIfRuntime()
         TranslationManager.RegisterComponent(Me)
         TranslationManager.TranslateComponent(Me)
 
@@ -122,12 +125,14 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits CommonForm
             End If
             ' END >> Validate existence for selected screen savers
 
-            Me.NUD.Value = .GetValue(Of Integer)(
+            ' The check comes before the box takes the value: the box refuses one below its minimum.
+            Dim Interval As Integer = .GetValue(Of Integer)(
                 RandomScreenSaver.Setting.Interval.ToString,
                 1
                 )
 
-            If Me.NUD.Value < 1 Then Me.NUD.Value = 1
+            If Interval < 1 Then Interval = 1
+            Me.NUD.Value = Interval
 
             Me.CBRandom.Checked = .GetValue(Of Boolean)(
                 RandomScreenSaver.Setting.Random.ToString,
