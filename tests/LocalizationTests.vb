@@ -195,7 +195,7 @@ Public Class LocalizationTests
     ''' language choice kept; on Dispose the file (and the folder, when the test made it) goes and
     ''' the stored choice is put back and loaded again.
     ''' </summary>
-    Private NotInheritable Class TestLanguage
+    Friend NotInheritable Class TestLanguage
         Implements IDisposable
 
         Public ReadOnly Name As String = "Lib6-" & Guid.NewGuid().ToString("N").Substring(0, 8)

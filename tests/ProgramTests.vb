@@ -186,16 +186,20 @@ Friend NotInheritable Class ProgramRun
 End Class
 
 ''' <summary>
-''' Screen savers for a run: executable shell scripts that log their name and arguments, then sleep.
+''' Screen savers for a run: executable shell scripts that log their name and arguments (and their
+''' process id), then sleep. Dispose kills the savers still running and deletes the files.
 ''' </summary>
 Friend NotInheritable Class SaverFolder
     Implements IDisposable
 
     Private ReadOnly _folder As New TempFolder
     Private ReadOnly _log As String
+    Private ReadOnly _pids As String
+    Private ReadOnly _placed As New List(Of String)
 
     Public Sub New()
         _log = System.IO.Path.Combine(_folder.Path, "log")
+        _pids = System.IO.Path.Combine(_folder.Path, "pids")
     End Sub
 
     Public ReadOnly Property Path As String
@@ -204,9 +208,12 @@ Friend NotInheritable Class SaverFolder
         End Get
     End Property
 
-    Public Function Add(ByVal name As String) As String
-        Dim file As String = System.IO.Path.Combine(_folder.Path, name & ".scr")
-        IO.File.WriteAllText(file, "#!/bin/sh" & vbLf & "echo ""$(basename ""$0"") $*"" >> """ & _log & """" & vbLf & "exec sleep 600" & vbLf)
+    ''' <summary>A saver in this folder, or in <paramref name="folder"/> (deleted on Dispose).</summary>
+    Public Function Add(ByVal name As String, Optional ByVal folder As String = Nothing) As String
+        Dim file As String = System.IO.Path.Combine(If(folder, _folder.Path), name & ".scr")
+        If folder IsNot Nothing Then _placed.Add(file)
+        IO.File.WriteAllText(file, "#!/bin/sh" & vbLf & "echo ""$(basename ""$0"") $*"" >> """ & _log & """" & vbLf &
+                             "echo $$ >> """ & _pids & """" & vbLf & "exec sleep 600" & vbLf)
         Process.Start("chmod", "+x """ & file & """").WaitForExit()
         Return file
     End Function
@@ -221,6 +228,18 @@ Friend NotInheritable Class SaverFolder
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        If IO.File.Exists(_pids) Then
+            For Each line As String In IO.File.ReadAllLines(_pids)
+                Try
+                    Process.GetProcessById(CInt(line)).Kill()
+                Catch ex As ArgumentException
+                Catch ex As InvalidOperationException
+                End Try
+            Next
+        End If
+        For Each file As String In _placed
+            IO.File.Delete(file)
+        Next
         _folder.Dispose()
     End Sub
 End Class
