@@ -382,7 +382,7 @@ Public Class HostTests
             Else
                 policy.SetValue(String.Empty, savedHash, RegistryValueKind.Binary)
             End If
-            policy.Close()
+            ' Left open: under Mono, closing one handle of a key closes AppRegistry's as well.
         End Try
     End Sub
 

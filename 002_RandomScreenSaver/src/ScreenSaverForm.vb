@@ -111,6 +111,9 @@ Friend Partial Class ScreenSaverForm
         Dim file As String = drawList(pos)
         Me.drawList.RemoveAt(pos)
         Me.randomProcess.StartInfo.FileName = file
+        ' A new process object for each saver: the stopped one's exit, which can still be on its way,
+        ' then never stands for the new one's.
+        Me.randomProcess = New Process With {.StartInfo = Me.randomProcess.StartInfo, .EnableRaisingEvents = True, .SynchronizingObject = Me}
         Me.randomProcess.Start()
         _lockChangeScreen = False
 
