@@ -22,7 +22,7 @@ Public NotInheritable Class OptionsForm
         _prompt = New Label
         _prompt.AutoSize = True
         _prompt.Location = New Point(12, 12)
-        _prompt.Text = "This program is protected by a policy. Enter the password:"
+        _prompt.Text = "Enter the policy password:"
 
         _password = New TextBox
         _password.Location = New Point(12, 36)
