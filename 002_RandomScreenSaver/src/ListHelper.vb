@@ -39,8 +39,7 @@ Friend NotInheritable Class ListHelper
             Dim target As Integer = If(action = CheckAction.Up, item.Index - 1, item.Index + 1)
             If target < 0 OrElse target >= list.Items.Count Then Continue For
             If list.Items(target).Selected Then Continue For
-            list.Items.RemoveAt(item.Index)
-            list.Items.Insert(target, item)
+            UtilityHelper.MoveItemTo(item, target)
             item.Selected = True
         Next
     End Sub
