@@ -89,7 +89,7 @@ Public Class ProgramTests
                 Assert.Equal("RegToy - Random ScreenSaver", message.Text)
                 message.Invoke(New Action(AddressOf message.Close))
 
-                Assert.True(ProgramRun.WaitUntil(Function() run.MainForm IsNot Nothing AndAlso run.MainForm.GetType().Name = "ScreenSaverForm2"))
+                Assert.True(ProgramRun.WaitUntil(Function() run.MainForm IsNot Nothing AndAlso run.MainForm.GetType().Name = "ScreenSaverForm2" AndAlso run.MainForm.InvokeRequired))
                 Dim settings As Form = run.MainForm
                 Assert.Equal("RegToy - Random ScreenSaver", settings.Text)
                 Assert.Equal(0, savers.Starts.Length)
@@ -142,7 +142,8 @@ Friend NotInheritable Class ProgramRun
     Public Function WaitForForm(ByVal match As Func(Of Form, Boolean)) As Form
         Dim found As Form = Nothing
         Assert.True(WaitUntil(Function()
-                                  found = Application.OpenForms.Cast(Of Form)().FirstOrDefault(match)
+                                  ' A form takes calls from the test once its window belongs to the UI thread.
+                                  found = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) match(f) AndAlso f.InvokeRequired)
                                   Return found IsNot Nothing
                               End Function))
         Return found

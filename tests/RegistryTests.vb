@@ -215,8 +215,8 @@ Friend Module TestRegistry
 End Module
 
 ''' <summary>
-''' Records registry values and keys before a test writes them and puts them back on Dispose: a
-''' value's kind and data or its absence, and the first level of a key path that did not exist.
+''' Records registry values before a test writes them and puts them back on Dispose: a value's kind
+''' and data or its absence. Keys stay: the library keeps its shared keys open.
 ''' </summary>
 Friend NotInheritable Class RegistryState
     Implements IDisposable
@@ -235,18 +235,6 @@ Friend NotInheritable Class RegistryState
                               If k IsNot Nothing Then k.DeleteValue(name, False)
                           End Sub)
         End If
-        KeepKey(keyPath)
-    End Sub
-
-    Public Sub KeepKey(ByVal keyPath As String)
-        Dim parts As String() = keyPath.Split("\"c)
-        For i As Integer = 2 To parts.Length
-            Dim prefix As String = String.Join("\", parts, 0, i)
-            If TestRegistry.OpenRaw(prefix, False) Is Nothing Then
-                _restores.Add(Sub() TestRegistry.DeleteTree(prefix))
-                Exit For
-            End If
-        Next
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

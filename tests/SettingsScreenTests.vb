@@ -243,13 +243,18 @@ Public Class SettingsScreenTests
         End Using
     End Sub
 
-    ''' <summary>The settings form of the run, once it shows (its buttons take clicks only then).</summary>
+    ''' <summary>
+    ''' The settings form of the run, once it has shown: its window belongs to the UI thread (a call
+    ''' before that would run on the test's thread) and its list has its own window (the list takes
+    ''' selections and the buttons clicks only then).
+    ''' </summary>
     Private Shared Function OpenSettings(ByVal run As ProgramRun) As Form
         Dim form As Form = Nothing
         Assert.True(ProgramRun.WaitUntil(Function()
                                              form = run.MainForm
-                                             Return form IsNot Nothing AndAlso form.GetType().Name = "ScreenSaverForm2" AndAlso form.IsHandleCreated AndAlso form.Visible
+                                             Return form IsNot Nothing AndAlso form.GetType().Name = "ScreenSaverForm2" AndAlso form.InvokeRequired AndAlso form.Visible
                                          End Function))
+        Assert.True(ProgramRun.WaitUntil(Function() OnUi(form, Function() Ctl(Of ListView)(form, "LV").IsHandleCreated)))
         Return form
     End Function
 
