@@ -112,10 +112,7 @@ Public Class SettingsScreenTests
                                list.Items(1).Selected = True
                            End Sub)
                 Click(form, "ButDel")
-                ' The numbers stay as they were until the next tick renumbers the rows.
-                Assert.Equal({"1|a|X|False", "3|d||False"}, Rows(form))
-                OnUi(form, Sub() list.Items(1).Checked = True)
-                Assert.Equal({"1|a|X|False", "2|d||True"}, Rows(form))
+                Assert.Equal({"1|a|X|False", "2|d||False"}, Rows(form))
                 Close(form)
                 Assert.True(run.Ended())
             End Using
@@ -141,6 +138,19 @@ Public Class SettingsScreenTests
                 Assert.Equal({"1|a||False", "2|b||False", "3|c||False"}, Rows(form))
                 OnUi(form, Sub() columnClick.Invoke(list, {New ColumnClickEventArgs(2)}))
                 Assert.Equal({"1|c||False", "2|b||False", "3|a||False"}, Rows(form))
+
+                ' The sort is done once: the rows move again, and OK saves and Cancel shows the order the user made.
+                OnUi(form, Sub()
+                               list.SelectedIndices.Clear()
+                               list.Items(0).Selected = True
+                           End Sub)
+                Click(form, "ButDown")
+                Assert.Equal({"1|b||False", "2|c||False", "3|a||False"}, Rows(form))
+                OnUi(form, Sub() list.Items.Cast(Of ListViewItem)().ToList().ForEach(Sub(i) i.Checked = True))
+                Click(form, "ButOK")
+                Assert.Equal(Paths(form), CType(tool.Key.GetValue("SelectedScreenSavers"), String()))
+                Click(form, "ButCancel")
+                Assert.Equal({"1|b||True", "2|c||True", "3|a||True"}, Rows(form))
                 Close(form)
                 Assert.True(run.Ended())
             End Using

@@ -246,6 +246,7 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits CommonForm
             ' next scan anyway.
             If Not CI.IsDefault Then Item.Remove()
         Next
+        Me.UpdateIndex()
     End Sub
 
     ''' <summary>
@@ -337,6 +338,9 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits CommonForm
     ''' </summary>
     Private Sub Checker_ItemCheck(ByVal sender As Object, ByVal e As Object) _
     Handles LV.ItemChecked, Checker.ColumnSorted
+        ' A header click sorts the rows once. The order is then the user's again (Up, Down and
+        ' Reload keep it), because OK saves the ticked rows in list order.
+        Me.LV.ListViewItemSorter = Nothing
         Me.UpdateIndex()
     End Sub
 
