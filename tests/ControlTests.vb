@@ -245,7 +245,10 @@ Public Class ControlTests
             Assert.Equal({SystemColors.ControlDark, SystemColors.ControlDarkDark, SystemColors.ControlLight, SystemColors.ControlLightLight}.Select(Function(c) c.ToArgb()).ToArray(),
                          {0, 1, 8, 9}.Select(Function(x) bevel.GetPixel(x, 5).ToArgb()).ToArray())
         End Using
-        Using panel As New GradientPanel()
+        Using parent As New Panel(), panel As New GradientPanel()
+            parent.BackColor = Color.Red
+            parent.Controls.Add(panel)
+            panel.Location = New Point(10, 10)
             panel.Size = New Size(100, 60)
             panel.BorderColor = Color.Black
             panel.GradientDirection = GradientPanel.GradientDirection2.Vertical
@@ -257,9 +260,10 @@ Public Class ControlTests
                 ' Vertical gradient from white to blue.
                 Assert.True(bmp.GetPixel(50, 3).R > 200)
                 Assert.True(bmp.GetPixel(50, 56).R < 60)
-                ' Only the top-left corner is rounded: its radius is clamped to half the height (30).
-                Assert.NotEqual(Color.Black.ToArgb(), bmp.GetPixel(0, 0).ToArgb())
-                Assert.NotEqual(Color.Black.ToArgb(), bmp.GetPixel(3, 3).ToArgb())
+                ' Only the top-left corner is rounded: its radius is clamped to half the height (30),
+                ' and the parent shows outside it.
+                Assert.Equal(Color.Red.ToArgb(), bmp.GetPixel(0, 0).ToArgb())
+                Assert.Equal(Color.Red.ToArgb(), bmp.GetPixel(3, 3).ToArgb())
                 Assert.Equal(Color.Black.ToArgb(), bmp.GetPixel(0, 40).ToArgb())
                 Assert.Equal(Color.Black.ToArgb(), bmp.GetPixel(99, 0).ToArgb())
                 Assert.Equal(Color.Black.ToArgb(), bmp.GetPixel(99, 59).ToArgb())

@@ -83,7 +83,7 @@ Public Class FormTests
         Dim ui As Thread = Nothing
         Dim worker As Thread = Nothing
         Dim shown As ProgressForm = Nothing
-        Dim topMost, marquee As Boolean
+        Dim topMost, marquee, barShown As Boolean
         UiThread.Run(
             Sub()
                 ui = Thread.CurrentThread
@@ -92,6 +92,7 @@ Public Class FormTests
                                       shown = DirectCast(f, ProgressForm)
                                       topMost = f.TopMost
                                       marquee = shown.ProgressBar.Style = ProgressBarStyle.Marquee
+                                      barShown = shown.ProgressBar.Visible
                                   End Sub)
                 ProgressForm.Run(Sub()
                                      worker = Thread.CurrentThread
@@ -105,6 +106,7 @@ Public Class FormTests
         Assert.NotNull(shown)
         Assert.True(topMost)
         Assert.True(marquee)
+        Assert.True(barShown)
         Assert.True(shown.IsDisposed)
     End Sub
 
@@ -144,9 +146,14 @@ Public Class FormTests
         Dim border As FormBorderStyle
         Dim topMost, inTaskbar As Boolean
         Dim screenBounds As Rectangle = Rectangle.Empty
+        Dim shot As Size
         UiThread.Run(
             Sub()
                 screenBounds = Screen.PrimaryScreen.Bounds
+                ' The screen as the one monitor, and a scaled capture of it.
+                Assert.Equal(1, ScreenSnapshot.Monitors.Count)
+                Assert.Equal(screenBounds, ScreenSnapshot.Monitors.Bounds)
+                shot = ScreenSnapshot.Monitors.CaptureScaled(32, 24).Size
                 Cursor.Position = New Point(20, 20)
                 Using f As New BorderlessOverlayForm
                     f.Bounds = New Rectangle(5, 5, 50, 50)
@@ -163,6 +170,7 @@ Public Class FormTests
                 End Using
             End Sub, 3000)
 
+        Assert.Equal(New Size(32, 24), shot)
         Assert.Equal(screenBounds, first)
         Assert.Equal(screenBounds, second)
         Assert.Equal(FormBorderStyle.None, border)
@@ -178,6 +186,7 @@ Public Class FormTests
         Dim wide As Size
         Dim maxWidth As Integer
         Dim textWidth As Integer
+        Dim frameless, inTaskbar, topMost As Boolean
         UiThread.Run(
             Sub()
                 area = Screen.PrimaryScreen.WorkingArea
@@ -188,6 +197,9 @@ Public Class FormTests
                     Cursor.Position = New Point(500, 400)
                     tip.ShowNearCursor(owner)
                     visible = tip.Visible
+                    frameless = tip.ClientSize = tip.Size
+                    inTaskbar = tip.ShowInTaskbar
+                    topMost = tip.TopMost
                     below = tip.Bounds
                     Cursor.Position = New Point(500, area.Bottom - 5)
                     tip.ShowNearCursor(owner)
@@ -203,6 +215,9 @@ Public Class FormTests
             End Sub, 3000)
 
         Assert.True(visible)
+        Assert.True(frameless)
+        Assert.False(inTaskbar)
+        Assert.True(topMost)
         Assert.Equal(New Point(484, 416), below.Location)
         Assert.True(below.Width > textWidth)
         Assert.Equal(New Point(484, area.Bottom - 5 - below.Height - 8), above.Location)

@@ -399,9 +399,7 @@ Public Class HostTests
             Sub(s, e)
                 received = e.GetPaths()
                 receivedOnUiThread = Thread.CurrentThread Is loopThread
-                ' Activating, flashing and restoring the window go through Win32 window handles,
-                ' which this host lacks; the arguments are what is handed over.
-                e.ClearFlags()
+                ' The flags stay set: the running window is then activated, flashed and restored.
                 DirectCast(first.GetMainForm, ProbeForm).CloseLater()
             End Sub
         ProbeForm.WhenShown =

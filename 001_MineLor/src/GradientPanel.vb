@@ -218,9 +218,19 @@ Public NotInheritable Class GradientPanel
     Protected Overrides Sub OnPaintBackground(ByVal e As PaintEventArgs)
         Dim borderPath As GraphicsPath
         ' When corners are rounded, the parent background is painted first so the pixels outside
-        ' the outline show the parent.
+        ' the outline show the parent. Without visual styles the renderer draws nothing, so the
+        ' parent paints its background here itself, moved to this panel's place.
         If (Me._cornerRadius > 0) AndAlso (Me._roundedCorners <> RoundedCorners2.None) Then
-            GroupBoxRenderer.DrawParentBackground(e.Graphics, e.ClipRectangle, Me)
+            If VisualStyles.VisualStyleRenderer.IsSupported Then
+                GroupBoxRenderer.DrawParentBackground(e.Graphics, e.ClipRectangle, Me)
+            ElseIf Me.Parent IsNot Nothing Then
+                Dim state As GraphicsState = e.Graphics.Save()
+                Dim clip As Rectangle = e.ClipRectangle
+                clip.Offset(Me.Location)
+                e.Graphics.TranslateTransform(-Me.Left, -Me.Top)
+                Me.InvokePaintBackground(Me.Parent, New PaintEventArgs(e.Graphics, clip))
+                e.Graphics.Restore(state)
+            End If
         End If
         borderPath = Me.CreateOutlinePath
         ' LinearGradientBrush cannot be built on an empty rectangle, so a zero-size body falls

@@ -110,6 +110,6 @@ Public NotInheritable Class ProgressForm
         Dim fpb As New ProgressForm
         ' A marquee bar is used because the progress of a plain ThreadStart cannot be measured.
         fpb.ProgressBar.Style = ProgressBarStyle.Marquee
-        fpb.ShowProgress(If(bModal, ProgressOptions.ShowDialog2, ProgressOptions.None), New Thread(ts), Nothing)
+        fpb.ShowProgress(If(bModal, ProgressOptions.ShowDialog2, ProgressOptions.None) Or ProgressOptions.ShowProgressBar, New Thread(ts), Nothing)
     End Sub
 End Class

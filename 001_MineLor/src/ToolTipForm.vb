@@ -52,6 +52,11 @@ Public NotInheritable Class ToolTipForm
                     ControlStyles.ResizeRedraw Or _
                     ControlStyles.UserPaint, True)
         Me.BackColor = SystemColors.Info
+        ' A tooltip has no frame and no taskbar button, and shows on top where ShowNearCursor puts it.
+        Me.FormBorderStyle = FormBorderStyle.None
+        Me.ShowInTaskbar = False
+        Me.StartPosition = FormStartPosition.Manual
+        Me.TopMost = True
         _toolTipInfo = New TipContent
         AddHandler _toolTipInfo.PropertyChanged, AddressOf OnTipContentPropertyChanged
     End Sub

@@ -6,8 +6,12 @@
  * under the mouse): the one monitor is the default screen of the X display ($DISPLAY), read
  * through libX11 (loaded at run time); it is the primary one, with no taskbar taking from its
  * work area. Without a display there is no monitor.
+ * EnumDisplayMonitors (ScreenSnapshot, with no device context and no clip): that one monitor.
  * GetDesktopWindow and GetShellWindow (read once when Window2 is first used, as when a second
- * start hands its arguments to the running one): the X root window, and no shell window. */
+ * start hands its arguments to the running one): the X root window, and no shell window.
+ * SetForegroundWindow, FlashWindow, IsIconic and IsWindowVisible (the running program's main
+ * window when a second start hands its arguments over): no window manager of Windows is here, so
+ * they answer as for a window that is already shown and active. */
 #include <stdint.h>
 #include <stddef.h>
 #include <dlfcn.h>
@@ -89,6 +93,18 @@ int GetMonitorInfoW(void *monitor, MONITORINFO *info)
     return 1;
 }
 
+typedef int (*MONITORENUMPROC)(void *monitor, void *hdc, RECT *rect, intptr_t data);
+
+int EnumDisplayMonitors(void *hdc, const RECT *clip, MONITORENUMPROC callback, intptr_t data)
+{
+    RECT rect = { 0, 0, 0, 0 };
+    (void)hdc; (void)clip;
+    if (!screen_size(&rect.right, &rect.bottom))
+        return 1;
+    callback(THE_MONITOR, NULL, &rect, data);
+    return 1;
+}
+
 /* The desktop window is the root window of the X display's default screen. */
 void *GetDesktopWindow(void)
 {
@@ -112,4 +128,30 @@ void *GetDesktopWindow(void)
 void *GetShellWindow(void)
 {
     return NULL;
+}
+
+/* The main window is shown and active already: it is the foreground window, and was active before
+ * a flash; it is neither minimized nor hidden. */
+int SetForegroundWindow(void *hwnd)
+{
+    (void)hwnd;
+    return 1;
+}
+
+int FlashWindow(void *hwnd, int invert)
+{
+    (void)hwnd; (void)invert;
+    return 1;
+}
+
+int IsIconic(void *hwnd)
+{
+    (void)hwnd;
+    return 0;
+}
+
+int IsWindowVisible(void *hwnd)
+{
+    (void)hwnd;
+    return 1;
 }
