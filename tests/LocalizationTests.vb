@@ -203,8 +203,6 @@ Public Class LocalizationTests
         Private ReadOnly _madeFolder As Boolean
 
         Public Sub New(ByVal ParamArray lines As String())
-            ' Reading the stored language first lets AppRegistry create its own key.
-            Dim current As String = AppRegistry.Language
             _state.KeepValue(AppRegistry.UserRegistryRoot, "Language")
             _madeFolder = Not Directory.Exists(TranslationManager.LanguageFolder)
             Directory.CreateDirectory(TranslationManager.LanguageFolder)

@@ -9,11 +9,9 @@ Public Class PolicyTests
     Private Const PolicyKey As String = "HKEY_LOCAL_MACHINE\SOFTWARE\Policies\VELDEDEX\RegToy"
 
     ''' <summary>
-    ''' Keeps the policy values the tests may write. AppRegistry is touched first, so the policy key
-    ''' it opens (and creates) for itself is its own and stays.
+    ''' Keeps the policy values the tests may write.
     ''' </summary>
     Private Shared Function KeepPolicy() As RegistryState
-        AppRegistry.HasPolicyPassword()
         Dim state As New RegistryState
         state.KeepValue(PolicyKey, String.Empty)
         state.KeepValue(PolicyKey, "RandomScreenSaver")
