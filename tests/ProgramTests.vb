@@ -149,9 +149,10 @@ Friend NotInheritable Class ProgramRun
         Return found
     End Function
 
-    ''' <summary>What the rotator's timer does when an interval ends.</summary>
+    ''' <summary>What the rotator's timer does when an interval ends, on the form's thread.</summary>
     Public Sub NextSaver()
-        MainForm.GetType().GetMethod("DrawScreenSavers", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(MainForm, Nothing)
+        Dim form As Form = MainForm
+        form.Invoke(New Action(Sub() form.GetType().GetMethod("DrawScreenSavers", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, Nothing)))
     End Sub
 
     ''' <summary>The running saver ends by itself (the user moved the mouse).</summary>

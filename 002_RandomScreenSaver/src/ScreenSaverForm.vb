@@ -8,7 +8,7 @@ Friend Partial Class ScreenSaverForm
     Private IsRandom As Boolean
     Private Interval As Integer
     Private Const OneBlock As Integer = 1000
-    Private WithEvents MainTiming As New System.Timers.Timer
+    Private WithEvents MainTiming As New System.Timers.Timer With {.SynchronizingObject = Me}
     Private _lockChangeScreen As Boolean
 
     Public Sub New()
