@@ -32,7 +32,7 @@ Partial Public NotInheritable Class HotKeySelector
 
     Public Shadows Property Value() As Integer Implements MineLor.IValuable(Of Integer).Value
         Get
-            Return TB.Value
+            Return HotKeyValue.Value
         End Get
         Set(ByVal value As Integer)
             HotKeyValue = New HotKey(value)
