@@ -49,7 +49,7 @@ Partial Public NotInheritable Class HotKeySelector
             If CBAlt.Checked Then vValue = vValue Or HotKeyModifiers.Alt
             If CBCtrl.Checked Then vValue = vValue Or HotKeyModifiers.Control
             If CBShift.Checked Then vValue = vValue Or HotKeyModifiers.Shift
-            If CBWin.Checked Then vValue = vValue Or HotKeyModifiers.Win
+            If CBWin.Checked Then vValue = vValue Or HotKeyModifiers.Windows
 
             Return New HotKey(vValue, TB.Value)
         End Get
@@ -61,7 +61,7 @@ Partial Public NotInheritable Class HotKeySelector
                 CBAlt.Checked = (vValue And HotKeyModifiers.Alt) <> 0
                 CBCtrl.Checked = (vValue And HotKeyModifiers.Control) <> 0
                 CBShift.Checked = (vValue And HotKeyModifiers.Shift) <> 0
-                CBWin.Checked = (vValue And HotKeyModifiers.Win) <> 0
+                CBWin.Checked = (vValue And HotKeyModifiers.Windows) <> 0
                 TB.Value = .Key
             End With
         End Set
