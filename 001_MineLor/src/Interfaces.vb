@@ -12,7 +12,7 @@ Public Interface IShellExtension
     ''' PreserveSig returns the HRESULT to the caller instead of throwing on failure.
     ''' </summary>
     <PreserveSig()>
-    Function TranslateAccelerator(ByVal message As IntPtr) As Long
+    Function TranslateAccelerator(ByVal message As IntPtr) As Integer
     Sub EnableModeless(ByVal enable As Boolean)
     Sub UIActivate(ByVal state As UInteger)
     Sub Refresh()
@@ -23,7 +23,7 @@ Public Interface IShellExtension
     Sub SaveViewState()
     Sub SelectItem(ByVal itemId As IntPtr, ByVal flags As UInteger)
     <PreserveSig()>
-    Function GetItemObject(ByVal item As UInteger, ByRef riid As Guid, ByRef ppv As IntPtr) As Long
+    Function GetItemObject(ByVal item As UInteger, ByRef riid As Guid, ByRef ppv As IntPtr) As Integer
 End Interface
 
 <ComImport(), Guid("000214f4-0000-0000-c000-000000000046")>
