@@ -19,7 +19,7 @@ Public Interface IShellExtension
     Sub CreateViewWindow(ByVal previousView As IntPtr, ByRef settings As Dimensions, ByVal browser As IShellBrowser, ByRef viewRect As NativeRect, ByRef viewHandle As IntPtr)
     Sub DestroyViewWindow()
     Sub GetCurrentInfo(ByRef settings As Dimensions)
-    Sub AddPropertySheetPages(ByVal reserved As Long, ByRef addPageCallback As IntPtr, ByVal lParam As Integer)
+    Sub AddPropertySheetPages(ByVal reserved As UInteger, ByVal addPageCallback As IntPtr, ByVal lParam As IntPtr)
     Sub SaveViewState()
     Sub SelectItem(ByVal itemId As IntPtr, ByVal flags As UInteger)
     <PreserveSig()>
