@@ -26,9 +26,16 @@ Public Interface IShellExtension
     Function GetItemObject(ByVal item As UInteger, ByRef riid As Guid, ByRef ppv As IntPtr) As Integer
 End Interface
 
-<ComImport(), Guid("000214f4-0000-0000-c000-000000000046")>
+<ComImport(), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), Guid("000214f4-0000-0000-c000-000000000046")>
 Public Interface IShellMenuHandler
     Inherits IContextMenu
+
+    ' A COM import interface gets no vtable slots from its base, so the three IContextMenu
+    ' methods are declared again here, in their native order, before its own.
+    <PreserveSig()>
+    Shadows Function QueryContextMenu(ByVal menuHandle As IntPtr, ByVal index As UInteger, ByVal firstCommand As UInteger, ByVal lastCommand As UInteger, ByVal flags As UInteger) As Integer
+    Shadows Sub InvokeCommand(ByVal commandInfo As IntPtr)
+    Shadows Sub GetCommandString(ByVal command As UIntPtr, ByVal kind As UInteger, ByVal reserved As IntPtr, ByVal name As IntPtr, ByVal maxLength As UInteger)
 
     ''' <summary>
     ''' The return value is the raw HRESULT; failures are not turned into exceptions.
