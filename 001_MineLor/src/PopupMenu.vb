@@ -310,9 +310,9 @@ Public Class PopupMenu
     ''' <returns>The identifier of the selected item, or zero if none was selected.</returns>
     Public Function TrackPopupEx(ByVal hwnd As IntPtr, ByVal flags As TrackPopupFlags, ByVal pt As Point) As Integer
 
-        ' ReturnCmd makes the result the chosen item ID, or 0 if the menu was dismissed. NoNotify
-        ' suppresses the notification messages to hwnd.
-        Return NativeMethods2.TrackPopupMenuEx(Me.GetHandle, TrackPopupFlags.NoNotify Or TrackPopupFlags.ReturnCmd, pt.X, pt.Y, hwnd, Nothing)
+        ' The caller's flags are kept. ReturnCmd makes the result the chosen item ID, or 0 if the
+        ' menu was dismissed. NoNotify suppresses the notification messages to hwnd.
+        Return NativeMethods2.TrackPopupMenuEx(Me.GetHandle, flags Or TrackPopupFlags.NoNotify Or TrackPopupFlags.ReturnCmd, pt.X, pt.Y, hwnd, Nothing)
 
     End Function
 
