@@ -219,13 +219,11 @@ Public Class ThemedTabControl
             sharedRenderer.RenderStandardBorder.DrawBorder(context, rect, sharedNormalBorderInherit, orientation, state)
         End If
 
-        ' Use current font with appropriate style
-        If _tabFont Is Nothing OrElse _tabFont IsNot sharedFontActive And _tabFont IsNot sharedFontInactive Then
-            If CType(context, ViewContext).Graphics.MeasureString(TabPages.Item(index).Text, sharedFontActive, rect.X, sharedStringFormat).Width <= rect.Width Then
-                _tabFont = sharedFontActive
-            Else
-                _tabFont = sharedFontInactive
-            End If
+        ' Use current font with appropriate style, chosen for this tab's own caption
+        If CType(context, ViewContext).Graphics.MeasureString(TabPages.Item(index).Text, sharedFontActive, rect.X, sharedStringFormat).Width <= rect.Width Then
+            _tabFont = sharedFontActive
+        Else
+            _tabFont = sharedFontInactive
         End If
 
         ' Draw tab text
