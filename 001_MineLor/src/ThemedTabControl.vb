@@ -220,7 +220,7 @@ Public Class ThemedTabControl
         End If
 
         ' Use current font with appropriate style, chosen for this tab's own caption
-        If CType(context, ViewContext).Graphics.MeasureString(TabPages.Item(index).Text, sharedFontActive, rect.X, sharedStringFormat).Width <= rect.Width Then
+        If CType(context, ViewContext).Graphics.MeasureString(TabPages.Item(index).Text, sharedFontActive, rect.Width, sharedStringFormat).Width <= rect.Width Then
             _tabFont = sharedFontActive
         Else
             _tabFont = sharedFontInactive
