@@ -50,8 +50,8 @@ Public NotInheritable Class ToolTipExtender
     ''' </summary>
     Public Sub New()
         Me._autoRestartTimer = True
-        ' _style is read as ClassStyle only when the handle is created. After that, the style
-        ' properties push changes as an extended style.
+        ' _style is read as the window style only when the handle is created. After that, the
+        ' style properties push changes as an extended style.
         Me._style = CType(&H80000002, StateFlags)
         Me._tips = New Dictionary(Of IntPtr, TipInfo)
         Me.PopTimer = New Timer
@@ -90,7 +90,7 @@ Public NotInheritable Class ToolTipExtender
 
         params = New CreateParams
         params.ClassName = "tooltips_class32"
-        params.ClassStyle = CInt(Me._style)
+        params.Style = CInt(Me._style)
         params.ExStyle = 8
         params.Parent = Me._parentHandle
         MyBase.CreateHandle(params)
