@@ -464,6 +464,7 @@ Public NotInheritable Class SectionBar
 			gradient.GammaCorrection = True
 			g.FillRectangle(gradient, 0, 0, Me.Width, Me.Height)
 			g.Dispose()
+			If BackgroundImage IsNot Nothing Then BackgroundImage.Dispose()
 			BackgroundImage = bmp
 		End If
 	End Sub
