@@ -463,6 +463,7 @@ Public NotInheritable Class SectionBar
 			gradient = New LinearGradientBrush(New Point(0, 0), New Point(0, Me.Height), _grad1C, _grad2C)
 			gradient.GammaCorrection = True
 			g.FillRectangle(gradient, 0, 0, Me.Width, Me.Height)
+			gradient.Dispose()
 			g.Dispose()
 			If BackgroundImage IsNot Nothing Then BackgroundImage.Dispose()
 			BackgroundImage = bmp
