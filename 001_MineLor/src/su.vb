@@ -758,11 +758,12 @@ End Class
     Private Sub ItemStateChanged(ByVal sender As Object, ByVal e As EventArgs)
         Dim item As HoverLabel
 
-        ' Every other item is set to Normal, whatever its current state. The sender keeps its new
-        ' state.
+        ' Every other HoverLabel item is set to Normal, whatever its current state; other controls
+        ' are passed over. The sender keeps its new state.
         If _removeOtherItemsOnExpand = True Then
-            For Each item In Items
-                If item IsNot sender Then item.State = HoverLabel.LinkState.Normal
+            For Each ctrl As Control In Items
+                item = TryCast(ctrl, HoverLabel)
+                If item IsNot Nothing AndAlso item IsNot sender Then item.State = HoverLabel.LinkState.Normal
             Next
         End If
 
