@@ -413,7 +413,7 @@ End Class
     Protected Overrides Sub OnMouseEnter(ByVal e As EventArgs)
         MyBase.OnMouseEnter(e)
 
-        If Control.MousePosition.Y <= _headerHeight Then
+        If PointToClient(Control.MousePosition).Y <= _headerHeight Then
             Me.Cursor = Cursors.Hand
             _mouseState = HoverState.Hovered
             InvalidateHeader()
