@@ -12,23 +12,30 @@ Public Interface IShellExtension
     ''' PreserveSig returns the HRESULT to the caller instead of throwing on failure.
     ''' </summary>
     <PreserveSig()>
-    Function TranslateAccelerator(ByVal message As IntPtr) As Long
+    Function TranslateAccelerator(ByVal message As IntPtr) As Integer
     Sub EnableModeless(ByVal enable As Boolean)
     Sub UIActivate(ByVal state As UInteger)
     Sub Refresh()
     Sub CreateViewWindow(ByVal previousView As IntPtr, ByRef settings As Dimensions, ByVal browser As IShellBrowser, ByRef viewRect As NativeRect, ByRef viewHandle As IntPtr)
     Sub DestroyViewWindow()
     Sub GetCurrentInfo(ByRef settings As Dimensions)
-    Sub AddPropertySheetPages(ByVal reserved As Long, ByRef addPageCallback As IntPtr, ByVal lParam As Integer)
+    Sub AddPropertySheetPages(ByVal reserved As UInteger, ByVal addPageCallback As IntPtr, ByVal lParam As IntPtr)
     Sub SaveViewState()
     Sub SelectItem(ByVal itemId As IntPtr, ByVal flags As UInteger)
     <PreserveSig()>
-    Function GetItemObject(ByVal item As UInteger, ByRef riid As Guid, ByRef ppv As IntPtr) As Long
+    Function GetItemObject(ByVal item As UInteger, ByRef riid As Guid, ByRef ppv As IntPtr) As Integer
 End Interface
 
-<ComImport(), Guid("000214f4-0000-0000-c000-000000000046")>
+<ComImport(), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), Guid("000214f4-0000-0000-c000-000000000046")>
 Public Interface IShellMenuHandler
     Inherits IContextMenu
+
+    ' A COM import interface gets no vtable slots from its base, so the three IContextMenu
+    ' methods are declared again here, in their native order, before its own.
+    <PreserveSig()>
+    Shadows Function QueryContextMenu(ByVal menuHandle As IntPtr, ByVal index As UInteger, ByVal firstCommand As UInteger, ByVal lastCommand As UInteger, ByVal flags As UInteger) As Integer
+    Shadows Sub InvokeCommand(ByVal commandInfo As IntPtr)
+    Shadows Sub GetCommandString(ByVal command As UIntPtr, ByVal kind As UInteger, ByVal reserved As IntPtr, ByVal name As IntPtr, ByVal maxLength As UInteger)
 
     ''' <summary>
     ''' The return value is the raw HRESULT; failures are not turned into exceptions.
