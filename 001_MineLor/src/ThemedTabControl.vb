@@ -219,8 +219,8 @@ Public Class ThemedTabControl
             sharedRenderer.RenderStandardBorder.DrawBorder(context, rect, sharedNormalBorderInherit, orientation, state)
         End If
 
-        ' Use current font with appropriate style, chosen for this tab's own caption
-        If CType(context, ViewContext).Graphics.MeasureString(TabPages.Item(index).Text, sharedFontActive, rect.Width, sharedStringFormat).Width <= rect.Width Then
+        ' Use current font with appropriate style: bold where this tab's own caption fits unbounded
+        If CType(context, ViewContext).Graphics.MeasureString(TabPages.Item(index).Text, sharedFontActive, PointF.Empty, sharedStringFormat).Width <= rect.Width Then
             _tabFont = sharedFontActive
         Else
             _tabFont = sharedFontInactive
