@@ -219,7 +219,7 @@ Public Class ThemedTabControl
             sharedRenderer.RenderStandardBorder.DrawBorder(context, rect, sharedNormalBorderInherit, orientation, state)
         End If
 
-        ' Use current font with appropriate style: bold where this tab's own caption fits unbounded
+        ' Use current font with appropriate style: bold where this tab's caption, at full length, fits the tab
         If CType(context, ViewContext).Graphics.MeasureString(TabPages.Item(index).Text, sharedFontActive, PointF.Empty, sharedStringFormat).Width <= rect.Width Then
             _tabFont = sharedFontActive
         Else
