@@ -141,8 +141,9 @@ Partial Public NotInheritable Class ScreenSnapshot
         Dim screenShot As New Bitmap(Size.Width, Size.Height, PixelFormat.Format32bppArgb)
 
         Dim windowsScreen As Graphics = Graphics.FromImage(screenShot)
-        ' Source (0, 0) is the top-left of the primary monitor in screen coordinates.
-        windowsScreen.CopyFromScreen(0, 0, 0, 0, screenShot.Size)
+        ' The source starts at the virtual screen's origin (_Left, _Top), so monitors left of or
+        ' above the primary are captured too.
+        windowsScreen.CopyFromScreen(_Left, _Top, 0, 0, screenShot.Size)
         windowsScreen.Dispose()
 
         ' The caller owns the returned bitmap and must dispose it.
@@ -161,7 +162,7 @@ Partial Public NotInheritable Class ScreenSnapshot
         ' A new Format32bppArgb bitmap starts as transparent black (ARGB 0). Clearing first makes
         ' any pixels the copy does not cover show backcolor instead.
         windowsScreen.Clear(backcolor)
-        windowsScreen.CopyFromScreen(0, 0, 0, 0, screenShot.Size)
+        windowsScreen.CopyFromScreen(_Left, _Top, 0, 0, screenShot.Size)
         windowsScreen.Dispose()
 
         Return screenShot
@@ -177,7 +178,7 @@ Partial Public NotInheritable Class ScreenSnapshot
         Dim screenShot As New Bitmap(Me.Size.Width, Me.Size.Height, PixelFormat.Format32bppArgb)
 
         Dim windowsScreen As Graphics = Graphics.FromImage(screenShot)
-        windowsScreen.CopyFromScreen(0, 0, 0, 0, screenShot.Size)
+        windowsScreen.CopyFromScreen(_Left, _Top, 0, 0, screenShot.Size)
         windowsScreen.Dispose()
 
         ' Resize it to the specified size as requested in the parameters.
