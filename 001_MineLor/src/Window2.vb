@@ -422,7 +422,10 @@ Public NotInheritable Class Window2
     End Property
 
     Public Function GetRegion() As Region
-        Return Region.FromHrgn(GetRegionHandle())
+        Dim regionHandle As IntPtr = GetRegionHandle()
+        Dim result As Region = Region.FromHrgn(regionHandle)
+        GdiMethods.DeleteObject(regionHandle)
+        Return result
     End Function
 
     Public Sub SetRegion(value As Region)
@@ -437,8 +440,8 @@ Public NotInheritable Class Window2
     End Sub
 
     ''' <summary>
-    ''' A new region is created on every call and the caller owns it. DrawBorder and InvertFrame
-    ''' delete theirs with DeleteObject.
+    ''' A new region is created on every call and the caller owns it. GetRegion, DrawBorder and
+    ''' InvertFrame delete theirs with DeleteObject.
     ''' </summary>
     Public Function GetRegionHandle() As IntPtr
         Dim regionHandle As IntPtr = GdiMethods.CreateRectRgn(0, 0, 0, 0)
@@ -638,9 +641,9 @@ Public NotInheritable Class Window2
             Return Color.Transparent
         End Get
         Set(value As Color)
-            ' Only a value whose ToArgb() is 0 clears the key. dv.h is dropped only when Opacity
-            ' is already 255, mirroring the Opacity setter.
-            If value.ToArgb() = 0 Then
+            ' A value with alpha 0 (Color.Transparent, Color.Empty) clears the key. dv.h is dropped
+            ' only when Opacity is already 255, mirroring the Opacity setter.
+            If value.A = 0 Then
                 If Opacity = 255 Then
                     SetStyleFlag(dv.h, False)
                 End If
@@ -829,7 +832,7 @@ Public NotInheritable Class Window2
     End Sub
 
     Public Sub Minimize()
-        DrawBorder(3)
+        SetShowState(ShowCommands.i)
     End Sub
 
     Public Sub DrawBorder(borderWidth As Integer)
@@ -903,12 +906,13 @@ Public NotInheritable Class Window2
     End Sub
 
     Public Function IsDescendantOf(window As Window2) As Boolean
+        Dim ancestor As Window2 = Me
         Do
-            window = window.GetParent()
-            If window Is Nothing Then
+            ancestor = ancestor.GetParent()
+            If ancestor Is Nothing Then
                 Return False
             End If
-            If window.Handle = _handle Then
+            If ancestor.Handle = window.Handle Then
                 Return True
             End If
         Loop
