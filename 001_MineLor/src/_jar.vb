@@ -258,9 +258,9 @@ Public NotInheritable Class GraphicsUtil
         Dim _boolTop As Boolean
 
         _RectangleScreenArea = MonitorInfo.GetMonitorFromMouse().GetMonitorBounds()
-        ' The mouse side is decided against half the monitor's width and height.
-        _boolLeft = Control.MousePosition.X < (_RectangleScreenArea.Width \ 2)
-        _boolTop = Control.MousePosition.Y < (_RectangleScreenArea.Height \ 2)
+        ' The mouse side is decided against the middle of the monitor under it.
+        _boolLeft = Control.MousePosition.X < (_RectangleScreenArea.Left + _RectangleScreenArea.Width \ 2)
+        _boolTop = Control.MousePosition.Y < (_RectangleScreenArea.Top + _RectangleScreenArea.Height \ 2)
         If _boolLeft = False Then
             If _boolTop = False Then
                 Return Corner.BottomRight
@@ -283,17 +283,17 @@ Public NotInheritable Class GraphicsUtil
         _RectangleScreenArea = MonitorInfo.GetMonitorFromMouse().GetMonitorBounds()
         Select Case corner
             Case Corner.TopLeft
-                _PointResult.X = margin
-                _PointResult.Y = margin
+                _PointResult.X = _RectangleScreenArea.Left + margin
+                _PointResult.Y = _RectangleScreenArea.Top + margin
             Case Corner.TopRight
                 _PointResult.X = _RectangleScreenArea.Right - margin - size.Width
-                _PointResult.Y = margin
+                _PointResult.Y = _RectangleScreenArea.Top + margin
             Case Corner.BottomRight
                 ' With bounds 1920x1080, margin 10 and size 300x200, this gives (1610, 870).
                 _PointResult.X = _RectangleScreenArea.Right - margin - size.Width
                 _PointResult.Y = _RectangleScreenArea.Bottom - margin - size.Height
             Case Corner.BottomLeft
-                _PointResult.X = margin
+                _PointResult.X = _RectangleScreenArea.Left + margin
                 _PointResult.Y = _RectangleScreenArea.Bottom - margin - size.Height
         End Select
         Return _PointResult
@@ -442,12 +442,15 @@ Public NotInheritable Class GraphicsUtil
     Public Shared Sub DrawPolylinesWithPen(ByVal graphics As Graphics, ByVal width As Integer, ByVal ParamArray segments As LineSegment())
         Dim _IntPtrContextDC As IntPtr
         Dim _IntPtrPenHandle As IntPtr
+        Dim _IntPtrOldPenHandle As IntPtr
 
         _IntPtrContextDC = graphics.GetHdc
         _IntPtrPenHandle = GdiMethods.CreatePen(0, width, 0)
-        Call GdiMethods.SelectObject(_IntPtrContextDC, _IntPtrPenHandle)
+        _IntPtrOldPenHandle = GdiMethods.SelectObject(_IntPtrContextDC, _IntPtrPenHandle)
         Call GdiMethods.SetROP2(_IntPtrContextDC, RasterOperation.Invert)
         GraphicsUtil.DrawLineSegments(_IntPtrContextDC, segments)
+        ' A pen still selected into a DC cannot be deleted, so the earlier pen goes back first.
+        Call GdiMethods.SelectObject(_IntPtrContextDC, _IntPtrOldPenHandle)
         GdiMethods.DeleteObject(_IntPtrPenHandle)
         graphics.ReleaseHdc(_IntPtrContextDC)
     End Sub
@@ -467,7 +470,7 @@ Public NotInheritable Class GraphicsUtil
 
         _IntPtrContextDC = graphics.GetHdc
         Call GdiMethods.SetROP2(_IntPtrContextDC, RasterOperation.Invert)
-        Call GdiMethods.Arc(_IntPtrContextDC, rect.Left, rect.Top, rect.Left, rect.Top, rect.Left, rect.Top, rect.Left, rect.Top)
+        Call GdiMethods.Arc(_IntPtrContextDC, rect.Left, rect.Top, rect.Right, rect.Bottom, rect.Left, rect.Top, rect.Left, rect.Top)
         graphics.ReleaseHdc(_IntPtrContextDC)
     End Sub
     Public Shared Sub InvertBorder(ByVal graphics As Graphics, ByVal rect As Rectangle)
