@@ -31,9 +31,13 @@ Public NotInheritable Class HiveInfo
             minelorHiveInfo.m_strKeyPath = HiveInfo.ToRegistryKeyPath(sKey)
             minelorHiveInfo.m_strPath = strValue
             minelorHiveInfo.m_strVPath = FileUtil.ConvertDevicePathToDrivePath(strValue)
-            Dim file As New FileInfo(minelorHiveInfo.m_strVPath)
-            minelorHiveInfo.m_bExists = file.Exists
-            minelorHiveInfo.m_lSize = file.Length
+            ' A device path that maps to no drive gives "", which FileInfo rejects, so such an
+            ' entry is listed as missing with size 0.
+            If minelorHiveInfo.m_strVPath.Length > 0 Then
+                Dim file As New FileInfo(minelorHiveInfo.m_strVPath)
+                minelorHiveInfo.m_bExists = file.Exists
+                If file.Exists Then minelorHiveInfo.m_lSize = file.Length
+            End If
 
             array.Add(minelorHiveInfo)
         Next
@@ -446,18 +450,25 @@ Public NotInheritable Class RegistryHelper
     End Sub
 
     ''' <summary>
-    ''' RegLoadKey only accepts HKEY_USERS or HKEY_LOCAL_MACHINE as the parent.
+    ''' RegLoadKey only accepts HKEY_USERS or HKEY_LOCAL_MACHINE as the parent. A nonzero result
+    ''' becomes a Win32Exception.
     ''' </summary>
     Public Shared Sub LoadHive(ByVal p_hiveKey As RegistryHive, ByVal p_strSubKey As String, ByVal p_strHivePath As String)
         UtilityHelper.ShowMessageInPanel("SeRestorePrivilege")
         UtilityHelper.ShowMessageInPanel("SeBackupPrivilege")
-        NativeRegistry.RegLoadKey(CType(CInt(p_hiveKey), IntPtr), p_strSubKey, p_strHivePath)
+        Dim errResult As Integer = NativeRegistry.RegLoadKey(CType(CInt(p_hiveKey), IntPtr), p_strSubKey, p_strHivePath)
+        If errResult <> 0 Then
+            Throw New Win32Exception(errResult)
+        End If
     End Sub
 
     Public Shared Sub UnloadHive(ByVal p_hiveKey As RegistryHive, ByVal p_strSubKey As String)
         UtilityHelper.ShowMessageInPanel("SeRestorePrivilege")
         UtilityHelper.ShowMessageInPanel("SeBackupPrivilege")
-        NativeRegistry.RegUnLoadKey(CType(CInt(p_hiveKey), IntPtr), p_strSubKey)
+        Dim errResult As Integer = NativeRegistry.RegUnLoadKey(CType(CInt(p_hiveKey), IntPtr), p_strSubKey)
+        If errResult <> 0 Then
+            Throw New Win32Exception(errResult)
+        End If
     End Sub
 #End Region
 
