@@ -523,7 +523,8 @@ Public NotInheritable Class RegistryHelper
         Dim strNewKey As String = p_strParentKey & "\" & p_strNewName
         If KeyExists(strNewKey) Then
             If p_bOverrideExists Then
-                DeleteKey(strNewKey)
+                ' Key names ignore case: a new name that differs only in case is the old key.
+                If Not String.Equals(p_strOldName, p_strNewName, StringComparison.OrdinalIgnoreCase) Then DeleteKey(strNewKey)
             Else
                 Throw New System.IO.IOException("A key with same name has existed")
             End If
@@ -685,10 +686,6 @@ Public NotInheritable Class RegistryHelper
         Dim value() As Byte = ReadBinaryValue(p_strKeySrc, p_strValueName, regKind)
 
         WriteBinaryValue(p_strKeyDest, p_strValueName, value, regKind)
-
-        ' The source value is deleted after the write, so the value ends up only in the
-        ' destination key.
-        DeleteValues(p_strKeySrc, p_strValueName)
     End Sub
 
 #End Region

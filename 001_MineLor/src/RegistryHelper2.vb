@@ -244,7 +244,8 @@ Public Module RegistryHelper2
         data = GetRawValue(key, oldName, kind)
         SetRawValue(key, newName, data, kind)
 
-        key.DeleteValue(oldName)
+        ' Value names ignore case, so a new name that differs only in case is the same value.
+        If Not String.Equals(oldName, newName, StringComparison.OrdinalIgnoreCase) Then key.DeleteValue(oldName)
     End Sub
 
 #Region "Dữ liệu thô"
