@@ -821,6 +821,7 @@ Public NotInheritable Class RegistryHelper
                 Dim buffer(cbData - 1) As Byte
                 temp = NativeRegistry.RegQueryValueEx(KeyHandle, p_strValueName, IntPtr.Zero, p_eValueType, buffer, cbData)
 
+                NativeRegistry.RegCloseKey(KeyHandle)
                 If temp <> 0 Then
                     Return Nothing
                 End If
@@ -828,6 +829,7 @@ Public NotInheritable Class RegistryHelper
                 Return buffer
 
             Case Else
+                NativeRegistry.RegCloseKey(KeyHandle)
                 Return Nothing
         End Select
     End Function

@@ -287,9 +287,11 @@ Public Module RegistryHelper2
                 result = NativeRegistry.RegQueryValueEx(handle, name, IntPtr.Zero, kind, data, size)
                 ' If the data changed size between the two calls, the second query fails and
                 ' Nothing is returned.
+                NativeRegistry.RegCloseKey(handle)
                 If result <> 0 Then Return Nothing
                 Return data
         End Select
+        NativeRegistry.RegCloseKey(handle)
         ' Any other result, such as a missing value, returns Nothing.
         Return Nothing
     End Function
@@ -321,6 +323,7 @@ Public Module RegistryHelper2
         ' Any non-zero result is raised as Win32Exception carrying that code. data must not be
         ' Nothing.
         Dim result As Integer = NativeRegistry.RegSetValueEx(handle, name, 0, kind, data, data.Length)
+        NativeRegistry.RegCloseKey(handle)
         If result <> 0 Then Throw New Win32Exception(result)
     End Sub
 #End Region
