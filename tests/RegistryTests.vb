@@ -77,6 +77,7 @@ Public Class RegistryTests
             Registry.SetValue(basePath, "qword", 9L, RegistryValueKind.QWord)
             Registry.SetValue(basePath, "one", "1")
             Registry.SetValue(basePath, "zero", "0")
+            Registry.SetValue(basePath, "yes", "True")
             Registry.SetValue(basePath, "word", "abc")
             Registry.SetValue(basePath, "empty", "")
             Registry.SetValue(basePath, "bytes", New Byte() {1}, RegistryValueKind.Binary)
@@ -117,6 +118,10 @@ Public Class RegistryTests
             Assert.False(RegistryHelper.IsTruthyValue(basePath, "dword0"))
             Assert.False(RegistryHelper.GetBoolValue(basePath, "dword0", True))
             Assert.True(RegistryHelper.GetBoolValue(basePath, "missing", True))
+            ' A string flag by its word or number, not by its length.
+            Assert.False(RegistryHelper.GetBoolValue(basePath, "zero", True))
+            Assert.True(RegistryHelper.GetBoolValue(basePath, "yes"))
+            Assert.True(RegistryHelper.GetBoolValue(basePath, "text42"))
         Finally
             TestRegistry.DeleteTree(basePath)
         End Try

@@ -977,9 +977,10 @@ Public NotInheritable Class RegistryHelper
                 Return DirectCast(value, Integer) > 0
 
             Case RegistryValueKind.String, RegistryValueKind.ExpandString
-                ' A string is true only when it is exactly one character long, so "0" is True and
-                ' "true" is False.
-                Return DirectCast(value, String).Length = 1
+                ' A string is true when it reads "True" in any case or a number above zero, so
+                ' "true" and "1" are True, "0" and "False" are False.
+                Dim strValue As String = DirectCast(value, String)
+                Return String.Equals(strValue, Boolean.TrueString, StringComparison.OrdinalIgnoreCase) OrElse Val(strValue) > 0
 
             Case RegistryValueKind.QWord
                 Return DirectCast(value, Long) > 0
