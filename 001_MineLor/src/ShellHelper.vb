@@ -154,10 +154,10 @@ Public NotInheritable Class ShellHelper
         fileop.Style = flags
 
         Dim result As Integer = PathResolver.SHFileOperation(fileop)
-        ' This overload does not read the abort flag. Only positive results are raised, through
-        ' ThrowExceptionForHR rather than ThrowIOException.
-        If result > 0 Then
-            Marshal.ThrowExceptionForHR(result)
+        ' This overload does not read the abort flag. The result is a Win32 error code, not an
+        ' HRESULT, so any nonzero result is raised through ThrowIOException.
+        If result <> 0 Then
+            ThrowIOException(result)
         End If
     End Sub
 
