@@ -74,7 +74,7 @@ Public NotInheritable Class SystemHelper
         End If
 
         Dim ww As New Window2(targetProcess.MainWindowHandle)
-        Return ww.GetIcon(large)
+        Return ww.GetIcon(Not large)
     End Function
 
 #End Region
@@ -180,7 +180,7 @@ Public NotInheritable Class SystemHelper
         If index = -1 Then
             index = 0
         End If
-        Return ExtractIcon(file, index, False)
+        Return ExtractIcon(file, index, Not large)
     End Function
 
     ''' <summary>Get the icon's part in the specified file.</summary>
