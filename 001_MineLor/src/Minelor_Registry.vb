@@ -31,9 +31,13 @@ Public NotInheritable Class HiveInfo
             minelorHiveInfo.m_strKeyPath = HiveInfo.ToRegistryKeyPath(sKey)
             minelorHiveInfo.m_strPath = strValue
             minelorHiveInfo.m_strVPath = FileUtil.ConvertDevicePathToDrivePath(strValue)
-            Dim file As New FileInfo(minelorHiveInfo.m_strVPath)
-            minelorHiveInfo.m_bExists = file.Exists
-            minelorHiveInfo.m_lSize = file.Length
+            ' A device path that maps to no drive gives "", which FileInfo rejects, so such an
+            ' entry is listed as missing with size 0.
+            If minelorHiveInfo.m_strVPath.Length > 0 Then
+                Dim file As New FileInfo(minelorHiveInfo.m_strVPath)
+                minelorHiveInfo.m_bExists = file.Exists
+                If file.Exists Then minelorHiveInfo.m_lSize = file.Length
+            End If
 
             array.Add(minelorHiveInfo)
         Next
@@ -446,18 +450,25 @@ Public NotInheritable Class RegistryHelper
     End Sub
 
     ''' <summary>
-    ''' RegLoadKey only accepts HKEY_USERS or HKEY_LOCAL_MACHINE as the parent.
+    ''' RegLoadKey only accepts HKEY_USERS or HKEY_LOCAL_MACHINE as the parent. A nonzero result
+    ''' becomes a Win32Exception.
     ''' </summary>
     Public Shared Sub LoadHive(ByVal p_hiveKey As RegistryHive, ByVal p_strSubKey As String, ByVal p_strHivePath As String)
         UtilityHelper.ShowMessageInPanel("SeRestorePrivilege")
         UtilityHelper.ShowMessageInPanel("SeBackupPrivilege")
-        NativeRegistry.RegLoadKey(CType(CInt(p_hiveKey), IntPtr), p_strSubKey, p_strHivePath)
+        Dim errResult As Integer = NativeRegistry.RegLoadKey(CType(CInt(p_hiveKey), IntPtr), p_strSubKey, p_strHivePath)
+        If errResult <> 0 Then
+            Throw New Win32Exception(errResult)
+        End If
     End Sub
 
     Public Shared Sub UnloadHive(ByVal p_hiveKey As RegistryHive, ByVal p_strSubKey As String)
         UtilityHelper.ShowMessageInPanel("SeRestorePrivilege")
         UtilityHelper.ShowMessageInPanel("SeBackupPrivilege")
-        NativeRegistry.RegUnLoadKey(CType(CInt(p_hiveKey), IntPtr), p_strSubKey)
+        Dim errResult As Integer = NativeRegistry.RegUnLoadKey(CType(CInt(p_hiveKey), IntPtr), p_strSubKey)
+        If errResult <> 0 Then
+            Throw New Win32Exception(errResult)
+        End If
     End Sub
 #End Region
 
@@ -512,7 +523,8 @@ Public NotInheritable Class RegistryHelper
         Dim strNewKey As String = p_strParentKey & "\" & p_strNewName
         If KeyExists(strNewKey) Then
             If p_bOverrideExists Then
-                DeleteKey(strNewKey)
+                ' Key names ignore case: a new name that differs only in case is the old key.
+                If Not String.Equals(p_strOldName, p_strNewName, StringComparison.OrdinalIgnoreCase) Then DeleteKey(strNewKey)
             Else
                 Throw New System.IO.IOException("A key with same name has existed")
             End If
@@ -674,10 +686,6 @@ Public NotInheritable Class RegistryHelper
         Dim value() As Byte = ReadBinaryValue(p_strKeySrc, p_strValueName, regKind)
 
         WriteBinaryValue(p_strKeyDest, p_strValueName, value, regKind)
-
-        ' The source value is deleted after the write, so the value ends up only in the
-        ' destination key.
-        DeleteValues(p_strKeySrc, p_strValueName)
     End Sub
 
 #End Region
@@ -813,6 +821,7 @@ Public NotInheritable Class RegistryHelper
                 Dim buffer(cbData - 1) As Byte
                 temp = NativeRegistry.RegQueryValueEx(KeyHandle, p_strValueName, IntPtr.Zero, p_eValueType, buffer, cbData)
 
+                NativeRegistry.RegCloseKey(KeyHandle)
                 If temp <> 0 Then
                     Return Nothing
                 End If
@@ -820,6 +829,7 @@ Public NotInheritable Class RegistryHelper
                 Return buffer
 
             Case Else
+                NativeRegistry.RegCloseKey(KeyHandle)
                 Return Nothing
         End Select
     End Function
@@ -967,9 +977,10 @@ Public NotInheritable Class RegistryHelper
                 Return DirectCast(value, Integer) > 0
 
             Case RegistryValueKind.String, RegistryValueKind.ExpandString
-                ' A string is true only when it is exactly one character long, so "0" is True and
-                ' "true" is False.
-                Return DirectCast(value, String).Length = 1
+                ' A string is true when it reads "True" in any case or a number above zero, so
+                ' "true" and "1" are True, "0" and "False" are False.
+                Dim strValue As String = DirectCast(value, String)
+                Return String.Equals(strValue, Boolean.TrueString, StringComparison.OrdinalIgnoreCase) OrElse Val(strValue) > 0
 
             Case RegistryValueKind.QWord
                 Return DirectCast(value, Long) > 0
