@@ -264,7 +264,7 @@ Public NotInheritable Class Window2
             If fileName.StartsWith("\??\") Then
                 fileName = fileName.Substring(4)
             End If
-            Return SystemHelper.GetFileIcon(fileName, small)
+            Return SystemHelper.GetFileIcon(fileName, Not small)
         End If
         ' A handle that Icon.FromHandle rejects yields Nothing instead of an exception.
         Try
