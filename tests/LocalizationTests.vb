@@ -89,6 +89,22 @@ Public Class LocalizationTests
     End Sub
 
     <Fact>
+    Public Sub CommonWordsFallBackToTheirNamesWithoutASectionAndAfterTheBuiltInLanguageReturns()
+        Using language As New TestLanguage("[#CommonWord]", "Add=Plus", "[Custom]", "Inner=Inside"),
+              bare As New TestLanguage("[Custom]", "Inner=Inside"), form As New TranslatableForm
+            TranslationManager.SetLanguage(bare.Name)
+            Assert.Equal("Delete", TranslationManager.GetText(CommonText.Delete))
+            TranslationManager.SetLanguage(language.Name)
+            Assert.Equal("Plus", TranslationManager.GetText(CommonText.Add))
+
+            TranslationManager.SetLanguage(AppRegistry.VietnameseLanguage)
+            Assert.Equal("Add", TranslationManager.GetText(CommonText.Add))
+            TranslationManager.TranslateComponent(form)
+            Assert.Empty(form.Calls)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ComponentsAndControlsAddedLaterTranslateThroughTheirOwnSections()
         Using language As New TestLanguage("[#CommonWord]", "Add=Add", "[Custom]", "Inner=Inside", "[Later]", "Late=Translated")
             TranslationManager.SetLanguage(language.Name)

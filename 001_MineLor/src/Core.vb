@@ -152,19 +152,21 @@ Public NotInheritable Class TranslationManager
     Public Shared Sub LoadCurrentLanguage()
         _CurrentLanguage = AppRegistry.Language
         If String.Compare(_CurrentLanguage, "Việt Nam") = 0 Then
+            _translation = Nothing
+            _commonWords = New ConfigNode
             Exit Sub
         End If
         If Not TranslationManager.UseDefaultLanguage Then
             ' If the file for the stored language is missing, the code falls back to the built-in
-            ' language and clears both sections, so calls that check UseDefaultLanguage do
-            ' nothing.
+            ' language, drops the translation and keeps no common words, so calls that check
+            ' UseDefaultLanguage do nothing.
             If File.Exists(CurrentLanguageFile) Then
                 _translation = _iniFile.LoadFile(CurrentLanguageFile)
-                _commonWords = _translation.GetChild(CommonWordSection)
+                _commonWords = If(_translation.GetChild(CommonWordSection), New ConfigNode)
             Else
                 _CurrentLanguage = "Việt Nam"
                 _translation = Nothing
-                _commonWords = Nothing
+                _commonWords = New ConfigNode
             End If
         End If
     End Sub
@@ -558,9 +560,9 @@ Public NotInheritable Class TranslationManager
 #Region " Common "
 
     Public Shared Sub SetControlText(ByVal ctrl As Control, ByVal textId As CommonText)
-        ' _commonWords is Nothing under the built-in language and when the file has no #CommonWord
-        ' section, so these lookups need a loaded translation with that section. Common words are
-        ' used as stored, without turning {ET} into a line break.
+        ' _commonWords is empty under the built-in language and when the file has no #CommonWord
+        ' section, so these lookups then find no word. Common words are used as stored, without
+        ' turning {ET} into a line break.
         Dim value As ConfigNode.Setting = _commonWords.Settings.FindSetting(textId.ToString)
         If value IsNot Nothing Then
             ctrl.Text = CStr(value.Value)
