@@ -228,6 +228,26 @@ Public Class FormTests
     End Sub
 
     <Fact>
+    Public Sub ToolTipFormDrawsItsFrameAroundTheWholeWindowWhenAStripIsRepainted()
+        Dim top, across As Color
+        UiThread.Run(
+            Sub()
+                Using tip As New ToolTipForm With {.BorderColor = Color.Red}, shot As New Bitmap(200, 200)
+                    tip.ToolTipInfo.Image = New Bitmap(100, 60)
+                    Using g As Graphics = Graphics.FromImage(shot)
+                        Dim strip As New PaintEventArgs(g, New Rectangle(0, 40, tip.Width, 10))
+                        GetType(ToolTipForm).GetMethod("OnPaint", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(tip, {strip})
+                    End Using
+                    top = shot.GetPixel(tip.Width \ 2, 0)
+                    across = shot.GetPixel(tip.Width \ 2, 40)
+                End Using
+            End Sub, 3000)
+
+        Assert.Equal(Color.Red.ToArgb(), top.ToArgb())
+        Assert.NotEqual(Color.Red.ToArgb(), across.ToArgb())
+    End Sub
+
+    <Fact>
     Public Sub InfoIconShowsItsTextAsATipWhileTheMouseRestsOnIt()
         Dim tip As ToolTipForm = Nothing
         Dim title As String = Nothing

@@ -125,15 +125,15 @@ Public NotInheritable Class ToolTipForm
     Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
         Dim g As Graphics = e.Graphics
 
-        Using gfxPath As GraphicsPath = GraphicsUtil.RoundedRectanglePath(e.ClipRectangle, CornerRadius)
+        Using gfxPath As GraphicsPath = GraphicsUtil.RoundedRectanglePath(Me.ClientRectangle, CornerRadius)
             Try
                 Dim backBrush As LinearGradientBrush
                 ' The gradient uses the same brightness split: light backgrounds fade from white,
                 ' dark ones fade toward dark gray.
                 If Me.BackColor.GetBrightness() > 0.5 Then
-                    backBrush = New LinearGradientBrush(e.ClipRectangle, Color.White, Me.BackColor, LinearGradientMode.Vertical)
+                    backBrush = New LinearGradientBrush(Me.ClientRectangle, Color.White, Me.BackColor, LinearGradientMode.Vertical)
                 Else
-                    backBrush = New LinearGradientBrush(e.ClipRectangle, Me.BackColor, Color.FromArgb(60, 60, 60), LinearGradientMode.Vertical)
+                    backBrush = New LinearGradientBrush(Me.ClientRectangle, Me.BackColor, Color.FromArgb(60, 60, 60), LinearGradientMode.Vertical)
                 End If
                 e.Graphics.FillPath(backBrush, gfxPath)
             Catch ex As Exception
@@ -142,7 +142,7 @@ Public NotInheritable Class ToolTipForm
 
         End Using
 
-        Dim r As Rectangle = e.ClipRectangle
+        Dim r As Rectangle = Me.ClientRectangle
 
         ' One pixel comes off the width and height so the right and bottom strokes of the border
         ' stay inside the painted area.
