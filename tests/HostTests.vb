@@ -142,6 +142,21 @@ Public Class HostTests
     End Class
 
     ''' <summary>
+    ''' A splash form that takes a while to build on the host's second thread.
+    ''' </summary>
+    Public Class SlowSplash
+        Inherits Form
+
+        Public Shared Last As SlowSplash
+
+        Public Sub New()
+            Thread.CurrentThread.IsBackground = True
+            Thread.Sleep(500)
+            Last = Me
+        End Sub
+    End Class
+
+    ''' <summary>
     ''' The log UtilityHelper.LogException appends to, as it names it. Other runs may write to it
     ''' too, so a test reads only what came after it started and takes out only its own entries:
     ''' those holding one of its markers.
@@ -228,6 +243,21 @@ Public Class HostTests
         Assert.True(shown.IsDisposed)
         Assert.Null(app.GetMainForm)
         Assert.Equal({"Starting /Minimize", "Exited"}, events)
+    End Sub
+
+    <Fact>
+    Public Sub ASplashStillBuildingWhenTheMainFormShowsIsClosedOnceItIsUp()
+        Dim app As New FormApplicationBase({}, GetType(ProbeForm))
+        app.SecondaryFormType = GetType(SlowSplash)
+        Dim raised As Exception = Nothing
+        AddHandler app.ThreadException, Sub(s, e) raised = e.Exception
+        ProbeForm.WhenShown = Sub(f) f.CloseLater()
+
+        UiThread.Run(AddressOf app.Run)
+
+        Assert.Null(raised)
+        Assert.True(SlowSplash.Last.IsDisposed)
+        Assert.Null(app.BackgroundForm)
     End Sub
 
     <Fact>

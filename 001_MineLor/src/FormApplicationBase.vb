@@ -130,6 +130,8 @@ Public Class FormApplicationBase
 
     Private Sub WithForm_Shown(sender As Object, e As EventArgs)
         RemoveHandler DirectCast(sender, Form).Shown, AddressOf WithForm_Shown
+        ' The second thread may still be building its form: wait until that form has its window.
+        SpinWait.SpinUntil(Function() _backgroundForm IsNot Nothing AndAlso _backgroundForm.IsHandleCreated)
         BackgroundForm.Invoke(New ActionCallback(AddressOf _backgroundForm.Dispose))
         _backgroundForm = Nothing
         GetMainForm.Activate()
