@@ -97,6 +97,8 @@ Public NotInheritable Class ProgressForm
         _bCanceled = True
         Me.L.Text = (Me.Text & AppEnvironment.NewLine & "Canceling ...")
         If _t IsNot Nothing Then
+            ' A paused thread is resumed first: aborting a suspended thread throws.
+            If _bIsPaused Then _t.Resume()
             _t.Abort()
         End If
         ' The callback runs only on cancel, never on normal completion.
