@@ -43,6 +43,7 @@ Public Class FormApplicationBase
 
     Sub New(arguments As String(), formType As Type)
         _args = arguments
+        _startupArgs = arguments
         MainFormType = formType
     End Sub
 
