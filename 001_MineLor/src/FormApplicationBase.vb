@@ -43,6 +43,7 @@ Public Class FormApplicationBase
 
     Sub New(arguments As String(), formType As Type)
         _args = arguments
+        _startupArgs = arguments
         MainFormType = formType
     End Sub
 
@@ -130,6 +131,8 @@ Public Class FormApplicationBase
 
     Private Sub WithForm_Shown(sender As Object, e As EventArgs)
         RemoveHandler DirectCast(sender, Form).Shown, AddressOf WithForm_Shown
+        ' The second thread may still be building its form: wait until that form has its window.
+        SpinWait.SpinUntil(Function() _backgroundForm IsNot Nothing AndAlso _backgroundForm.IsHandleCreated)
         BackgroundForm.Invoke(New ActionCallback(AddressOf _backgroundForm.Dispose))
         _backgroundForm = Nothing
         GetMainForm.Activate()
