@@ -394,6 +394,24 @@ Public Class ControlTests
         End Using
         Assert.Null(ButtonSkin.Preloaded(ButtonSkin.SkinPreset.None))
     End Sub
+
+    <Fact>
+    Public Sub ButtonSkinResplitsOnIndexAndCountChangesAndFreesRenderedOverParts()
+        Using strip As Bitmap = BandStrip(), skin As New ButtonSkin()
+            ' The parameterless constructor, then SourceImage and the indices.
+            skin.SourceImage = strip
+            Assert.Equal(New Size(20, 20), skin.PartSize)
+            skin.TopIndex = 2
+            Assert.Equal(Color.Blue.ToArgb(), CType(skin.SetPart(ButtonSkin.SkinPart.Top), Bitmap).GetPixel(10, 10).ToArgb())
+            ' Fewer bands than an assigned index leave that part empty.
+            skin.ButtonCount = 2
+            Assert.Null(skin.SetPart(ButtonSkin.SkinPart.Top))
+            skin.TopIndex = 1
+            Dim old As Image = skin.SetPart(ButtonSkin.SkinPart.Top)
+            skin.RenderParts(New Size(30, 30))
+            Assert.Throws(Of ArgumentException)(Function() old.Width)
+        End Using
+    End Sub
 #End Region
 
 #Region " ControlDropDown "

@@ -63,7 +63,7 @@ Public NotInheritable Class ButtonSkin
     Private _cornerSize As Integer = 5
     Private _partSize As Size
     ''' <summary>
-    ''' -1 marks a part with no assigned band.
+    ''' -1, or an index past the last band, marks a part with no assigned band.
     ''' </summary>
     Private _centerIndex As Integer = -1
     Private _topIndex As Integer = -1
@@ -266,44 +266,43 @@ Public NotInheritable Class ButtonSkin
             ' Band index i covers source rows i*height to (i+1)*height-1. Example: index 2 with
             ' 20px bands covers rows 40 to 59.
             canvas.DrawImage(Me._sourceImage, New Rectangle(0, 0, width, height), New Rectangle(0, index * height, width, height), GraphicsUnit.Pixel)
+            canvas.Dispose()
             'Thêm vào, lưu trữ.
             buttons.Add(button)
         Next
-        canvas.Dispose()
 
         'Gán các nút cho từng phần.
-        If Me._topIndex > -1 Then
+        If Me._topIndex > -1 AndAlso Me._topIndex < buttons.Count Then
             Me.SetPart(SkinPart.Top) = buttons(Me._topIndex)
         End If
-        If Me._bottomIndex > -1 Then
+        If Me._bottomIndex > -1 AndAlso Me._bottomIndex < buttons.Count Then
             Me.SetPart(SkinPart.Bottom) = buttons(Me._bottomIndex)
         End If
-        If Me._leftIndex > -1 Then
+        If Me._leftIndex > -1 AndAlso Me._leftIndex < buttons.Count Then
             Me.SetPart(SkinPart.Left) = buttons(Me._leftIndex)
         End If
-        If Me._rightIndex > -1 Then
+        If Me._rightIndex > -1 AndAlso Me._rightIndex < buttons.Count Then
             Me.SetPart(SkinPart.Right) = buttons(Me._rightIndex)
         End If
 
-        If Me._centerIndex > -1 Then
+        If Me._centerIndex > -1 AndAlso Me._centerIndex < buttons.Count Then
             Me.SetPart(SkinPart.Center) = buttons(Me._centerIndex)
         End If
-        If Me._topLeftIndex > -1 Then
+        If Me._topLeftIndex > -1 AndAlso Me._topLeftIndex < buttons.Count Then
             Me.SetPart(SkinPart.TopLeft) = buttons(Me._topLeftIndex)
         End If
-        If Me._topRightIndex > -1 Then
+        If Me._topRightIndex > -1 AndAlso Me._topRightIndex < buttons.Count Then
             Me.SetPart(SkinPart.TopRight) = buttons(Me._topRightIndex)
         End If
-        If Me._bottomLeftIndex > -1 Then
+        If Me._bottomLeftIndex > -1 AndAlso Me._bottomLeftIndex < buttons.Count Then
             Me.SetPart(SkinPart.BottomLeft) = buttons(Me._bottomLeftIndex)
         End If
-        If Me._bottomRightIndex > -1 Then
+        If Me._bottomRightIndex > -1 AndAlso Me._bottomRightIndex < buttons.Count Then
             Me.SetPart(SkinPart.BottomRight) = buttons(Me._bottomRightIndex)
         End If
 
-        ' PartSize is taken from slot 0, the Top part. A Top index must therefore be set whenever
-        ' a source image is present.
-        Me._partSize = Me._parts(0).Size
+        ' PartSize is the size of one band, whichever parts have a band assigned.
+        Me._partSize = New Size(width, height)
     End Sub
 
 
@@ -316,6 +315,7 @@ Public NotInheritable Class ButtonSkin
         Dim width = size.Width
         height = size.Height
         Dim bitmap As Bitmap
+        Dim oldParts As Image() = CType(Me._parts.Clone(), Image())
 
         For Each part As SkinPart In [Enum].GetValues(GetType(SkinPart))
             ' Each part is replaced by a bitmap pre-stretched to this size, so later draws at the
@@ -327,6 +327,10 @@ Public NotInheritable Class ButtonSkin
                 'Lưu trữ nó lại.
                 Me.SetPart(part) = bitmap
             End Using
+        Next
+        ' The replaced parts are freed once all are drawn, since several parts can share a band.
+        For Each oldPart As Image In oldParts
+            If oldPart IsNot Nothing Then oldPart.Dispose()
         Next
     End Sub
 #End Region
@@ -394,6 +398,7 @@ Public NotInheritable Class ButtonSkin
         End Get
         Set(ByVal value As Integer)
             Me._centerIndex = value
+            Me.SplitImage()
             RaiseEvent ImageChanged()
         End Set
     End Property
@@ -407,6 +412,7 @@ Public NotInheritable Class ButtonSkin
         End Get
         Set(ByVal value As Integer)
             Me._topIndex = value
+            Me.SplitImage()
             RaiseEvent ImageChanged()
         End Set
     End Property
@@ -420,6 +426,7 @@ Public NotInheritable Class ButtonSkin
         End Get
         Set(ByVal value As Integer)
             Me._bottomIndex = value
+            Me.SplitImage()
             RaiseEvent ImageChanged()
         End Set
     End Property
@@ -433,6 +440,7 @@ Public NotInheritable Class ButtonSkin
         End Get
         Set(ByVal value As Integer)
             Me._leftIndex = value
+            Me.SplitImage()
             RaiseEvent ImageChanged()
         End Set
     End Property
@@ -446,6 +454,7 @@ Public NotInheritable Class ButtonSkin
         End Get
         Set(ByVal value As Integer)
             Me._rightIndex = value
+            Me.SplitImage()
             RaiseEvent ImageChanged()
         End Set
     End Property
@@ -459,6 +468,7 @@ Public NotInheritable Class ButtonSkin
         End Get
         Set(ByVal value As Integer)
             Me._topLeftIndex = value
+            Me.SplitImage()
             RaiseEvent ImageChanged()
         End Set
     End Property
@@ -472,6 +482,7 @@ Public NotInheritable Class ButtonSkin
         End Get
         Set(ByVal value As Integer)
             Me._topRightIndex = value
+            Me.SplitImage()
             RaiseEvent ImageChanged()
         End Set
     End Property
@@ -485,6 +496,7 @@ Public NotInheritable Class ButtonSkin
         End Get
         Set(ByVal value As Integer)
             Me._bottomLeftIndex = value
+            Me.SplitImage()
             RaiseEvent ImageChanged()
         End Set
     End Property
@@ -498,6 +510,7 @@ Public NotInheritable Class ButtonSkin
         End Get
         Set(ByVal value As Integer)
             Me._bottomRightIndex = value
+            Me.SplitImage()
             RaiseEvent ImageChanged()
         End Set
     End Property
@@ -589,8 +602,8 @@ Public NotInheritable Class ButtonSkin
     Public Property SetPart(ByVal part As SkinPart) As Image
         Get
             ' Parts are indexed by the integer value of SkinPart. The stored image is later
-            ' disposed by SplitImage and Dispose, so an image assigned here becomes owned by this
-            ' object. Assigning raises no ImageChanged.
+            ' disposed by SplitImage, RenderParts and Dispose, so an image assigned here becomes
+            ' owned by this object. Assigning raises no ImageChanged.
             Return Me._parts(part)
         End Get
         Set(ByVal value As Image)
