@@ -223,6 +223,15 @@ Public Class ControlTests
                 Assert.Equal(Color.AliceBlue.ToArgb(), bmp.GetPixel(100, 40).ToArgb())
                 Assert.True(CountPixels(bmp, New Rectangle(5, 0, caption.Width, caption.Height), Function(c) c.A > 0 AndAlso c.R < 100) > 0)
             End Using
+            ' A larger top-left radius moves the caption right, and the border's gap with it; Paint handlers run.
+            panel.CornerRadius = 20
+            Dim painted As Integer = 0
+            AddHandler panel.Paint, Sub(s, e) painted += 1
+            Using bmp As Bitmap = Paint(panel)
+                Assert.Equal(0, CountPixels(bmp, New Rectangle(21, borderY, caption.Width + 4, 1), Function(c) c.ToArgb() = Color.LightSteelBlue.ToArgb()))
+                Assert.Equal(1, painted)
+            End Using
+            panel.CornerRadius = 5
             ' A caption wider than the panel ends one corner radius (5) short of its right edge.
             panel.Width = 60
             panel.Text = "Options and more options"
@@ -268,6 +277,16 @@ Public Class ControlTests
                 Assert.Equal(Color.Black.ToArgb(), bmp.GetPixel(99, 0).ToArgb())
                 Assert.Equal(Color.Black.ToArgb(), bmp.GetPixel(99, 59).ToArgb())
                 Assert.Equal(Color.Black.ToArgb(), bmp.GetPixel(0, 59).ToArgb())
+            End Using
+            ' RightSide and BottomSide round the two corners of that side (R: the parent shows).
+            Dim corners As Func(Of Bitmap, String) = Function(b) String.Concat({b.GetPixel(0, 0), b.GetPixel(99, 0), b.GetPixel(99, 59), b.GetPixel(0, 59)}.Select(Function(c) If(c.ToArgb() = Color.Red.ToArgb(), "R", "-")))
+            panel.RoundedCorners = GradientPanel.RoundedCorners2.RightSide
+            Using bmp As Bitmap = Paint(panel)
+                Assert.Equal("-RR-", corners(bmp))
+            End Using
+            panel.RoundedCorners = GradientPanel.RoundedCorners2.BottomSide
+            Using bmp As Bitmap = Paint(panel)
+                Assert.Equal("--RR", corners(bmp))
             End Using
         End Using
     End Sub

@@ -34,8 +34,8 @@ Public NotInheritable Class GradientPanel
         TopSide = 3
         BottomLeft = 4
         LeftSide = 5
-        RightSide = 6
-        BottomSide = 7
+        RightSide = 10
+        BottomSide = 12
         BottomRight = 8
         Shape10 = 9
         Shape11 = 10
@@ -252,6 +252,7 @@ Public NotInheritable Class GradientPanel
         If (MyBase.Text.Length > 0) Then
             TextRenderer.DrawText(e.Graphics, Me.Text, Me.Font, Me._captionRect, Me.ForeColor, Color.Transparent, (TextFormatFlags.SingleLine Or TextFormatFlags.EndEllipsis))
         End If
+        MyBase.OnPaint(e)
     End Sub
 
     ''' <summary>
@@ -285,8 +286,8 @@ Public NotInheritable Class GradientPanel
         ' joins the arcs directly.
         If (Me.Text.Length = 0) Then
             graphicsPath.AddLine(roundSize, borderPath.Y, (borderPath.Width - roundSize), borderPath.Y)
-        ElseIf (Me._captionRect.Width < ((borderPath.Width - roundSize) - 5)) Then
-            graphicsPath.AddLine((Me._captionRect.Width + 5), borderPath.Y, (borderPath.Width - roundSize), borderPath.Y)
+        ElseIf (Me._captionRect.Right < ((borderPath.Width - roundSize) - 5)) Then
+            graphicsPath.AddLine((Me._captionRect.Right + 5), borderPath.Y, (borderPath.Width - roundSize), borderPath.Y)
         End If
         ' A corner that is not rounded gets a 1-pixel arc and draws square. Rounded corners use a
         ' diameter of twice the radius, e.g. 10 for radius 5.
