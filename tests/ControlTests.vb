@@ -143,6 +143,20 @@ Public Class ControlTests
             Assert.Equal(0, raised)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub HoverLabelFromTextAndImageGreysWhenDisabledAndKeepsItsSizeWithoutAutoSize()
+        Using img As Bitmap = SolidImage(New Size(16, 16), Color.Red), lbl As New HoverLabel("Open", img)
+            lbl.Enabled = False
+            Using bmp As Bitmap = Paint(lbl)
+                Assert.Equal(0, CountPixels(bmp, New Rectangle(0, (lbl.Height - 16) \ 2, 16, 16), Function(c) c.ToArgb() = Color.Red.ToArgb()))
+            End Using
+            lbl.AutoSize = False
+            lbl.Size = New Size(200, 40)
+            Raise(lbl, "OnMouseEnter", EventArgs.Empty)
+            Assert.Equal(New Size(200, 40), lbl.Size)
+        End Using
+    End Sub
 #End Region
 
 #Region " GradientHeader "

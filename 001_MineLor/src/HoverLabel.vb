@@ -91,7 +91,7 @@ Partial Public NotInheritable Class HoverLabel
 	Public Sub New(ByVal text__1 As String, ByVal backImage__2 As Image)
 		Me.New()
 
-		_backImageC = backImage__2
+		LeadingImage = backImage__2
 		Text = text__1
 	End Sub
 #End Region
@@ -182,9 +182,11 @@ Partial Public NotInheritable Class HoverLabel
 				Return
 			End If
 			_stateC = v
-			' The size is switched before repainting, so the label width follows the state, since
-			' the hover and selected fonts can measure wider than the normal one.
-			RecalculateToFitScroll()
+			' With AutoSize on, the size is switched before repainting, so the label width follows
+			' the state, since the hover and selected fonts can measure wider than the normal one.
+			If _autoSizeC Then
+				RecalculateToFitScroll()
+			End If
 			Invalidate()
 			' StateChanged fires only on entering Selected. Moving to Hover or Normal raises
 			' nothing, and the equality check above stops a repeat for a label that is already
