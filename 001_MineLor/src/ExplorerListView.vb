@@ -140,9 +140,10 @@ Public NotInheritable Class ExplorerListView
 
     Private Sub ApplyFlags()
         ' Does nothing before the handle exists or when AppEnvironment.WindowsVersion is below 4.
-        ' The same value is passed as both message arguments.
+        ' The mask (&H1047F) covers every ListViewFlags style, so styles left out of _flags are
+        ' cleared.
         If Me.IsHandleCreated AndAlso CInt(AppEnvironment.WindowsVersion) >= 4 Then
-            NativeMethods2.SendMessage(Me.Handle, CType(4150, WindowMessage), New IntPtr(CInt(Me._flags)), New IntPtr(CInt(Me._flags)))
+            NativeMethods2.SendMessage(Me.Handle, CType(4150, WindowMessage), New IntPtr(&H1047F), New IntPtr(CInt(Me._flags)))
         End If
     End Sub
 #End Region
