@@ -135,9 +135,13 @@ Public NotInheritable Class CheckableTreeView
                 Me._skin.DrawStretched(g, New Rectangle(x, y, CInt(textSize.Width), nodeHeight), ButtonSkin.SkinPart.Bottom)
             Else
                 ' Plain nodes are cleared from the text start across the full event bounds width.
-                g.FillRectangle(New SolidBrush(MyBase.BackColor), x, y, e.Bounds.Width, e.Bounds.Height)
+                Using backBrush As New SolidBrush(MyBase.BackColor)
+                    g.FillRectangle(backBrush, x, y, e.Bounds.Width, e.Bounds.Height)
+                End Using
             End If
-            g.DrawString(node.Text, MyBase.Font, New SolidBrush(MyBase.ForeColor), CSng(x + 5), CSng(y + CLng(nodeHeight - textSize.Height) \ 2L))
+            Using textBrush As New SolidBrush(MyBase.ForeColor)
+                g.DrawString(node.Text, MyBase.Font, textBrush, CSng(x + 5), CSng(y + CLng(nodeHeight - textSize.Height) \ 2L))
+            End Using
         End If
     End Sub
 

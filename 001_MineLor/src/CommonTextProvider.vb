@@ -360,7 +360,9 @@ Public NotInheritable Class CommonTextProvider
                 ' Any failure while turning the bitmap into an icon is swallowed, and the form
                 ' keeps its previous icon.
                 Try
-                    CType(control, Form).Icon = Icon.FromHandle(bmm.GetHicon)
+                    Dim hIcon As IntPtr = bmm.GetHicon
+                    CType(control, Form).Icon = CType(Icon.FromHandle(hIcon).Clone(), Icon)
+                    NativeMethods2.DestroyIcon(hIcon)
                 Catch
                 End Try
             End If

@@ -136,12 +136,14 @@ Public NotInheritable Class GradientHeader
             g.DrawImage(Me._image, 3, (Height - Me._image.Height) \ 2, Me._image.Width, Me._image.Height)
             ' adjust client area
             rect.X += 3 + Me._image.Width
-            rect.Width -= Me._image.Width
+            rect.Width -= 3 + Me._image.Width
         End If
 
         ' Empty text is not drawn.
         If (Me.Text.Length > 0) Then
-            g.DrawString(Me.Text, Me.Font, New SolidBrush(Me.ForeColor), rect, _extraStyle)
+            Using textBrush As New SolidBrush(Me.ForeColor)
+                g.DrawString(Me.Text, Me.Font, textBrush, rect, _extraStyle)
+            End Using
         End If
 
         MyBase.OnPaint(e)

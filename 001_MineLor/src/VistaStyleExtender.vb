@@ -51,8 +51,8 @@ Public NotInheritable Class VistaStyleExtender
                 'Add, and Register HandleCreated Handler
                 AddHandler target.HandleCreated, AddressOf Me.Control_HandleCreated
 
-                If target.Created Then
-                    target.CreateControl()
+                If target.IsHandleCreated Then
+                    Me.Control_HandleCreated(target, EventArgs.Empty)
                 End If
             End If
         ElseIf (Me._controls.Contains(target)) Then
