@@ -143,6 +143,20 @@ Public Class ControlTests
             Assert.Equal(0, raised)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub HoverLabelFromTextAndImageGreysWhenDisabledAndKeepsItsSizeWithoutAutoSize()
+        Using img As Bitmap = SolidImage(New Size(16, 16), Color.Red), lbl As New HoverLabel("Open", img)
+            lbl.Enabled = False
+            Using bmp As Bitmap = Paint(lbl)
+                Assert.Equal(0, CountPixels(bmp, New Rectangle(0, (lbl.Height - 16) \ 2, 16, 16), Function(c) c.ToArgb() = Color.Red.ToArgb()))
+            End Using
+            lbl.AutoSize = False
+            lbl.Size = New Size(200, 40)
+            Raise(lbl, "OnMouseEnter", EventArgs.Empty)
+            Assert.Equal(New Size(200, 40), lbl.Size)
+        End Using
+    End Sub
 #End Region
 
 #Region " GradientHeader "
@@ -223,6 +237,15 @@ Public Class ControlTests
                 Assert.Equal(Color.AliceBlue.ToArgb(), bmp.GetPixel(100, 40).ToArgb())
                 Assert.True(CountPixels(bmp, New Rectangle(5, 0, caption.Width, caption.Height), Function(c) c.A > 0 AndAlso c.R < 100) > 0)
             End Using
+            ' A larger top-left radius moves the caption right, and the border's gap with it; Paint handlers run.
+            panel.CornerRadius = 20
+            Dim painted As Integer = 0
+            AddHandler panel.Paint, Sub(s, e) painted += 1
+            Using bmp As Bitmap = Paint(panel)
+                Assert.Equal(0, CountPixels(bmp, New Rectangle(21, borderY, caption.Width + 4, 1), Function(c) c.ToArgb() = Color.LightSteelBlue.ToArgb()))
+                Assert.Equal(1, painted)
+            End Using
+            panel.CornerRadius = 5
             ' A caption wider than the panel ends one corner radius (5) short of its right edge.
             panel.Width = 60
             panel.Text = "Options and more options"
@@ -268,6 +291,16 @@ Public Class ControlTests
                 Assert.Equal(Color.Black.ToArgb(), bmp.GetPixel(99, 0).ToArgb())
                 Assert.Equal(Color.Black.ToArgb(), bmp.GetPixel(99, 59).ToArgb())
                 Assert.Equal(Color.Black.ToArgb(), bmp.GetPixel(0, 59).ToArgb())
+            End Using
+            ' RightSide and BottomSide round the two corners of that side (R: the parent shows).
+            Dim corners As Func(Of Bitmap, String) = Function(b) String.Concat({b.GetPixel(0, 0), b.GetPixel(99, 0), b.GetPixel(99, 59), b.GetPixel(0, 59)}.Select(Function(c) If(c.ToArgb() = Color.Red.ToArgb(), "R", "-")))
+            panel.RoundedCorners = GradientPanel.RoundedCorners2.RightSide
+            Using bmp As Bitmap = Paint(panel)
+                Assert.Equal("-RR-", corners(bmp))
+            End Using
+            panel.RoundedCorners = GradientPanel.RoundedCorners2.BottomSide
+            Using bmp As Bitmap = Paint(panel)
+                Assert.Equal("--RR", corners(bmp))
             End Using
         End Using
     End Sub
@@ -393,6 +426,24 @@ Public Class ControlTests
             Assert.NotSame(ButtonSkin.Preloaded(ButtonSkin.SkinPreset.Style2), fresh)
         End Using
         Assert.Null(ButtonSkin.Preloaded(ButtonSkin.SkinPreset.None))
+    End Sub
+
+    <Fact>
+    Public Sub ButtonSkinResplitsOnIndexAndCountChangesAndFreesRenderedOverParts()
+        Using strip As Bitmap = BandStrip(), skin As New ButtonSkin()
+            ' The parameterless constructor, then SourceImage and the indices.
+            skin.SourceImage = strip
+            Assert.Equal(New Size(20, 20), skin.PartSize)
+            skin.TopIndex = 2
+            Assert.Equal(Color.Blue.ToArgb(), CType(skin.SetPart(ButtonSkin.SkinPart.Top), Bitmap).GetPixel(10, 10).ToArgb())
+            ' Fewer bands than an assigned index leave that part empty.
+            skin.ButtonCount = 2
+            Assert.Null(skin.SetPart(ButtonSkin.SkinPart.Top))
+            skin.TopIndex = 1
+            Dim old As Image = skin.SetPart(ButtonSkin.SkinPart.Top)
+            skin.RenderParts(New Size(30, 30))
+            Assert.Throws(Of ArgumentException)(Function() old.Width)
+        End Using
     End Sub
 #End Region
 
