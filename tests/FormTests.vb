@@ -126,11 +126,11 @@ Public Class FormTests
             Sub()
                 form = New ProgressForm
                 UiThread.OnceOpen(Function(f) f Is form, Sub(f) form.Cancel())
-                form.ShowProgress(ProgressForm.ProgressOptions.ShowDialog2 Or ProgressForm.ProgressOptions.ShowProgressBar, work, Sub() callbacks += 1)
+                form.ShowProgress(ProgressForm.ProgressOptions.ShowModal Or ProgressForm.ProgressOptions.ShowProgressBar, work, Sub() callbacks += 1)
 
                 ' Work that is over before the dialog is up.
                 instant = New ProgressForm
-                instant.ShowProgress(ProgressForm.ProgressOptions.ShowDialog2, New Thread(Sub() Return), Nothing)
+                instant.ShowProgress(ProgressForm.ProgressOptions.ShowModal, New Thread(Sub() Return), Nothing)
             End Sub, 3000)
 
         Assert.True(work.Join(1000))

@@ -19,7 +19,7 @@ Partial Class ProgressForm
         Me.ButPause = New ComponentFactory.Krypton.Toolkit.KryptonButton
         Me.P = New ComponentFactory.Krypton.Toolkit.KryptonPanel
         Me.L = New ComponentFactory.Krypton.Toolkit.KryptonLabel
-        Me.ST = New FormMover
+        Me.Mover = New FormMover
         CType(Me.P, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.P.SuspendLayout()
         Me.SuspendLayout()
@@ -69,7 +69,7 @@ Partial Class ProgressForm
         Me.P.Controls.Add(Me.PB)
         Me.P.Dock = System.Windows.Forms.DockStyle.Fill
         Me.P.Location = New System.Drawing.Point(0, 0)
-        Me.ST.SetMovable(Me.P, True)
+        Me.Mover.SetMovable(Me.P, True)
         Me.P.Name = "P"
         Me.P.Size = New System.Drawing.Size(300, 125)
         Me.P.StateCommon.ColorStyle = CType(44, ComponentFactory.Krypton.Toolkit.PaletteColorStyle)
@@ -79,7 +79,7 @@ Partial Class ProgressForm
         '
         Me.L.AutoSize = False
         Me.L.Location = New System.Drawing.Point(12, 12)
-        Me.ST.SetMovable(Me.L, True)
+        Me.Mover.SetMovable(Me.L, True)
         Me.L.Name = "L"
         Me.L.Size = New System.Drawing.Size(276, 47)
         Me.L.StateCommon.ShortText.TextH = ComponentFactory.Krypton.Toolkit.PaletteRelativeAlign.Near
@@ -114,5 +114,5 @@ Partial Class ProgressForm
     Private WithEvents ButPause As ComponentFactory.Krypton.Toolkit.KryptonButton
     Private WithEvents L As ComponentFactory.Krypton.Toolkit.KryptonLabel
     Private WithEvents P As ComponentFactory.Krypton.Toolkit.KryptonPanel
-    Private WithEvents ST As FormMover
+    Private WithEvents Mover As FormMover
 End Class

@@ -4,22 +4,22 @@ Imports System.Threading
 
 Public NotInheritable Class ProgressForm
     Public Sub New()
-        _t = Nothing
+        _workThread = Nothing
         InitializeComponent()
         AddHandler MouseDown, AddressOf ProgressForm_MouseDown
     End Sub
     ''' <summary>
-    ''' These are flags and combine with Or. For example, ShowDialog2 Or ShowProgressBar is 3.
+    ''' These are flags and combine with Or. For example, ShowModal Or ShowProgressBar is 3.
     ''' </summary>
     <System.Flags()> _
     Public Enum ProgressOptions
         None = 0
-        ShowDialog2 = 1
+        ShowModal = 1
         ShowProgressBar = 2
         ShowPauseButton = 4
     End Enum
-    Private _t As Threading.Thread
-    Private _CB As ActionCallback
+    Private _workThread As Threading.Thread
+    Private _cancelCallback As ActionCallback
     Private _bIsPaused As Boolean
     Private _bCanceled As Boolean
     Private _mouseMovementOffset As Point
@@ -45,9 +45,9 @@ Public NotInheritable Class ProgressForm
         L.Text = (Me.Text & AppEnvironment.NewLine & UtilityHelper.GetResourceString(ErrorCode.Calculating))
         PB.Visible = (iFlags And ProgressOptions.ShowProgressBar) <> 0
         ButPause.Visible = (iFlags And ProgressOptions.ShowPauseButton) <> 0
-        Me._CB = cb
+        Me._cancelCallback = cb
         If t IsNot Nothing Then
-            Me._t = t
+            Me._workThread = t
             ' The work starts before the form is shown because ShowDialog blocks until the form
             ' closes. The handle comes first, so that the watcher can Invoke even when the work
             ' ends before the form is shown.
@@ -56,7 +56,7 @@ Public NotInheritable Class ProgressForm
             Dim watcher As New Thread(New ThreadStart(AddressOf Me.WatchThread))
             watcher.Start()
         End If
-        If (iFlags And ProgressOptions.ShowDialog2) <> 0 Then
+        If (iFlags And ProgressOptions.ShowModal) <> 0 Then
             ShowDialog()
         Else
             MyBase.Show()
@@ -65,7 +65,7 @@ Public NotInheritable Class ProgressForm
     Private Sub WatchThread()
         ' The watcher polls every half second. When the work ends without a cancel, the form is
         ' closed on the UI thread through Invoke.
-        While _t IsNot Nothing AndAlso _t.IsAlive
+        While _workThread IsNot Nothing AndAlso _workThread.IsAlive
             Thread.Sleep(500)
         End While
         ' StopNow sets _bCanceled, so a cancelled run is not stopped a second time here.
@@ -77,12 +77,12 @@ Public NotInheritable Class ProgressForm
         Cancel()
     End Sub
     Private Sub ButPause_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButPause.Click
-        If Me._t IsNot Nothing AndAlso Me._t.IsAlive Then
+        If Me._workThread IsNot Nothing AndAlso Me._workThread.IsAlive Then
             If _bIsPaused Then
-                _t.Resume()
+                _workThread.Resume()
                 ButPause.Text = "Pause"
             Else
-                _t.Suspend()
+                _workThread.Suspend()
                 ButPause.Text = "Resume"
             End If
             _bIsPaused = Not _bIsPaused
@@ -96,22 +96,22 @@ Public NotInheritable Class ProgressForm
     Private Sub StopNow(ByVal bCancel As Boolean)
         _bCanceled = True
         Me.L.Text = (Me.Text & AppEnvironment.NewLine & "Canceling ...")
-        If _t IsNot Nothing Then
+        If _workThread IsNot Nothing Then
             ' A paused thread is resumed first: aborting a suspended thread throws.
-            If _bIsPaused Then _t.Resume()
-            _t.Abort()
+            If _bIsPaused Then _workThread.Resume()
+            _workThread.Abort()
         End If
         ' The callback runs only on cancel, never on normal completion.
-        If bCancel AndAlso Me._CB IsNot Nothing Then
-            Me._CB.Invoke()
+        If bCancel AndAlso Me._cancelCallback IsNot Nothing Then
+            Me._cancelCallback.Invoke()
         End If
         Me.Close()
         Me.Dispose()
     End Sub
     Public Shared Sub Run(ByVal ts As ThreadStart, Optional ByVal bModal As Boolean = False)
-        Dim fpb As New ProgressForm
+        Dim progress As New ProgressForm
         ' A marquee bar is used because the progress of a plain ThreadStart cannot be measured.
-        fpb.ProgressBar.Style = ProgressBarStyle.Marquee
-        fpb.ShowProgress(If(bModal, ProgressOptions.ShowDialog2, ProgressOptions.None) Or ProgressOptions.ShowProgressBar, New Thread(ts), Nothing)
+        progress.ProgressBar.Style = ProgressBarStyle.Marquee
+        progress.ShowProgress(If(bModal, ProgressOptions.ShowModal, ProgressOptions.None) Or ProgressOptions.ShowProgressBar, New Thread(ts), Nothing)
     End Sub
 End Class
