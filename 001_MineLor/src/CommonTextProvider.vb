@@ -32,10 +32,10 @@ Public NotInheritable Class CommonTextProvider
     ''' Keyed by the extended object itself. ApplyImages, ApplyTexts and OnInvalidate walk this map,
     ''' so only objects added here are ever changed.
     ''' </summary>
-    Private Control2Element As Dictionary(Of Object, ExtenderEntry)
+    Private entries As Dictionary(Of Object, ExtenderEntry)
 
     Public Sub New()
-        Control2Element = New Dictionary(Of Object, ExtenderEntry)
+        entries = New Dictionary(Of Object, ExtenderEntry)
         AddHandler TranslationManager.LanguageChanging, AddressOf OnInvalidate
     End Sub
 
@@ -48,8 +48,8 @@ Public NotInheritable Class CommonTextProvider
     <DefaultValue(GetType(CommonText), "None")> _
     Public Function GetCommonText(ByVal control As Object) As CommonText
         ' Unregistered objects report Nothing rather than throwing.
-        If Control2Element.ContainsKey(control) Then
-            Return Control2Element.Item(control).CommonText
+        If entries.ContainsKey(control) Then
+            Return entries.Item(control).CommonText
         End If
         Return Nothing
     End Function
@@ -58,35 +58,35 @@ Public NotInheritable Class CommonTextProvider
     Public Function GetEnableText(ByVal control As Object) As Boolean
         ' Unregistered objects report True, the same as the declared default, so the designer
         ' serializes nothing for them.
-        Return ((Not Control2Element.ContainsKey(control) OrElse Control2Element.Item(control).EnableText))
+        Return ((Not entries.ContainsKey(control) OrElse entries.Item(control).EnableText))
     End Function
 
     <DefaultValue(True)> _
     Public Function GetEnableImage(ByVal control As Object) As Boolean
-        Return ((Not Control2Element.ContainsKey(control) OrElse Control2Element.Item(control).EnableImage))
+        Return ((Not entries.ContainsKey(control) OrElse entries.Item(control).EnableImage))
     End Function
 
     Public Sub SetCommonText(ByVal control As Object, ByVal value As CommonText)
-        If Control2Element.ContainsKey(control) Then
-            Control2Element.Item(control).CommonText = value
+        If entries.ContainsKey(control) Then
+            entries.Item(control).CommonText = value
         Else
             ' A new entry starts with text and image both enabled.
-            Control2Element.Add(control, New ExtenderEntry With {.CommonText = value})
+            entries.Add(control, New ExtenderEntry With {.CommonText = value})
         End If
     End Sub
 
     Public Sub SetEnableText(ByVal control As Object, ByVal value As Boolean)
         ' Stored only when an entry exists. A call made before SetCommonText for the same object
         ' is dropped, so CommonText has to be set first.
-        If Control2Element.ContainsKey(control) Then
-            Control2Element.Item(control).EnableText = value
+        If entries.ContainsKey(control) Then
+            entries.Item(control).EnableText = value
         End If
     End Sub
 
     Public Sub SetEnableImage(ByVal control As Object, ByVal value As Boolean)
         ' Same rule as SetEnableText: ignored for objects without an entry.
-        If Control2Element.ContainsKey(control) Then
-            Control2Element.Item(control).EnableImage = value
+        If entries.ContainsKey(control) Then
+            entries.Item(control).EnableImage = value
         End If
     End Sub
 
@@ -318,49 +318,48 @@ Public NotInheritable Class CommonTextProvider
     ''' </summary>
     Private Sub SetImage(ByVal control As Object)
         If TypeOf control Is Button Then
-            CType(control, Button).Image = GetCommonIcon(Control2Element.Item(control).CommonText)
+            CType(control, Button).Image = GetCommonIcon(entries.Item(control).CommonText)
 
         ElseIf TypeOf control Is PictureBox Then
-            CType(control, PictureBox).Image = GetCommonIcon(Control2Element.Item(control).CommonText)
+            CType(control, PictureBox).Image = GetCommonIcon(entries.Item(control).CommonText)
 
         ElseIf TypeOf control Is CheckBox Then
-            CType(control, CheckBox).Image = GetCommonIcon(Control2Element.Item(control).CommonText)
+            CType(control, CheckBox).Image = GetCommonIcon(entries.Item(control).CommonText)
 
         ElseIf TypeOf control Is ToolStripItem Then
-            Dim tsi As ToolStripItem = CType(control, ToolStripItem)
-            tsi.Image = GetCommonIcon(Control2Element.Item(control).CommonText)
+            CType(control, ToolStripItem).Image = GetCommonIcon(entries.Item(control).CommonText)
 
         ElseIf TypeOf control Is KryptonButton Then
-            CType(control, KryptonButton).Values.Image = GetCommonIcon(Control2Element.Item(control).CommonText)
+            CType(control, KryptonButton).Values.Image = GetCommonIcon(entries.Item(control).CommonText)
 
         ElseIf TypeOf control Is KryptonCheckBox Then
-            CType(control, KryptonCheckBox).Values.Image = GetCommonIcon(Control2Element.Item(control).CommonText)
+            CType(control, KryptonCheckBox).Values.Image = GetCommonIcon(entries.Item(control).CommonText)
 
         ElseIf TypeOf control Is KryptonLinkLabel Then
-            CType(control, KryptonLinkLabel).Values.Image = GetCommonIcon(Control2Element.Item(control).CommonText)
+            CType(control, KryptonLinkLabel).Values.Image = GetCommonIcon(entries.Item(control).CommonText)
 
         ElseIf TypeOf control Is KryptonLabel Then
-            CType(control, KryptonLabel).Values.Image = GetCommonIcon(Control2Element.Item(control).CommonText)
+            CType(control, KryptonLabel).Values.Image = GetCommonIcon(entries.Item(control).CommonText)
 
         ElseIf TypeOf control Is KryptonHeaderGroup Then
-            CType(control, KryptonHeaderGroup).ValuesPrimary.Image = GetCommonIcon(Control2Element.Item(control).CommonText)
+            CType(control, KryptonHeaderGroup).ValuesPrimary.Image = GetCommonIcon(entries.Item(control).CommonText)
 
         ElseIf TypeOf control Is KryptonRadioButton Then
-            CType(control, KryptonRadioButton).Values.Image = GetCommonIcon(Control2Element.Item(control).CommonText)
+            CType(control, KryptonRadioButton).Values.Image = GetCommonIcon(entries.Item(control).CommonText)
 
         ElseIf TypeOf control Is ButtonSpec Then
-            CType(control, ButtonSpec).Image = GetCommonIcon(Control2Element.Item(control).CommonText)
+            CType(control, ButtonSpec).Image = GetCommonIcon(entries.Item(control).CommonText)
 
         ElseIf TypeOf control Is HoverLabel Then
-            CType(control, HoverLabel).LeadingImage = GetCommonIcon(Control2Element.Item(control).CommonText)
+            CType(control, HoverLabel).LeadingImage = GetCommonIcon(entries.Item(control).CommonText)
 
         ElseIf TypeOf control Is Form Then
-            Dim bmm As Bitmap = GetCommonIcon(Control2Element.Item(control).CommonText)
-            If Not bmm Is Nothing Then
+            Dim iconImage As Bitmap = GetCommonIcon(entries.Item(control).CommonText)
+            If Not iconImage Is Nothing Then
                 ' Any failure while turning the bitmap into an icon is swallowed, and the form
                 ' keeps its previous icon.
                 Try
-                    Dim hIcon As IntPtr = bmm.GetHicon
+                    Dim hIcon As IntPtr = iconImage.GetHicon
                     CType(control, Form).Icon = CType(Icon.FromHandle(hIcon).Clone(), Icon)
                     NativeMethods2.DestroyIcon(hIcon)
                 Catch
@@ -372,14 +371,14 @@ Public NotInheritable Class CommonTextProvider
     End Sub
 
     Private Sub SetText(ByVal control As Object)
-        TranslationManager.SetObjectText(control, Control2Element.Item(control).CommonText)
+        TranslationManager.SetObjectText(control, entries.Item(control).CommonText)
     End Sub
 
     ''' <summary>
     ''' Images are applied only here. OnInvalidate refreshes texts, not images.
     ''' </summary>
     Public Sub ApplyImages()
-        For Each info As KeyValuePair(Of Object, ExtenderEntry) In Control2Element
+        For Each info As KeyValuePair(Of Object, ExtenderEntry) In entries
             If info.Value.EnableImage Then
                 SetImage(info.Key)
             End If
@@ -387,7 +386,7 @@ Public NotInheritable Class CommonTextProvider
     End Sub
 
     Public Sub ApplyTexts()
-        For Each info As KeyValuePair(Of Object, ExtenderEntry) In Control2Element
+        For Each info As KeyValuePair(Of Object, ExtenderEntry) In entries
             If info.Value.EnableText Then
                 SetText(info.Key)
             End If
@@ -398,7 +397,7 @@ Public NotInheritable Class CommonTextProvider
         ' Same pass as ApplyTexts, but it returns without touching any control when
         ' TranslationManager.UseDefaultLanguage is True.
         If TranslationManager.UseDefaultLanguage Then Return
-        For Each info As KeyValuePair(Of Object, ExtenderEntry) In Control2Element
+        For Each info As KeyValuePair(Of Object, ExtenderEntry) In entries
             If info.Value.EnableText Then
                 SetText(info.Key)
             End If
