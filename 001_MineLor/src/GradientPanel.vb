@@ -37,12 +37,10 @@ Public NotInheritable Class GradientPanel
         RightSide = 10
         BottomSide = 12
         BottomRight = 8
-        Shape10 = 9
-        Shape11 = 10
-        Shape12 = 11
-        IconLibrary = 12
-        Shape14 = 13
-        Shape15 = 14
+        TopLeftAndBottomRight = 9
+        AllButBottomLeft = 11
+        AllButTopRight = 13
+        AllButTopLeft = 14
         All = 15
     End Enum
 
