@@ -190,18 +190,18 @@ Public NotInheritable Class GradientPanel
     ''' </summary>
     Private ReadOnly Property ArcRadius() As Integer
         Get
-            Dim x As Integer = 0
+            Dim radius As Integer = 0
             If (Me._roundedCorners <> RoundedCorners2.None) Then
                 If (Me._cornerRadius > Me._bodyRect.Width / 2) Then
-                    x = RoundToInt(Me._bodyRect.Width / 2)
+                    radius = RoundToInt(Me._bodyRect.Width / 2)
                 Else
-                    x = Me._cornerRadius
+                    radius = Me._cornerRadius
                 End If
-                If (x > (Me._bodyRect.Height / 2)) Then
-                    x = RoundToInt((Me._bodyRect.Height / 2))
+                If (radius > (Me._bodyRect.Height / 2)) Then
+                    radius = RoundToInt((Me._bodyRect.Height / 2))
                 End If
             End If
-            Return x
+            Return radius
         End Get
     End Property
 
@@ -261,16 +261,16 @@ Public NotInheritable Class GradientPanel
         Dim roundSize As Integer
         Dim arcSize As Integer
         Dim graphicsPath As GraphicsPath = New GraphicsPath
-        Dim borderPath As Rectangle = Me._bodyRect
+        Dim borderRect As Rectangle = Me._bodyRect
         If (Me._edgeStyle = BorderStyle.Fixed3D) Then
-            graphicsPath.AddRectangle(borderPath)
+            graphicsPath.AddRectangle(borderRect)
             Return graphicsPath
         End If
         roundSize = Me.ArcRadius
-        borderPath.Width = (borderPath.Width - Me._borderWidth)
-        borderPath.Height = (borderPath.Height - Me._borderWidth)
+        borderRect.Width = (borderRect.Width - Me._borderWidth)
+        borderRect.Height = (borderRect.Height - Me._borderWidth)
         If (roundSize = 0) Then
-            graphicsPath.AddRectangle(borderPath)
+            graphicsPath.AddRectangle(borderRect)
             Return graphicsPath
         End If
         arcSize = 1
@@ -283,9 +283,9 @@ Public NotInheritable Class GradientPanel
         ' the text. If the caption reaches the top-right corner, no top line is added and the path
         ' joins the arcs directly.
         If (Me.Text.Length = 0) Then
-            graphicsPath.AddLine(roundSize, borderPath.Y, (borderPath.Width - roundSize), borderPath.Y)
-        ElseIf (Me._captionRect.Right < ((borderPath.Width - roundSize) - 5)) Then
-            graphicsPath.AddLine((Me._captionRect.Right + 5), borderPath.Y, (borderPath.Width - roundSize), borderPath.Y)
+            graphicsPath.AddLine(roundSize, borderRect.Y, (borderRect.Width - roundSize), borderRect.Y)
+        ElseIf (Me._captionRect.Right < ((borderRect.Width - roundSize) - 5)) Then
+            graphicsPath.AddLine((Me._captionRect.Right + 5), borderRect.Y, (borderRect.Width - roundSize), borderRect.Y)
         End If
         ' A corner that is not rounded gets a 1-pixel arc and draws square. Rounded corners use a
         ' diameter of twice the radius, e.g. 10 for radius 5.
@@ -294,15 +294,15 @@ Public NotInheritable Class GradientPanel
         Else
             arcSize = 1
         End If
-        graphicsPath.AddArc(((borderPath.Width - arcSize)), borderPath.Y, arcSize, arcSize, 270.0!, 90.0!)
+        graphicsPath.AddArc(((borderRect.Width - arcSize)), borderRect.Y, arcSize, arcSize, 270.0!, 90.0!)
         If ((Me._roundedCorners And RoundedCorners2.BottomRight) <> 0) Then
             arcSize = (roundSize * 2)
         Else
             arcSize = 1
         End If
-        ' Bottom arcs are placed from the client height, since borderPath.Height is a height, not
+        ' Bottom arcs are placed from the client height, since borderRect.Height is a height, not
         ' a bottom coordinate, once the caption offsets Y.
-        graphicsPath.AddArc(((borderPath.Width - arcSize)), ((Me.ClientRectangle.Height - arcSize) - 1), arcSize, arcSize, 0, 90.0!)
+        graphicsPath.AddArc(((borderRect.Width - arcSize)), ((Me.ClientRectangle.Height - arcSize) - 1), arcSize, arcSize, 0, 90.0!)
         If ((Me._roundedCorners And RoundedCorners2.BottomLeft) <> 0) Then
             arcSize = (roundSize * 2)
         Else
@@ -314,7 +314,7 @@ Public NotInheritable Class GradientPanel
         Else
             arcSize = 1
         End If
-        graphicsPath.AddArc(0, borderPath.Y, arcSize, arcSize, 180.0!, 90.0!)
+        graphicsPath.AddArc(0, borderRect.Y, arcSize, arcSize, 180.0!, 90.0!)
         Return graphicsPath
     End Function
 
@@ -380,19 +380,19 @@ Public NotInheritable Class GradientPanel
     ''' </summary>
     Private Sub CalculateLayout()
         Dim size As Size
-        Dim num As Integer
+        Dim inset As Integer
         Me._bodyRect = Me.ClientRectangle
         If (MyBase.Text.Length > 0) Then
             size = TextRenderer.MeasureText(Me.Text, Me.Font, Me.ClientSize, (TextFormatFlags.SingleLine Or TextFormatFlags.EndEllipsis))
             ' The caption starts at the arc radius when the top-left corner is rounded, so the
-            ' text clears the curve; otherwise num stays 0.
+            ' text clears the curve; otherwise inset stays 0.
             If ((Me._roundedCorners And RoundedCorners2.TopLeft) <> 0) Then
-                num = Me.ArcRadius
+                inset = Me.ArcRadius
             End If
-            Me._captionRect.X = num
+            Me._captionRect.X = inset
             Me._captionRect.Y = 0
-            If (size.Width > (Me._bodyRect.Width - num * 2)) Then
-                Me._captionRect.Width = (Me._bodyRect.Width - num * 2)
+            If (size.Width > (Me._bodyRect.Width - inset * 2)) Then
+                Me._captionRect.Width = (Me._bodyRect.Width - inset * 2)
             Else
                 Me._captionRect.Width = size.Width
             End If
