@@ -13,11 +13,11 @@ Public Class ControlArranger
 #Region "Extend Property Functions"
     Private Structure ArrangeEntry
         Dim GroupIndex As Integer
-        Dim Offset As Integer
+        Dim Order As Integer
 
-        Sub New(ByVal indexValue As Integer, ByVal offsetValue As Integer)
+        Sub New(ByVal indexValue As Integer, ByVal orderValue As Integer)
             GroupIndex = indexValue
-            Offset = offsetValue
+            Order = orderValue
         End Sub
     End Structure
 
@@ -61,7 +61,7 @@ Public Class ControlArranger
         Else
             If entries.ContainsKey(target) Then
                 Dim oldIndex As Integer = entries(target).GroupIndex
-                Dim entry As ArrangeEntry = New ArrangeEntry(value, entries(target).Offset)
+                Dim entry As ArrangeEntry = New ArrangeEntry(value, entries(target).Order)
                 entries(target) = entry
 
                 If oldIndex = 0 Then
@@ -86,7 +86,7 @@ Public Class ControlArranger
     <DefaultValue(0)> _
     Public Function GetArrangeGroup(ByVal target As Control) As Integer
         If entries.ContainsKey(target) Then
-            Return entries(target).Offset
+            Return entries(target).Order
         End If
 
         Return 0
@@ -128,7 +128,7 @@ Public Class ControlArranger
             ' An equal ArrangeGroup shares a line: the control copies the previous one's Top in a
             ' vertical layout, or its Left otherwise. The next different value is placed after the
             ' last of these.
-            If currentEntry.Offset = previousEntry.Offset Then
+            If currentEntry.Order = previousEntry.Order Then
                 If verticalLayout Then
                     current.Location = New Point(current.Left, previous.Top)
                 Else
@@ -149,33 +149,32 @@ Public Class ControlArranger
     ''' <param name="reference">Thông tin sắp xếp</param>
     ''' <returns>Danh sách thứ tự</returns>
     Private Function GetOrderedControls(ByVal reference As ArrangeEntry) As Control()
-        Dim list As New List(Of Control)
-        Dim list2 As New List(Of Integer)
+        Dim controls As New List(Of Control)
+        Dim orders As New List(Of Integer)
 
         For Each item As KeyValuePair(Of Control, ArrangeEntry) In entries
             If item.Value.GroupIndex <> reference.GroupIndex Then
                 Continue For
             End If
-            If item.Value.Offset < reference.Offset Then
+            If item.Value.Order < reference.Order Then
                 Continue For
             End If
-            Dim num As Integer = 0
+            Dim position As Integer = 0
 
             ' This is an insertion sort on ArrangeGroup. A control goes before the first one whose
             ' value is equal or higher, so equal values come out in reverse dictionary order.
-            Dim num2 As Integer = list2.Count
-            While num < num2
-                If item.Value.Offset <= list2(num) Then
+            While position < orders.Count
+                If item.Value.Order <= orders(position) Then
                     Exit While
                 End If
-                num += 1
+                position += 1
             End While
 
-            list.Insert(num, item.Key)
-            list2.Insert(num, item.Value.Offset)
+            controls.Insert(position, item.Key)
+            orders.Insert(position, item.Value.Order)
         Next
 
-        Return list.ToArray()
+        Return controls.ToArray()
     End Function
 
     Public Property ArrangeVertically() As Boolean
