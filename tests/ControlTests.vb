@@ -421,9 +421,9 @@ Public Class ControlTests
             Assert.Equal(Color.Lime.ToArgb(), CType(copy.SetPart(ButtonSkin.SkinPart.Top), Bitmap).GetPixel(10, 10).ToArgb())
         End Using
         ' Preloaded styles are shared, Section builds a new one; None gives nothing.
-        Assert.Same(ButtonSkin.Preloaded(ButtonSkin.SkinPreset.Style2), ButtonSkin.Preloaded(ButtonSkin.SkinPreset.Style2))
-        Using fresh As ButtonSkin = ButtonSkin.Section(ButtonSkin.SkinPreset.Style2)
-            Assert.NotSame(ButtonSkin.Preloaded(ButtonSkin.SkinPreset.Style2), fresh)
+        Assert.Same(ButtonSkin.Preloaded(ButtonSkin.SkinPreset.Green), ButtonSkin.Preloaded(ButtonSkin.SkinPreset.Green))
+        Using fresh As ButtonSkin = ButtonSkin.Section(ButtonSkin.SkinPreset.Green)
+            Assert.NotSame(ButtonSkin.Preloaded(ButtonSkin.SkinPreset.Green), fresh)
         End Using
         Assert.Null(ButtonSkin.Preloaded(ButtonSkin.SkinPreset.None))
     End Sub

@@ -47,9 +47,9 @@ Public NotInheritable Class ButtonSkin
         ''' None makes Preloaded and Section return Nothing.
         ''' </summary>
         None = 0
-        Style1 = 1
-        Style2 = 2
-        Style3 = 3
+        Blue = 1
+        Green = 2
+        Office = 3
     End Enum
 #End Region
 
@@ -108,7 +108,7 @@ Public NotInheritable Class ButtonSkin
         'Các góc dùng lại các chỉ số trên.
         Me._topLeftIndex = centerIndex
         ' With this constructor, the corners reuse the other indices in the order center, left,
-        ' right, center. For Style1 (center 3, left 1, right 2), that gives top-left 3, top-right
+        ' right, center. For Blue (center 3, left 1, right 2), that gives top-left 3, top-right
         ' 1, bottom-left 2 and bottom-right 3.
         Me._topRightIndex = leftIndex
         Me._bottomLeftIndex = rightIndex
@@ -152,7 +152,7 @@ Public NotInheritable Class ButtonSkin
 
 
     'Khai báo các đối tượng Static, để nhận Preloaded.
-    Private Shared _style1, _style2, _style3 As ButtonSkin
+    Private Shared _blue, _green, _office As ButtonSkin
 
     ''' <summary>
     ''' Truy xuất đối tượng Static và là Preloaded của <see cref="ButtonSkin"/>.
@@ -162,20 +162,20 @@ Public NotInheritable Class ButtonSkin
     Public Shared ReadOnly Property Preloaded(ByVal preset As SkinPreset) As ButtonSkin
         Get
             Select Case preset
-                Case SkinPreset.Style1
+                Case SkinPreset.Blue
                     ' Each style is built once, on first request, and the same instance is
                     ' returned afterwards. Every caller shares it, so disposing it or calling
                     ' RenderParts on it affects all of them.
-                    If _style1 Is Nothing Then _style1 = New ButtonSkin(Resources2.ButtonBlueImage, 5, 3, 3, 0, 4, 1, 2)
-                    Return _style1
+                    If _blue Is Nothing Then _blue = New ButtonSkin(Resources2.ButtonBlueImage, 5, 3, 3, 0, 4, 1, 2)
+                    Return _blue
 
-                Case SkinPreset.Style2
-                    If _style2 Is Nothing Then _style2 = New ButtonSkin(Resources2.ButtonGreenImage, 5, 3, 3, 4, 1, 2, 0)
-                    Return _style2
+                Case SkinPreset.Green
+                    If _green Is Nothing Then _green = New ButtonSkin(Resources2.ButtonGreenImage, 5, 3, 3, 4, 1, 2, 0)
+                    Return _green
 
-                Case SkinPreset.Style3
-                    If _style3 Is Nothing Then _style3 = New ButtonSkin(Resources2.ButtonOfficeImage, 5, 2, 0, 3, 3, 1, 2)
-                    Return _style3
+                Case SkinPreset.Office
+                    If _office Is Nothing Then _office = New ButtonSkin(Resources2.ButtonOfficeImage, 5, 2, 0, 3, 3, 1, 2)
+                    Return _office
 
                 Case Else
                     Return Nothing
@@ -193,16 +193,16 @@ Public NotInheritable Class ButtonSkin
     ''' <returns>Đối tượng cụ thể.</returns>
     Public Shared Function Section(ByVal preset As SkinPreset) As ButtonSkin
         Select Case preset
-            Case SkinPreset.Style1
+            Case SkinPreset.Blue
                 ' Unlike Preloaded, every call builds a new instance, and the caller owns it.
                 ' Argument order: image, button count, corner size, then the center, top, bottom,
                 ' left and right indices.
                 Return New ButtonSkin(Resources2.ButtonBlueImage, 5, 3, 3, 0, 4, 1, 2)
 
-            Case SkinPreset.Style2
+            Case SkinPreset.Green
                 Return New ButtonSkin(Resources2.ButtonGreenImage, 5, 3, 3, 4, 1, 2, 0)
 
-            Case SkinPreset.Style3
+            Case SkinPreset.Office
                 Return New ButtonSkin(Resources2.ButtonOfficeImage, 5, 2, 0, 3, 3, 1, 2)
 
             Case Else

@@ -23,7 +23,7 @@ Public NotInheritable Class CheckableTreeView
         MyBase.ShowPlusMinus = False
         MyBase.ShowLines = False
         MyBase.FullRowSelect = True
-        Me._skin = ButtonSkin.Preloaded(ButtonSkin.SkinPreset.Style1)
+        Me._skin = ButtonSkin.Preloaded(ButtonSkin.SkinPreset.Blue)
     End Sub
 
     Public Function GetNodeStyle(ByVal node As TreeNode) As CheckableTreeView.NodeStyle
