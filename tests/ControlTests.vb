@@ -395,13 +395,13 @@ Public Class ControlTests
                 Assert.Equal(Color.Cyan.ToArgb(), canvas.GetPixel(50, 20).ToArgb())
             End Using
             ' The short constructor gives the corners the center, left, right and center bands.
-            Assert.Equal(Color.Red.ToArgb(), CType(skin.SetPart(ButtonSkin.SkinPart.TopLeft), Bitmap).GetPixel(10, 10).ToArgb())
-            Assert.Equal(Color.Yellow.ToArgb(), CType(skin.SetPart(ButtonSkin.SkinPart.TopRight), Bitmap).GetPixel(10, 10).ToArgb())
-            Assert.Equal(Color.Cyan.ToArgb(), CType(skin.SetPart(ButtonSkin.SkinPart.BottomLeft), Bitmap).GetPixel(10, 10).ToArgb())
+            Assert.Equal(Color.Red.ToArgb(), CType(skin.Parts(ButtonSkin.SkinPart.TopLeft), Bitmap).GetPixel(10, 10).ToArgb())
+            Assert.Equal(Color.Yellow.ToArgb(), CType(skin.Parts(ButtonSkin.SkinPart.TopRight), Bitmap).GetPixel(10, 10).ToArgb())
+            Assert.Equal(Color.Cyan.ToArgb(), CType(skin.Parts(ButtonSkin.SkinPart.BottomLeft), Bitmap).GetPixel(10, 10).ToArgb())
 
             ' RenderParts pre-stretches every part; drawing at that size copies it as is.
             skin.RenderParts(New Size(60, 30))
-            Assert.Equal(New Size(60, 30), skin.SetPart(ButtonSkin.SkinPart.Center).Size)
+            Assert.Equal(New Size(60, 30), skin.Parts(ButtonSkin.SkinPart.Center).Size)
             Using canvas As New Bitmap(60, 30), g As Graphics = Graphics.FromImage(canvas)
                 skin.DrawStretched(g, New Rectangle(0, 0, 60, 30), ButtonSkin.SkinPart.Center)
                 Assert.Equal(Color.Black.ToArgb(), canvas.GetPixel(2, 2).ToArgb())
@@ -414,15 +414,15 @@ Public Class ControlTests
             skin.ButtonCount = 10
             Assert.Equal(New Size(20, 10), skin.PartSize)
             skin.SourceImage = Nothing
-            Assert.Null(skin.SetPart(ButtonSkin.SkinPart.Top))
+            Assert.Null(skin.Parts(ButtonSkin.SkinPart.Top))
             Assert.Equal(2, changes)
             Assert.Throws(Of ArgumentException)(Sub() skin.ButtonCount = 0)
             Dim copy As ButtonSkin = CType(New ButtonSkin(strip, 5, 3, 0, 1, 2, 3, 4).Clone(), ButtonSkin)
-            Assert.Equal(Color.Lime.ToArgb(), CType(copy.SetPart(ButtonSkin.SkinPart.Top), Bitmap).GetPixel(10, 10).ToArgb())
+            Assert.Equal(Color.Lime.ToArgb(), CType(copy.Parts(ButtonSkin.SkinPart.Top), Bitmap).GetPixel(10, 10).ToArgb())
         End Using
-        ' Preloaded styles are shared, Section builds a new one; None gives nothing.
+        ' Preloaded styles are shared, Create builds a new one; None gives nothing.
         Assert.Same(ButtonSkin.Preloaded(ButtonSkin.SkinPreset.Green), ButtonSkin.Preloaded(ButtonSkin.SkinPreset.Green))
-        Using fresh As ButtonSkin = ButtonSkin.Section(ButtonSkin.SkinPreset.Green)
+        Using fresh As ButtonSkin = ButtonSkin.Create(ButtonSkin.SkinPreset.Green)
             Assert.NotSame(ButtonSkin.Preloaded(ButtonSkin.SkinPreset.Green), fresh)
         End Using
         Assert.Null(ButtonSkin.Preloaded(ButtonSkin.SkinPreset.None))
@@ -435,12 +435,12 @@ Public Class ControlTests
             skin.SourceImage = strip
             Assert.Equal(New Size(20, 20), skin.PartSize)
             skin.TopIndex = 2
-            Assert.Equal(Color.Blue.ToArgb(), CType(skin.SetPart(ButtonSkin.SkinPart.Top), Bitmap).GetPixel(10, 10).ToArgb())
+            Assert.Equal(Color.Blue.ToArgb(), CType(skin.Parts(ButtonSkin.SkinPart.Top), Bitmap).GetPixel(10, 10).ToArgb())
             ' Fewer bands than an assigned index leave that part empty.
             skin.ButtonCount = 2
-            Assert.Null(skin.SetPart(ButtonSkin.SkinPart.Top))
+            Assert.Null(skin.Parts(ButtonSkin.SkinPart.Top))
             skin.TopIndex = 1
-            Dim old As Image = skin.SetPart(ButtonSkin.SkinPart.Top)
+            Dim old As Image = skin.Parts(ButtonSkin.SkinPart.Top)
             skin.RenderParts(New Size(30, 30))
             Assert.Throws(Of ArgumentException)(Function() old.Width)
         End Using

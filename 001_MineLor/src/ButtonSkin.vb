@@ -44,7 +44,7 @@ Public NotInheritable Class ButtonSkin
     ''' </summary>
     Public Enum SkinPreset As Integer
         ''' <summary>
-        ''' None makes Preloaded and Section return Nothing.
+        ''' None makes Preloaded and Create return Nothing.
         ''' </summary>
         None = 0
         Blue = 1
@@ -191,7 +191,7 @@ Public NotInheritable Class ButtonSkin
     ''' </summary>
     ''' <param name="preset">Đối tượng sẽ trả về.</param>
     ''' <returns>Đối tượng cụ thể.</returns>
-    Public Shared Function Section(ByVal preset As SkinPreset) As ButtonSkin
+    Public Shared Function Create(ByVal preset As SkinPreset) As ButtonSkin
         Select Case preset
             Case SkinPreset.Blue
                 ' Unlike Preloaded, every call builds a new instance, and the caller owns it.
@@ -273,32 +273,32 @@ Public NotInheritable Class ButtonSkin
 
         'Gán các nút cho từng phần.
         If Me._topIndex > -1 AndAlso Me._topIndex < buttons.Count Then
-            Me.SetPart(SkinPart.Top) = buttons(Me._topIndex)
+            Me.Parts(SkinPart.Top) = buttons(Me._topIndex)
         End If
         If Me._bottomIndex > -1 AndAlso Me._bottomIndex < buttons.Count Then
-            Me.SetPart(SkinPart.Bottom) = buttons(Me._bottomIndex)
+            Me.Parts(SkinPart.Bottom) = buttons(Me._bottomIndex)
         End If
         If Me._leftIndex > -1 AndAlso Me._leftIndex < buttons.Count Then
-            Me.SetPart(SkinPart.Left) = buttons(Me._leftIndex)
+            Me.Parts(SkinPart.Left) = buttons(Me._leftIndex)
         End If
         If Me._rightIndex > -1 AndAlso Me._rightIndex < buttons.Count Then
-            Me.SetPart(SkinPart.Right) = buttons(Me._rightIndex)
+            Me.Parts(SkinPart.Right) = buttons(Me._rightIndex)
         End If
 
         If Me._centerIndex > -1 AndAlso Me._centerIndex < buttons.Count Then
-            Me.SetPart(SkinPart.Center) = buttons(Me._centerIndex)
+            Me.Parts(SkinPart.Center) = buttons(Me._centerIndex)
         End If
         If Me._topLeftIndex > -1 AndAlso Me._topLeftIndex < buttons.Count Then
-            Me.SetPart(SkinPart.TopLeft) = buttons(Me._topLeftIndex)
+            Me.Parts(SkinPart.TopLeft) = buttons(Me._topLeftIndex)
         End If
         If Me._topRightIndex > -1 AndAlso Me._topRightIndex < buttons.Count Then
-            Me.SetPart(SkinPart.TopRight) = buttons(Me._topRightIndex)
+            Me.Parts(SkinPart.TopRight) = buttons(Me._topRightIndex)
         End If
         If Me._bottomLeftIndex > -1 AndAlso Me._bottomLeftIndex < buttons.Count Then
-            Me.SetPart(SkinPart.BottomLeft) = buttons(Me._bottomLeftIndex)
+            Me.Parts(SkinPart.BottomLeft) = buttons(Me._bottomLeftIndex)
         End If
         If Me._bottomRightIndex > -1 AndAlso Me._bottomRightIndex < buttons.Count Then
-            Me.SetPart(SkinPart.BottomRight) = buttons(Me._bottomRightIndex)
+            Me.Parts(SkinPart.BottomRight) = buttons(Me._bottomRightIndex)
         End If
 
         ' PartSize is the size of one band, whichever parts have a band assigned.
@@ -325,7 +325,7 @@ Public NotInheritable Class ButtonSkin
             Using canvas As Graphics = Graphics.FromImage(bitmap)
                 Me.DrawStretched(canvas, New Rectangle(0, 0, width, height), part)
                 'Lưu trữ nó lại.
-                Me.SetPart(part) = bitmap
+                Me.Parts(part) = bitmap
             End Using
         Next
         ' The replaced parts are freed once all are drawn, since several parts can share a band.
@@ -524,7 +524,7 @@ Public NotInheritable Class ButtonSkin
     ''' <param name="bounds">Vùng được vẽ ra.</param>
     ''' <param name="part">Phần sẽ được vẽ.</param>
     Public Sub DrawStretched(ByVal g As Graphics, ByVal bounds As Rectangle, ByVal part As SkinPart)
-        Dim partImage = Me.SetPart(part)
+        Dim partImage = Me.Parts(part)
         If partImage Is Nothing Then
             Return
         End If
@@ -581,7 +581,7 @@ Public NotInheritable Class ButtonSkin
     ''' <param name="bounds">Vùng được vẽ ra.</param>
     ''' <param name="part">Phần sẽ được vẽ.</param>
     Public Sub DrawPart(ByVal g As Graphics, ByVal bounds As Rectangle, ByVal part As SkinPart)
-        Dim partImage = Me.SetPart(part)
+        Dim partImage = Me.Parts(part)
         If partImage Is Nothing Then
             Return
         End If
@@ -599,7 +599,7 @@ Public NotInheritable Class ButtonSkin
     ''' Truy xuất hoặc gán hình ảnh của một phần.
     ''' </summary>
     ''' <param name="part">Phần cần truy xuất.</param>
-    Public Property SetPart(ByVal part As SkinPart) As Image
+    Public Property Parts(ByVal part As SkinPart) As Image
         Get
             ' Parts are indexed by the integer value of SkinPart. The stored image is later
             ' disposed by SplitImage, RenderParts and Dispose, so an image assigned here becomes
