@@ -631,11 +631,8 @@ Public NotInheritable Class ButtonSkin
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
         ' Only the sliced parts are disposed. The source image is left to whoever supplied it.
         If disposing = True AndAlso Me._parts IsNot Nothing Then
-            Dim partImage As IDisposable
             For Each part As Image In Me._parts
-                partImage = part
-                If partImage IsNot Nothing Then partImage.Dispose()
-                partImage = Nothing
+                If part IsNot Nothing Then part.Dispose()
             Next
             Me._parts = Nothing
         End If
