@@ -23,14 +23,14 @@ Public Class InfoIcon
     End Enum
 
 
-    Private _themeid As DisplayMode = DisplayMode.Information
+    Private _iconKind As DisplayMode = DisplayMode.Information
     ''' <summary>
     ''' The initial image matches the initial kind, Information.
     ''' </summary>
-    Private _img As Image = GetThemeImage(_themeid)
+    Private _img As Image = GetKindImage(_iconKind)
 
-    Private Shared Function GetThemeImage(ByVal tid As DisplayMode) As Image
-        Select Case tid
+    Private Shared Function GetKindImage(ByVal kind As DisplayMode) As Image
+        Select Case kind
             Case DisplayMode.Information
                 Return Resources2.InformationImage
             Case DisplayMode.Help
@@ -65,14 +65,14 @@ Public Class InfoIcon
 
     Public Property IconKind() As DisplayMode
         Get
-            Return Me._themeid
+            Return Me._iconKind
         End Get
         Set(ByVal value As DisplayMode)
             ' The image is reloaded and the icon repainted only when the kind actually changes.
-            Dim toRepaint As Boolean = _themeid <> value
-            _themeid = value
+            Dim toRepaint As Boolean = _iconKind <> value
+            _iconKind = value
             If toRepaint Then
-                Me._img = GetThemeImage(_themeid)
+                Me._img = GetKindImage(_iconKind)
                 Me.Invalidate()
             End If
         End Set
