@@ -154,7 +154,7 @@ Public NotInheritable Class PatternHelperButton
         ctxExpression.Show(Me, Me.Width, 0)
     End Sub
 
-    Private Sub ctxExpression_Click(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles ctxExpression.ItemClicked
+    Private Sub ctxExpression_ItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles ctxExpression.ItemClicked
         Dim vExpr As String = e.ClickedItem.Tag
         ' Separators carry no Tag, so clicking one pastes nothing and raises no event.
         If String.IsNullOrEmpty(vExpr) Then Return
@@ -170,9 +170,9 @@ Public NotInheritable Class PatternHelperButton
             If vOff > -1 Then
                 ' Read before Paste, which replaces the selection and moves the caret past the
                 ' inserted text.
-                Dim vValue As Integer = targetTextBoxValue.SelectionStart
+                Dim selectionStart As Integer = targetTextBoxValue.SelectionStart
                 targetTextBoxValue.Paste(vExpr)
-                targetTextBoxValue.SelectionStart = vValue + vOff
+                targetTextBoxValue.SelectionStart = selectionStart + vOff
             Else : targetTextBoxValue.Paste(vExpr)
             End If
 
