@@ -18,7 +18,7 @@ Public NotInheritable Class GradientHeader
     ''' This one StringFormat holds both TextAlignment and LineAlignment and is used when the text
     ''' is drawn.
     ''' </summary>
-    Private _extraStyle As StringFormat = New StringFormat()
+    Private _textFormat As StringFormat = New StringFormat()
 
     Private _gradientColor1 As Color = Color.FromArgb(88, 134, 213)
 
@@ -30,20 +30,20 @@ Public NotInheritable Class GradientHeader
 
     Public Property TextAlignment() As StringAlignment
         Get
-            Return _extraStyle.Alignment
+            Return _textFormat.Alignment
         End Get
         Set(ByVal value As StringAlignment)
-            _extraStyle.Alignment = value
+            _textFormat.Alignment = value
             Me.Invalidate()
         End Set
     End Property
 
     Public Property LineAlignment() As StringAlignment
         Get
-            Return _extraStyle.LineAlignment
+            Return _textFormat.LineAlignment
         End Get
         Set(ByVal value As StringAlignment)
-            _extraStyle.LineAlignment = value
+            _textFormat.LineAlignment = value
             Me.Invalidate()
         End Set
     End Property
@@ -142,7 +142,7 @@ Public NotInheritable Class GradientHeader
         ' Empty text is not drawn.
         If (Me.Text.Length > 0) Then
             Using textBrush As New SolidBrush(Me.ForeColor)
-                g.DrawString(Me.Text, Me.Font, textBrush, rect, _extraStyle)
+                g.DrawString(Me.Text, Me.Font, textBrush, rect, _textFormat)
             End Using
         End If
 
