@@ -24,7 +24,7 @@ Public NotInheritable Class ExplorerListView
         If value Then
             Me._flags = Me._flags Or flag
         Else
-            Me._flags = CType(CInt(Me._flags) And Not CInt(flag), ListViewFlags)
+            Me._flags = Me._flags And Not flag
         End If
     End Sub
 
@@ -139,10 +139,10 @@ Public NotInheritable Class ExplorerListView
     End Sub
 
     Private Sub ApplyFlags()
-        ' Does nothing before the handle exists or when AppEnvironment.WindowsVersion is below 4.
+        ' Does nothing before the handle exists or when AppEnvironment.WindowsVersion is below Win7.
         ' The mask (&H1047F) covers every ListViewFlags style, so styles left out of _flags are
         ' cleared.
-        If Me.IsHandleCreated AndAlso CInt(AppEnvironment.WindowsVersion) >= 4 Then
+        If Me.IsHandleCreated AndAlso AppEnvironment.WindowsVersion >= OsVersionLevel.Win7 Then
             NativeMethods2.SendMessage(Me.Handle, CType(4150, WindowMessage), New IntPtr(&H1047F), New IntPtr(CInt(Me._flags)))
         End If
     End Sub
