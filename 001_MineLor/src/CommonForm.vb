@@ -63,14 +63,14 @@ Partial Public Class CommonForm
     Dim backRedirect As New _
       PaletteBackInheritRedirect(New PaletteRedirect(Me.Palette))
 
-    backRedirect.Style = CType(49, PaletteBackStyle)
+    backRedirect.Style = PaletteBackStyle.PanelClient
 
     If TypeOf Me.Palette Is PaletteOffice2007Blue Then
       BackColor = ControlPaint.Light(backRedirect.GetBackColor1(PaletteState.Normal), 1.5F)
     End If
 
     Me.ForeColor = Me.Palette.GetContentShortTextColor1( _
-      CType(34, PaletteContentStyle), PaletteState.Normal)
+      PaletteContentStyle.LabelNormal, PaletteState.Normal)
   End Sub
 
   ''' <summary>
