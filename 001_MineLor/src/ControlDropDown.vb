@@ -69,7 +69,7 @@ Public Class ControlDropDown
     End Property
 #End Region
 
-#Region "deconstru"
+#Region "Constructors"
     Public Sub New()
         ' With AutoSize off, the items cannot resize the window away from the size set by
         ' HostedControl.
