@@ -63,14 +63,14 @@ Partial Public Class CommonForm
     Dim backRedirect As New _
       PaletteBackInheritRedirect(New PaletteRedirect(Me.Palette))
 
-    backRedirect.Style = PaletteBackStyle.PanelClient
+    backRedirect.Style = CType(49, PaletteBackStyle)
 
     If TypeOf Me.Palette Is PaletteOffice2007Blue Then
       BackColor = ControlPaint.Light(backRedirect.GetBackColor1(PaletteState.Normal), 1.5F)
     End If
 
     Me.ForeColor = Me.Palette.GetContentShortTextColor1( _
-      PaletteContentStyle.LabelNormal, PaletteState.Normal)
+      CType(34, PaletteContentStyle), PaletteState.Normal)
   End Sub
 
   ''' <summary>

@@ -72,7 +72,7 @@ Partial Class ProgressForm
         Me.Mover.SetMovable(Me.P, True)
         Me.P.Name = "P"
         Me.P.Size = New System.Drawing.Size(300, 125)
-        Me.P.StateCommon.ColorStyle = ComponentFactory.Krypton.Toolkit.PaletteColorStyle.Linear
+        Me.P.StateCommon.ColorStyle = CType(44, ComponentFactory.Krypton.Toolkit.PaletteColorStyle)
         Me.P.TabIndex = 3
         '
         'L
