@@ -38,16 +38,16 @@ Partial Public NotInheritable Class HoverLabel
 			NormalSize.Width = ImageSize.Width + NormalTextSize.Width + ArrowSize.Width
 			HoverSize.Width = ImageSize.Width + HoverTextSize.Width + ArrowSize.Width
 			SelectedSize.Width = ImageSize.Width + SelectedTextSize.Width + ArrowSize.Width
-			NormalSize.Height = FindValueOf(ImageSize.Height, NormalTextSize.Height, ArrowSize.Height)
-			HoverSize.Height = FindValueOf(ImageSize.Height, HoverTextSize.Height, ArrowSize.Height)
-			SelectedSize.Height = FindValueOf(ImageSize.Height, SelectedTextSize.Height, ArrowSize.Height)
+			NormalSize.Height = MaxOf(ImageSize.Height, NormalTextSize.Height, ArrowSize.Height)
+			HoverSize.Height = MaxOf(ImageSize.Height, HoverTextSize.Height, ArrowSize.Height)
+			SelectedSize.Height = MaxOf(ImageSize.Height, SelectedTextSize.Height, ArrowSize.Height)
 		End Sub
 	End Structure
 
 	''' <summary>
-	''' The c size
+	''' The arrow's height and the gap before it; the arrow is twice as wide
 	''' </summary>
-	Private Const CSize As Integer = 5
+	Private Const ArrowUnit As Integer = 5
 
 	''' <summary>
 	''' Raised when the label becomes selected
@@ -74,98 +74,98 @@ Partial Public NotInheritable Class HoverLabel
 	''' <summary>
 	''' Creates label instance. Specify text only
 	''' </summary>
-	''' <param name="text__1">target text</param>
-	Public Sub New(ByVal text__1 As String)
+	''' <param name="labelText">target text</param>
+	Public Sub New(ByVal labelText As String)
 		' Styles, transparent back colour and text alignment are set up before Text is assigned,
 		' since a text change can trigger size recalculation.
 		Me.New()
 
-		Text = text__1
+		Text = labelText
 	End Sub
 
 	''' <summary>
 	''' Creates label instance. Specify text and leading image
 	''' </summary>
-	''' <param name="text__1">target text</param>
-	''' <param name="backImage__2">leading image</param>
-	Public Sub New(ByVal text__1 As String, ByVal backImage__2 As Image)
+	''' <param name="labelText">target text</param>
+	''' <param name="image">leading image</param>
+	Public Sub New(ByVal labelText As String, ByVal image As Image)
 		Me.New()
 
-		LeadingImage = backImage__2
-		Text = text__1
+		LeadingImage = image
+		Text = labelText
 	End Sub
 #End Region
 
 #Region "Fields"
 	''' <summary>
-	''' The c state
+	''' The current state
 	''' </summary>
-	Private _stateC As LinkState
+	Private _state As LinkState
 
 	''' <summary>
 	''' The font in the hover state
 	''' </summary>
-	Private _IdleFontC As New Font("Tahoma", 8.25F, FontStyle.Underline, GraphicsUnit.Point)
+	Private _hoverFont As New Font("Tahoma", 8.25F, FontStyle.Underline, GraphicsUnit.Point)
 
 	''' <summary>
 	''' The font in the selected state
 	''' </summary>
-	Private _activeFontC As New Font("Tahoma", 8.25F, FontStyle.Bold, GraphicsUnit.Point)
+	Private _selectedFont As New Font("Tahoma", 8.25F, FontStyle.Bold, GraphicsUnit.Point)
 
 	''' <summary>
 	''' The text colour in the hover state
 	''' </summary>
-	Private _mouserEnterBackC As Color = Color.CornflowerBlue
+	Private _hoverColor As Color = Color.CornflowerBlue
 
 	''' <summary>
 	''' The text colour in the selected state
 	''' </summary>
-	Private _activeBackValueC As Color = Color.RoyalBlue
+	Private _selectedColor As Color = Color.RoyalBlue
 
 	''' <summary>
-	''' The _idle brush C
+	''' The text brush in the normal state
 	''' </summary>
-	Private _idleBrushC As Brush = New SolidBrush(ForeColor)
+	Private _normalBrush As Brush = New SolidBrush(ForeColor)
 
 	''' <summary>
-	''' The _mouse enter brush C
+	''' The text brush in the hover state
 	''' </summary>
-	Private _mouseEnterBrushC As Brush = New SolidBrush(_mouserEnterBackC)
+	Private _hoverBrush As Brush = New SolidBrush(_hoverColor)
 
 	''' <summary>
-	''' The _active brush C
+	''' The text brush in the selected state
 	''' </summary>
-	Private _activeBrushC As Brush = New SolidBrush(_activeBackValueC)
+	Private _selectedBrush As Brush = New SolidBrush(_selectedColor)
 
 	''' <summary>
-	''' The _text format C
+	''' The text format
 	''' </summary>
 	Private _textFormat As New StringFormat()
 
 	''' <summary>
 	''' The leading image and its disabled form
 	''' </summary>
-	Private _backImageC, _disable As Image
+	Private _leadingImage, _disabledImage As Image
 
 	''' <summary>
 	''' The size of the arrow area
 	''' </summary>
-	Private Shared _textrectC As Size
+	Private Shared _arrowTriangleSize As Size
 
 	''' <summary>
-	''' The _auto size C
+	''' Whether the size follows the content
 	''' </summary>
-	Private _autoSizeC As Boolean = True
+	Private _autoSize As Boolean = True
 
 	''' <summary>
 	''' Whether a click selects the label
 	''' </summary>
-	Private _cancelActiveC As Boolean = True
+	Private _clickable As Boolean = True
 
 	''' <summary>
 	''' The sizes of the label parts
 	''' </summary>
-	Private _sizeC As LayoutMetrics
+	Private _metrics As LayoutMetrics
 #End Region
 
 #Region "Properties"
@@ -175,17 +175,17 @@ Partial Public NotInheritable Class HoverLabel
 	''' <value>The state.</value>
 	Public Property State() As LinkState
 		Get
-			Return _stateC
+			Return _state
 		End Get
 		Set(ByVal v As LinkState)
-			If _stateC = v Then
+			If _state = v Then
 				Return
 			End If
-			_stateC = v
+			_state = v
 			' With AutoSize on, the size is switched before repainting, so the label width follows
 			' the state, since the hover and selected fonts can measure wider than the normal one.
-			If _autoSizeC Then
-				RecalculateToFitScroll()
+			If _autoSize Then
+				ApplyStateSize()
 			End If
 			Invalidate()
 			' StateChanged fires only on entering Selected. Moving to Hover or Normal raises
@@ -203,11 +203,11 @@ Partial Public NotInheritable Class HoverLabel
 	''' <value>The underline font.</value>
 	Public Property UnderlineFont() As Font
 		Get
-			Return _IdleFontC
+			Return _hoverFont
 		End Get
 		Set(ByVal value As Font)
-			_IdleFontC = value
-			If _autoSizeC Then
+			_hoverFont = value
+			If _autoSize Then
 				RecalculateSize()
 			End If
 		End Set
@@ -219,11 +219,11 @@ Partial Public NotInheritable Class HoverLabel
 	''' <value>The bold font.</value>
 	Public Property BoldFont() As Font
 		Get
-			Return _activeFontC
+			Return _selectedFont
 		End Get
 		Set(ByVal value As Font)
-			_activeFontC = value
-			If _autoSizeC Then
+			_selectedFont = value
+			If _autoSize Then
 				RecalculateSize()
 			End If
 		End Set
@@ -235,12 +235,12 @@ Partial Public NotInheritable Class HoverLabel
 	''' <value>The hover colour.</value>
 	Public Property HoverColor() As Color
 		Get
-			Return _mouserEnterBackC
+			Return _hoverColor
 		End Get
 		Set(ByVal value As Color)
-			_mouseEnterBrushC = New SolidBrush(value)
-			_mouserEnterBackC = value
-			If _autoSizeC Then
+			_hoverBrush = New SolidBrush(value)
+			_hoverColor = value
+			If _autoSize Then
 				RecalculateSize()
 			End If
 			Invalidate()
@@ -253,12 +253,12 @@ Partial Public NotInheritable Class HoverLabel
 	''' <value>The selected colour.</value>
 	Public Property SelectedColor() As Color
 		Get
-			Return _activeBackValueC
+			Return _selectedColor
 		End Get
 		Set(ByVal value As Color)
-			_activeBrushC = New SolidBrush(value)
-			_activeBackValueC = value
-			If _autoSizeC Then
+			_selectedBrush = New SolidBrush(value)
+			_selectedColor = value
+			If _autoSize Then
 				RecalculateSize()
 			End If
 			Invalidate()
@@ -271,20 +271,20 @@ Partial Public NotInheritable Class HoverLabel
 	''' <value>The leading image.</value>
 	Public Property LeadingImage() As Image
 		Get
-			Return _backImageC
+			Return _leadingImage
 		End Get
 		Set(ByVal value As Image)
-			_backImageC = value
+			_leadingImage = value
 
-			If _backImageC Is Nothing Then
-				_disable = Nothing
+			If _leadingImage Is Nothing Then
+				_disabledImage = Nothing
 			Else
 				' The greyed copy is built once here and used by OnPaint while the control is
 				' disabled. Clearing the image clears the copy too.
-				_disable = ToolStripRenderer.CreateDisabledImage(_backImageC)
+				_disabledImage = ToolStripRenderer.CreateDisabledImage(_leadingImage)
 			End If
 
-			If _autoSizeC Then
+			If _autoSize Then
 				RecalculateSize()
 			End If
 
@@ -300,11 +300,11 @@ Partial Public NotInheritable Class HoverLabel
 	''' </value>
 	Public Overrides Property AutoSize() As Boolean
 		Get
-			Return _autoSizeC
+			Return _autoSize
 		End Get
 		Set(ByVal v As Boolean)
-			_autoSizeC = v
-			If _autoSizeC Then
+			_autoSize = v
+			If _autoSize Then
 				RecalculateSize()
 			End If
 		End Set
@@ -315,10 +315,10 @@ Partial Public NotInheritable Class HoverLabel
 	''' </summary>
 	Public Property Clickable() As Boolean
 		Get
-			Return _cancelActiveC
+			Return _clickable
 		End Get
 		Set(ByVal value As Boolean)
-			_cancelActiveC = value
+			_clickable = value
 		End Set
 	End Property
 
@@ -343,7 +343,7 @@ Partial Public NotInheritable Class HoverLabel
 	''' </summary>
 	''' <param name="e">An <see cref="T:System.EventArgs" /> that contains the event data.</param>
 	Protected Overrides Sub OnFontChanged(ByVal e As EventArgs)
-		If _autoSizeC Then
+		If _autoSize Then
 			RecalculateSize()
 		End If
 
@@ -357,7 +357,7 @@ Partial Public NotInheritable Class HoverLabel
 	Protected Overrides Sub OnForeColorChanged(ByVal e As EventArgs)
 		' The normal-state brush follows ForeColor. The hover and selected brushes change only
 		' through their own colour properties.
-		_idleBrushC = New SolidBrush(ForeColor)
+		_normalBrush = New SolidBrush(ForeColor)
 
 		MyBase.OnForeColorChanged(e)
 	End Sub
@@ -367,7 +367,7 @@ Partial Public NotInheritable Class HoverLabel
 	''' </summary>
 	''' <param name="e">An <see cref="T:System.EventArgs" /> that contains the event data.</param>
 	Protected Overrides Sub OnTextChanged(ByVal e As EventArgs)
-		If _autoSizeC Then
+		If _autoSize Then
 			RecalculateSize()
 		End If
 
@@ -381,7 +381,7 @@ Partial Public NotInheritable Class HoverLabel
 	Protected Overrides Sub OnClick(ByVal e As EventArgs)
 		' Selecting comes before the menu check, so a click in the arrow strip still selects the
 		' label when Clickable is on.
-		If _cancelActiveC Then
+		If _clickable Then
 			State = LinkState.Selected
 		End If
 
@@ -396,8 +396,8 @@ Partial Public NotInheritable Class HoverLabel
 			' The menu opens only for clicks in the arrow strip at the right edge. With
 			' HoverSize.Width 90 and an arrow width of 10, clicks at X 78 or more show it. Such a
 			' click returns before MyBase.OnClick, so no Click event is raised. The hover width is
-			' used whatever the current state, and _textrectC is shared by all labels.
-			If clickPoint.X >= _sizeC.HoverSize.Width - _textrectC.Width - 2 Then
+			' used whatever the current state, and _arrowTriangleSize is shared by all labels.
+			If clickPoint.X >= _metrics.HoverSize.Width - _arrowTriangleSize.Width - 2 Then
 				ContextMenuStrip.Show(Me, clickPoint)
 				Return
 			End If
@@ -414,7 +414,7 @@ Partial Public NotInheritable Class HoverLabel
 		' A selected label ignores hover and keeps its state and cursor. It returns before the
 		' base handler, so MouseEnter is not raised for it. Within this class, only a State
 		' assignment takes a label out of Selected.
-		If _stateC = LinkState.Selected Then
+		If _state = LinkState.Selected Then
 			Return
 		End If
 
@@ -431,7 +431,7 @@ Partial Public NotInheritable Class HoverLabel
 	''' <param name="e">An <see cref="T:System.EventArgs" /> that contains the event data.</param>
 	Protected Overrides Sub OnMouseLeave(ByVal e As EventArgs)
 		' This mirrors OnMouseEnter: a selected label stays selected and MouseLeave is not raised.
-		If _stateC = LinkState.Selected Then
+		If _state = LinkState.Selected Then
 			Return
 		End If
 
@@ -447,7 +447,7 @@ Partial Public NotInheritable Class HoverLabel
 	''' </summary>
 	''' <param name="e">An <see cref="T:System.EventArgs" /> that contains the event data.</param>
 	Protected Overrides Sub OnParentChanged(ByVal e As EventArgs)
-		If _autoSizeC Then
+		If _autoSize Then
 			RecalculateSize()
 		End If
 
@@ -459,7 +459,7 @@ Partial Public NotInheritable Class HoverLabel
 	''' </summary>
 	''' <param name="e">An <see cref="T:System.EventArgs" /> that contains the event data.</param>
 	Protected Overrides Sub OnLocationChanged(ByVal e As EventArgs)
-		If _autoSizeC Then
+		If _autoSize Then
 			RecalculateSize()
 		End If
 
@@ -479,7 +479,7 @@ Partial Public NotInheritable Class HoverLabel
 	''' </summary>
 	''' <param name="e">An <see cref="T:System.EventArgs" /> that contains the event data.</param>
 	Protected Overrides Sub OnContextMenuStripChanged(ByVal e As EventArgs)
-		If _autoSizeC Then
+		If _autoSize Then
 			RecalculateSize()
 		End If
 
@@ -491,61 +491,61 @@ Partial Public NotInheritable Class HoverLabel
 	''' </summary>
 	''' <param name="e">A <see cref="T:System.Windows.Forms.PaintEventArgs" /> that contains the event data.</param>
 	Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
-		Dim hasImage As Boolean = Me._backImageC IsNot Nothing
+		Dim hasImage As Boolean = Me._leadingImage IsNot Nothing
 		Dim g As Graphics = e.Graphics
 		Dim rect As New Rectangle()
 
 		If hasImage Then
-			Dim bimage As Image = If(Enabled, _backImageC, _disable)
+			Dim bimage As Image = If(Enabled, _leadingImage, _disabledImage)
 			' The enabled state picks the original image and the disabled state the greyed copy.
 			' The image is centred with integer division, so a Height of 20 and a 16-pixel image
 			' give y = 2.
 			g.DrawImage(bimage, _
-			  0, (Height - _backImageC.Height) \ 2, _
+			  0, (Height - _leadingImage.Height) \ 2, _
 			  bimage.Width, bimage.Height)
 		End If
 
 		Dim drawFont As Font = Nothing
-		Select Case _stateC
+		Select Case _state
 
 			Case LinkState.Normal
 				drawFont = Font
 				Exit Select
 			Case LinkState.Hover
-				drawFont = _IdleFontC
+				drawFont = _hoverFont
 				Exit Select
 			Case LinkState.Selected
-				drawFont = _activeFontC
+				drawFont = _selectedFont
 				Exit Select
 		End Select
 
-		Dim ex As SolidBrush = Nothing
-		Select Case _stateC
+		Dim brush As SolidBrush = Nothing
+		Select Case _state
 			Case LinkState.Normal
 				' The brush fields are typed Brush, but every assignment in this class stores a
 				' SolidBrush, which this cast depends on.
-				ex = CType(_idleBrushC, SolidBrush)
+				brush = CType(_normalBrush, SolidBrush)
 				' Text starts right after the image in a rectangle of the measured text size, and
 				' the centred LineAlignment places it vertically inside that rectangle.
-				rect = New Rectangle(_sizeC.ImageSize.Width, 0, _sizeC.NormalTextSize.Width, _sizeC.NormalTextSize.Height)
+				rect = New Rectangle(_metrics.ImageSize.Width, 0, _metrics.NormalTextSize.Width, _metrics.NormalTextSize.Height)
 				Exit Select
 			Case LinkState.Hover
-				ex = CType(_mouseEnterBrushC, SolidBrush)
-				rect = New Rectangle(_sizeC.ImageSize.Width, 0, _sizeC.HoverTextSize.Width, _sizeC.HoverTextSize.Height)
+				brush = CType(_hoverBrush, SolidBrush)
+				rect = New Rectangle(_metrics.ImageSize.Width, 0, _metrics.HoverTextSize.Width, _metrics.HoverTextSize.Height)
 				Exit Select
 			Case LinkState.Selected
-				ex = CType(_activeBrushC, SolidBrush)
-				rect = New Rectangle(_sizeC.ImageSize.Width, 0, _sizeC.SelectedTextSize.Width, _sizeC.SelectedTextSize.Height)
+				brush = CType(_selectedBrush, SolidBrush)
+				rect = New Rectangle(_metrics.ImageSize.Width, 0, _metrics.SelectedTextSize.Width, _metrics.SelectedTextSize.Height)
 				Exit Select
 		End Select
 
-		g.DrawString(Text, drawFont, ex, rect, _textFormat)
+		g.DrawString(Text, drawFont, brush, rect, _textFormat)
 
 		If HasContextMenuStrip Then
 			' right side
 			g.DrawLine(New Pen(ForeColor), rect.Right + 2, 0, rect.Right + 2, rect.Height)
 
-			drawUpDownArrow(g, New Rectangle(rect.Right + 5, (Height - _sizeC.ArrowSize.Height) \ 2, _textrectC.Width, _textrectC.Height), ex, ArrowStyle.Down)
+			drawUpDownArrow(g, New Rectangle(rect.Right + 5, (Height - _metrics.ArrowSize.Height) \ 2, _arrowTriangleSize.Width, _arrowTriangleSize.Height), brush, ArrowStyle.Down)
 		End If
 	End Sub
 
@@ -555,19 +555,19 @@ Partial Public NotInheritable Class HoverLabel
 	''' <param name="graphics">The graphics.</param>
 	''' <param name="drawingRectangle">The drawing rectangle.</param>
 	''' <param name="backColor">Color of the back.</param>
-	''' <param name="imageAlignment">The arrow style.</param>
-	Private Shared Sub drawUpDownArrow(ByVal graphics As Graphics, ByVal drawingRectangle As Rectangle, ByVal backColor As Color, ByVal imageAlignment As ArrowStyle)
-		drawUpDownArrow(graphics, drawingRectangle, New SolidBrush(Color.CadetBlue), imageAlignment)
+	''' <param name="direction">The arrow style.</param>
+	Private Shared Sub drawUpDownArrow(ByVal graphics As Graphics, ByVal drawingRectangle As Rectangle, ByVal backColor As Color, ByVal direction As ArrowStyle)
+		drawUpDownArrow(graphics, drawingRectangle, New SolidBrush(Color.CadetBlue), direction)
 	End Sub
 
 	''' <summary>
 	''' Fills a triangle as wide as the rectangle, pointing down or up, centred vertically in it.
 	''' </summary>
-	Private Shared Sub drawUpDownArrow(ByVal graphics As Graphics, ByVal drawingRectangle As Rectangle, ByVal brush As Brush, ByVal imageAlignment As ArrowStyle)
+	Private Shared Sub drawUpDownArrow(ByVal graphics As Graphics, ByVal drawingRectangle As Rectangle, ByVal brush As Brush, ByVal direction As ArrowStyle)
 		Dim half As Integer = drawingRectangle.Width \ 2
 		Dim top As Integer = drawingRectangle.Y + (drawingRectangle.Height - half) \ 2
 		Dim points As Point()
-		If imageAlignment = ArrowStyle.Down Then
+		If direction = ArrowStyle.Down Then
 			points = New Point() {New Point(drawingRectangle.Left, top), New Point(drawingRectangle.Left + 2 * half, top), New Point(drawingRectangle.Left + half, top + half)}
 		Else
 			points = New Point() {New Point(drawingRectangle.Left, top + half), New Point(drawingRectangle.Left + 2 * half, top + half), New Point(drawingRectangle.Left + half, top)}
@@ -580,8 +580,8 @@ Partial Public NotInheritable Class HoverLabel
 	''' </summary>
 	''' <param name="e">An <see cref="T:System.EventArgs" /> that contains the event data.</param>
 	Protected Overrides Sub OnAutoSizeChanged(ByVal e As EventArgs)
-		If _autoSizeC Then
-			RecalculateToFitScroll()
+		If _autoSize Then
+			ApplyStateSize()
 		End If
 
 		MyBase.OnAutoSizeChanged(e)
@@ -592,7 +592,7 @@ Partial Public NotInheritable Class HoverLabel
 	''' </summary>
 	''' <param name="e">An <see cref="T:System.EventArgs" /> that contains the event data.</param>
 	Protected Overrides Sub OnVisibleChanged(ByVal e As EventArgs)
-		If _autoSizeC Then
+		If _autoSize Then
 			RecalculateSize()
 		End If
 
@@ -604,43 +604,43 @@ Partial Public NotInheritable Class HoverLabel
 	''' that fits the current state.
 	''' </summary>
 	Private Sub RecalculateSize()
-		' The arrow is a triangle twice CSize wide; the strip adds the CSize gap before it.
-		_textrectC = New Size(2 * CSize, CSize)
-		If _backImageC Is Nothing Then
-			_sizeC.ImageSize = Size.Empty
+		' The arrow is a triangle twice ArrowUnit wide; the strip adds the ArrowUnit gap before it.
+		_arrowTriangleSize = New Size(2 * ArrowUnit, ArrowUnit)
+		If _leadingImage Is Nothing Then
+			_metrics.ImageSize = Size.Empty
 		Else
-			_sizeC.ImageSize = _backImageC.Size
+			_metrics.ImageSize = _leadingImage.Size
 		End If
 		Using measureImage As New Bitmap(1, 1), g As Graphics = Graphics.FromImage(measureImage)
-			_sizeC.NormalTextSize = Size.Ceiling(g.MeasureString(Text, Font, PointF.Empty, _textFormat))
-			_sizeC.HoverTextSize = Size.Ceiling(g.MeasureString(Text, _IdleFontC, PointF.Empty, _textFormat))
-			_sizeC.SelectedTextSize = Size.Ceiling(g.MeasureString(Text, _activeFontC, PointF.Empty, _textFormat))
+			_metrics.NormalTextSize = Size.Ceiling(g.MeasureString(Text, Font, PointF.Empty, _textFormat))
+			_metrics.HoverTextSize = Size.Ceiling(g.MeasureString(Text, _hoverFont, PointF.Empty, _textFormat))
+			_metrics.SelectedTextSize = Size.Ceiling(g.MeasureString(Text, _selectedFont, PointF.Empty, _textFormat))
 		End Using
 		If HasContextMenuStrip Then
-			_sizeC.ArrowSize = New Size(CSize + _textrectC.Width, _textrectC.Height)
+			_metrics.ArrowSize = New Size(ArrowUnit + _arrowTriangleSize.Width, _arrowTriangleSize.Height)
 		Else
-			_sizeC.ArrowSize = Size.Empty
+			_metrics.ArrowSize = Size.Empty
 		End If
-		_sizeC.ComputeSizes()
-		RecalculateToFitScroll()
+		_metrics.ComputeSizes()
+		ApplyStateSize()
 	End Sub
 
 	''' <summary>
 	''' Sets the size that fits the current state.
 	''' </summary>
-	Private Sub RecalculateToFitScroll()
+	Private Sub ApplyStateSize()
 		' This applies the precomputed size for the current state without measuring anything, so
-		' the metrics in _sizeC must already be current.
-		Select Case _stateC
+		' the metrics in _metrics must already be current.
+		Select Case _state
 
 			Case LinkState.Normal
-				Size = _sizeC.NormalSize
+				Size = _metrics.NormalSize
 				Exit Select
 			Case LinkState.Hover
-				Size = _sizeC.HoverSize
+				Size = _metrics.HoverSize
 				Exit Select
 			Case LinkState.Selected
-				Size = _sizeC.SelectedSize
+				Size = _metrics.SelectedSize
 				Exit Select
 		End Select
 	End Sub
@@ -664,7 +664,7 @@ Partial Public NotInheritable Class HoverLabel
 	''' </summary>
 	''' <param name="values">The values.</param>
 	''' <returns></returns>
-	Private Shared Function FindValueOf(ByVal ParamArray values As Integer()) As Integer
+	Private Shared Function MaxOf(ByVal ParamArray values As Integer()) As Integer
 		' The first element seeds the maximum, so at least one value is required and an empty
 		' array throws here. Every caller passes three.
 		Dim max As Integer = values(0)
