@@ -8,11 +8,11 @@ Imports System.Windows.Forms
 ''' <seealso cref="System.Collections.IComparer" />
 Public NotInheritable Class ListViewSorter : Implements IComparer, IComparer(Of ListViewItem)
     ''' <summary>
-    ''' col is the active sort column and colO the previous one. -1 means no column yet, and then
-    ''' every comparison returns 0.
+    ''' _sortColumn is the active sort column and _previousSortColumn the previous one. -1 means no
+    ''' column yet, and then every comparison returns 0.
     ''' </summary>
-    Private col As Integer = -1,
-                colO As Integer = -1
+    Private _sortColumn As Integer = -1,
+                _previousSortColumn As Integer = -1
 
     ''' <summary>
     ''' ソート順を逆にするかどうか
@@ -20,7 +20,7 @@ Public NotInheritable Class ListViewSorter : Implements IComparer, IComparer(Of 
     Public _sortDescending As Boolean = False
 
     ''' <summary>
-    ''' <see cref="col"/> がソートのキーとなる型を表します.
+    ''' <see cref="_sortColumn"/> がソートのキーとなる型を表します.
     ''' </summary>
     Public CurrentSortKind As SortKind = SortKind.Text
 
@@ -73,11 +73,11 @@ Public NotInheritable Class ListViewSorter : Implements IComparer, IComparer(Of 
     ''' direction. Columns beyond ColumnSortKinds sort as Text.
     ''' </summary>
     Public Sub SortByColumn(ByVal column As Integer)
-        Me.col = column
-        If Me.col = colO Then
+        Me._sortColumn = column
+        If Me._sortColumn = _previousSortColumn Then
             _sortDescending = Not _sortDescending
         End If
-        colO = col
+        _previousSortColumn = _sortColumn
         If ColumnSortKinds.Length > column Then
             CurrentSortKind = ColumnSortKinds(column)
         Else
@@ -89,11 +89,11 @@ Public NotInheritable Class ListViewSorter : Implements IComparer, IComparer(Of 
     ''' The direction toggles the same way, but the kind given here replaces the per-column setting.
     ''' </summary>
     Public Sub SortByColumnAs(ByVal column As Integer, ByVal kind As SortKind)
-        Me.col = column
-        If Me.col = colO Then
+        Me._sortColumn = column
+        If Me._sortColumn = _previousSortColumn Then
             _sortDescending = Not _sortDescending
         End If
-        colO = col
+        _previousSortColumn = _sortColumn
         Me.CurrentSortKind = kind
     End Sub
 
@@ -105,12 +105,12 @@ Public NotInheritable Class ListViewSorter : Implements IComparer, IComparer(Of 
         Else
             kind = SortKind.Text
         End If
-        Dim b = New ColumnSortingEventArgs(e.Column, kind)
+        Dim sortingArgs = New ColumnSortingEventArgs(e.Column, kind)
         Dim items As ICollection(Of ListViewItem)
         ' ColumnSorting fires before any state changes. Setting Cancel leaves column, direction
         ' and kind untouched.
-        RaiseEvent ColumnSorting(Me, b)
-        If b.Cancel Then
+        RaiseEvent ColumnSorting(Me, sortingArgs)
+        If sortingArgs.Cancel Then
             Exit Sub
         End If
         SortByColumn(e.Column)
@@ -141,25 +141,25 @@ Public NotInheritable Class ListViewSorter : Implements IComparer, IComparer(Of 
     End Sub
 
     Public Function Compare(ByVal x As Object, ByVal y As Object) As Integer Implements IComparer.Compare
-        If col < 0 Then
+        If _sortColumn < 0 Then
             Return 0
         End If
-        Dim itemXx = DirectCast(x, ListViewItem)
-        Dim itemYy = DirectCast(y, ListViewItem)
+        Dim itemX = DirectCast(x, ListViewItem)
+        Dim itemY = DirectCast(y, ListViewItem)
         Select Case CurrentSortKind
             Case SortKind.Text, SortKind.Numeric, SortKind.Date, SortKind.Boolean
                 Dim strX As String, strY As String
                 Try
                     ' Descending order swaps the operands instead of negating the result.
                     If (Not _sortDescending) Then
-                        strX = itemXx.SubItems(col).Text
-                        strY = itemYy.SubItems(col).Text
+                        strX = itemX.SubItems(_sortColumn).Text
+                        strY = itemY.SubItems(_sortColumn).Text
                     Else
-                        strY = itemXx.SubItems(col).Text
-                        strX = itemYy.SubItems(col).Text
+                        strY = itemX.SubItems(_sortColumn).Text
+                        strX = itemY.SubItems(_sortColumn).Text
                     End If
                 Catch
-                    ' A row with no subitem at col compares equal to everything.
+                    ' A row with no subitem at _sortColumn compares equal to everything.
                     Return 0
                 End Try
                 Select Case CurrentSortKind
@@ -195,11 +195,11 @@ Public NotInheritable Class ListViewSorter : Implements IComparer, IComparer(Of 
                 Dim checkedY As Boolean
 
                 If Not _sortDescending Then
-                    checkedX = itemXx.Checked
-                    checkedY = itemYy.Checked
+                    checkedX = itemX.Checked
+                    checkedY = itemY.Checked
                 Else
-                    checkedY = itemXx.Checked
-                    checkedX = itemYy.Checked
+                    checkedY = itemX.Checked
+                    checkedX = itemY.Checked
                 End If
                 ' Ascending order puts unchecked rows before checked ones.
                 If checkedX = checkedY Then
@@ -216,7 +216,7 @@ Public NotInheritable Class ListViewSorter : Implements IComparer, IComparer(Of 
     ''' This mirrors Compare for the generic interface, and the two bodies must be changed together.
     ''' </summary>
     Public Function CompareListViewItems(ByVal itemX As ListViewItem, ByVal itemY As ListViewItem) As Integer
-        If col < 0 Then
+        If _sortColumn < 0 Then
             Return 0
         End If
         Select Case CurrentSortKind
@@ -224,11 +224,11 @@ Public NotInheritable Class ListViewSorter : Implements IComparer, IComparer(Of 
                 Dim strX As String, strY As String
                 Try
                     If (Not _sortDescending) Then
-                        strX = itemX.SubItems(col).Text
-                        strY = itemY.SubItems(col).Text
+                        strX = itemX.SubItems(_sortColumn).Text
+                        strY = itemY.SubItems(_sortColumn).Text
                     Else
-                        strY = itemX.SubItems(col).Text
-                        strX = itemY.SubItems(col).Text
+                        strY = itemX.SubItems(_sortColumn).Text
+                        strX = itemY.SubItems(_sortColumn).Text
                     End If
                 Catch
                     Return 0
