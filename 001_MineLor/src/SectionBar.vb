@@ -25,36 +25,36 @@ Public NotInheritable Class SectionBar
 
 #Region "Fields"
 	''' <summary>
-	''' The c theme
+	''' The theme
 	''' </summary>
-	Private _themeC As BarTheme = BarTheme.None
+	Private _theme As BarTheme = BarTheme.None
 
 	''' <summary>
 	''' The indent of the groups
 	''' </summary>
-	Private _autoScrollC As Integer = 10
+	Private _itemIndent As Integer = 10
 
 	''' <summary>
 	''' The spacing between the groups
 	''' </summary>
-	Private _autoScrollMC As Integer = 5
+	Private _itemSpacing As Integer = 5
 
 	''' <summary>
 	''' Whether the groups are laid out automatically
 	''' </summary>
-	Private _basewidthC As Boolean = True
+	Private _autoLayout As Boolean = True
 
 	''' <summary>
 	''' Whether opening a group collapses the others
 	''' </summary>
-	Private _baseMagicC As Boolean = True
+	Private _exclusiveExpand As Boolean = True
 
 	Private _imageList As ImageList
 
 	''' <summary>
 	''' The gradient colours
 	''' </summary>
-	Private _grad1C, _grad2C As Color
+	Private _gradientStart, _gradientEnd As Color
 
 	Private WithEvents _items As CollectionWithEvents(Of NavBarGroup)
 
@@ -69,29 +69,29 @@ Public NotInheritable Class SectionBar
 	''' </value>
 	Public Property Theme() As BarTheme
 		Get
-			Return _themeC
+			Return _theme
 		End Get
 		Set(ByVal value As BarTheme)
 			' Returning on an unchanged value skips rebuilding the background bitmap.
-			If _themeC = value Then
+			If _theme = value Then
 				Return
 			End If
 
-			_themeC = value
+			_theme = value
 
-			Select Case _themeC
+			Select Case _theme
 				' None leaves the current gradient colours and background as they are.
 				Case BarTheme.None
 					Return
 				Case BarTheme.Strong
-					_grad1C = Color.FromArgb(125, 168, 255)
-					_grad2C = Color.FromArgb(84, 134, 222)
+					_gradientStart = Color.FromArgb(125, 168, 255)
+					_gradientEnd = Color.FromArgb(84, 134, 222)
 				Case BarTheme.Medium
-					_grad1C = Color.FromArgb(221, 236, 254)
-					_grad2C = Color.FromArgb(157, 190, 235)
+					_gradientStart = Color.FromArgb(221, 236, 254)
+					_gradientEnd = Color.FromArgb(157, 190, 235)
 				Case BarTheme.Pale
-					_grad1C = Color.FromArgb(238, 243, 253)
-					_grad2C = Color.FromArgb(203, 220, 245)
+					_gradientStart = Color.FromArgb(238, 243, 253)
+					_gradientEnd = Color.FromArgb(203, 220, 245)
 			End Select
 			bg_setup()
 		End Set
@@ -111,14 +111,14 @@ Public NotInheritable Class SectionBar
 	''' </summary>
 	Public Property GradientStart() As Color
 		Get
-			Return _grad1C
+			Return _gradientStart
 		End Get
 		Set(ByVal value As Color)
-			If _grad1C = value Then
+			If _gradientStart = value Then
 				Return
 			End If
 
-			_grad1C = value
+			_gradientStart = value
 			bg_setup()
 		End Set
 	End Property
@@ -128,14 +128,14 @@ Public NotInheritable Class SectionBar
 	''' </summary>
 	Public Property GradientEnd() As Color
 		Get
-			Return _grad2C
+			Return _gradientEnd
 		End Get
 		Set(ByVal value As Color)
-			If _grad2C = value Then
+			If _gradientEnd = value Then
 				Return
 			End If
 
-			_grad2C = value
+			_gradientEnd = value
 			bg_setup()
 		End Set
 	End Property
@@ -145,11 +145,11 @@ Public NotInheritable Class SectionBar
 	''' </summary>
 	Public Property ItemSpacing() As Integer
 		Get
-			Return _autoScrollMC
+			Return _itemSpacing
 		End Get
 		Set(ByVal v As Integer)
-			_autoScrollMC = v
-			If Me._basewidthC Then
+			_itemSpacing = v
+			If Me._autoLayout Then
 				ArrangeSections()
 			End If
 		End Set
@@ -160,11 +160,11 @@ Public NotInheritable Class SectionBar
 	''' </summary>
 	Public Property ItemIndent() As Integer
 		Get
-			Return _autoScrollC
+			Return _itemIndent
 		End Get
 		Set(ByVal v As Integer)
-			_autoScrollC = v
-			If Me._basewidthC Then
+			_itemIndent = v
+			If Me._autoLayout Then
 				ArrangeSections()
 			End If
 		End Set
@@ -175,11 +175,11 @@ Public NotInheritable Class SectionBar
 	''' </summary>
 	Public Property AutoLayout() As Boolean
 		Get
-			Return _basewidthC
+			Return _autoLayout
 		End Get
 		Set(ByVal v As Boolean)
-			_basewidthC = v
-			If _basewidthC Then
+			_autoLayout = v
+			If _autoLayout Then
 				ArrangeSections()
 			End If
 		End Set
@@ -190,12 +190,12 @@ Public NotInheritable Class SectionBar
 	''' </summary>
 	Public Property ExclusiveExpand() As Boolean
 		Get
-			Return _baseMagicC
+			Return _exclusiveExpand
 		End Get
 		Set(ByVal v As Boolean)
 			' This is read only in OnControlAdded, so it governs only groups added after it is
 			' set.
-			_baseMagicC = v
+			_exclusiveExpand = v
 		End Set
 	End Property
 
@@ -272,9 +272,9 @@ Public NotInheritable Class SectionBar
 	''' <param name="index">The index.</param>
 	''' <param name="text">The text.</param>
 	Public Sub InsertNewSection(ByVal index As Integer, ByVal text As String)
-		Dim sc As New NavBarGroup(text)
-		_items.Insert(index, sc)
-		Controls.Add(sc)
+		Dim section As New NavBarGroup(text)
+		_items.Insert(index, section)
+		Controls.Add(section)
 	End Sub
 
 	''' <summary>
@@ -302,11 +302,11 @@ Public NotInheritable Class SectionBar
 
 		' The handler is attached only if ExclusiveExpand is on when the group is added. Later
 		' changes to that property do not touch groups already in the bar.
-		If _baseMagicC Then
+		If _exclusiveExpand Then
 			section.AddStateChanged(AddressOf OnGroupStateChanged)
 		End If
 
-		If _basewidthC Then
+		If _autoLayout Then
 			ArrangeSections()
 		End If
 	End Sub
@@ -322,7 +322,7 @@ Public NotInheritable Class SectionBar
 		If _items.Contains(DirectCast(e.Control, NavBarGroup)) Then
 			_items.Remove(DirectCast(e.Control, NavBarGroup))
 		End If
-		If _basewidthC Then
+		If _autoLayout Then
 			ArrangeSections()
 		End If
 	End Sub
@@ -336,11 +336,11 @@ Public NotInheritable Class SectionBar
 		' Each group sits ItemIndent from the left and ItemSpacing below the previous one. With
 		' spacing 5, indent 10 and heights 40 and 60, groups land at (10, 5) and (10, 50), and a
 		' next group would start at 115.
-		Dim yloc As Integer = _autoScrollMC
+		Dim yloc As Integer = _itemSpacing
 		For i As Integer = 0 To _items.Count - 1
 			Dim section As Control = _items(i)
-			section.Location = New Point(_autoScrollC, yloc)
-			yloc += section.Height + _autoScrollMC
+			section.Location = New Point(_itemIndent, yloc)
+			yloc += section.Height + _itemSpacing
 		Next
 		ResumeLayout()
 	End Sub
@@ -351,7 +351,7 @@ Public NotInheritable Class SectionBar
 	''' <param name="sender">The source of the event.</param>
 	''' <param name="e">The <see cref="EventArgs" /> instance containing the event data.</param>
 	Private Sub OnGroupSizeChanged(ByVal sender As Object, ByVal e As EventArgs)
-		If Not _basewidthC Then
+		If Not _autoLayout Then
 			Return
 		End If
 
@@ -360,11 +360,11 @@ Public NotInheritable Class SectionBar
 		Dim changedSection As NavBarGroup = DirectCast(sender, NavBarGroup)
 		' Only groups after the resized one move, and groups above it keep their places. The walk
 		' starts from the resized group's current bottom, not from the top of the bar.
-		Dim y As Integer = changedSection.Bottom + _autoScrollMC
+		Dim y As Integer = changedSection.Bottom + _itemSpacing
 		For i As Integer = _items.IndexOf(changedSection) + 1 To _items.Count - 1
 			Dim section As Control = _items(i)
-			section.Location = New Point(_autoScrollC, y)
-			y += section.Height + _autoScrollMC
+			section.Location = New Point(_itemIndent, y)
+			y += section.Height + _itemSpacing
 		Next
 
 		ResumeLayout()
@@ -460,7 +460,7 @@ Public NotInheritable Class SectionBar
 			Dim gradient As LinearGradientBrush
 			' The gradient runs vertically, with GradientStart at the top and GradientEnd at the
 			' bottom. The 24bpp bitmap has no alpha channel.
-			gradient = New LinearGradientBrush(New Point(0, 0), New Point(0, Me.Height), _grad1C, _grad2C)
+			gradient = New LinearGradientBrush(New Point(0, 0), New Point(0, Me.Height), _gradientStart, _gradientEnd)
 			gradient.GammaCorrection = True
 			g.FillRectangle(gradient, 0, 0, Me.Width, Me.Height)
 			gradient.Dispose()
