@@ -45,21 +45,21 @@ End Class
     Inherits Windows.Forms.Control
 
 #Region "Declarations"
-    Private _normalLeft As Drawing.Bitmap
-    Private _normalCenter As Drawing.Bitmap
-    Private _normalRight As Drawing.Bitmap
-    Private _highlightLeft As Drawing.Bitmap
-    Private _highlightCenter As Drawing.Bitmap
-    Private _highlightRight As Drawing.Bitmap
-    Private _bodyTop As Drawing.Bitmap
-    Private _bodyCenter As Drawing.Bitmap
-    Private _bodyBottom As Drawing.Bitmap
-    Private _normalTop As Drawing.Bitmap
-    Private _normalBottom As Drawing.Bitmap
-    Private _highlightTop As Drawing.Bitmap
-    Private _highlightBottom As Drawing.Bitmap
-    Private _collapsedBackGround As Drawing.Bitmap
-    Private _expandedBackGround As Drawing.Bitmap
+    Private _closedTopLeft As Drawing.Bitmap
+    Private _closedTopMiddle As Drawing.Bitmap
+    Private _closedTopRight As Drawing.Bitmap
+    Private _closedBottomLeft As Drawing.Bitmap
+    Private _closedBottomMiddle As Drawing.Bitmap
+    Private _closedBottomRight As Drawing.Bitmap
+    Private _openTopLeft As Drawing.Bitmap
+    Private _openTopMiddle As Drawing.Bitmap
+    Private _openTopRight As Drawing.Bitmap
+    Private _openBodyLeft As Drawing.Bitmap
+    Private _openBodyMiddle As Drawing.Bitmap
+    Private _openBodyRight As Drawing.Bitmap
+    Private _openBottomLeft As Drawing.Bitmap
+    Private _openBottomMiddle As Drawing.Bitmap
+    Private _openBottomRight As Drawing.Bitmap
     Private _headerHeight As Integer
     Private _bodyHeight As Integer
     Private _headerRect As Drawing.Rectangle
@@ -138,11 +138,11 @@ End Class
         _groupState = Value
 
         If _groupState = GroupExpansionState.Collapsed Then
-            ' The collapsed height is the two rows that SetupNormalBitmap draws, at 0 and at
+            ' The collapsed height is the two rows that SetupCollapsedBitmap draws, at 0 and at
             ' _headerHeight.
-            Height = _normalLeft.Height + _highlightLeft.Height
+            Height = _closedTopLeft.Height + _closedBottomLeft.Height
         ElseIf _autoSize Then
-            Height = _bodyTop.Height + _highlightBottom.Height + GetContentHeight()
+            Height = _openTopLeft.Height + _openBottomLeft.Height + GetContentHeight()
         End If
         Invalidate()
     End Sub
@@ -163,13 +163,13 @@ End Class
 
         Select Case _colorScheme
             Case ColorScheme.Light
-                _normalLeft = Resources2.NavBarCloseTopLeftImage
-                _normalCenter = Resources2.NavBarCloseTopMiddleImage
-                _normalRight = Resources2.NavBarCloseTopRightImage
+                _closedTopLeft = Resources2.NavBarCloseTopLeftImage
+                _closedTopMiddle = Resources2.NavBarCloseTopMiddleImage
+                _closedTopRight = Resources2.NavBarCloseTopRightImage
 
-                _bodyTop = Resources2.NavBarOpenTopLeftImage
-                _bodyCenter = Resources2.NavBarOpenTopMiddleImage
-                _bodyBottom = Resources2.NavBarOpenTopRightImage
+                _openTopLeft = Resources2.NavBarOpenTopLeftImage
+                _openTopMiddle = Resources2.NavBarOpenTopMiddleImage
+                _openTopRight = Resources2.NavBarOpenTopRightImage
 
                 _normalTextColor = Drawing.Color.White
                 _highlightTextColor = Drawing.Color.FromArgb(160, 210, 255)
@@ -177,13 +177,13 @@ End Class
                 _normalTextBrush = New SolidBrush(_normalTextColor)
                 _highlightTextBrush = New SolidBrush(_highlightTextColor)
             Case ColorScheme.Blue
-                _normalLeft = Resources2.NavBarCloseTopLeft2Image
-                _normalCenter = Resources2.NavBarCloseTopMiddle2Image
-                _normalRight = Resources2.NavBarCloseTopRight2Image
+                _closedTopLeft = Resources2.NavBarCloseTopLeft2Image
+                _closedTopMiddle = Resources2.NavBarCloseTopMiddle2Image
+                _closedTopRight = Resources2.NavBarCloseTopRight2Image
 
-                _bodyTop = Resources2.NavBarOpenTopLeft2Image
-                _bodyCenter = Resources2.NavBarOpenTopMiddle2Image
-                _bodyBottom = Resources2.NavBarOpenTopRight2Image
+                _openTopLeft = Resources2.NavBarOpenTopLeft2Image
+                _openTopMiddle = Resources2.NavBarOpenTopMiddle2Image
+                _openTopRight = Resources2.NavBarOpenTopRight2Image
 
                 _normalTextColor = Drawing.Color.RoyalBlue
                 _highlightTextColor = Drawing.Color.CornflowerBlue
@@ -191,14 +191,14 @@ End Class
                 _normalTextBrush = New SolidBrush(_normalTextColor)
                 _highlightTextBrush = New SolidBrush(_highlightTextColor)
         End Select
-        SetupNormalBitmap()
+        SetupCollapsedBitmap()
 
         ' The collapsed image is always rebuilt. The expanded image is rebuilt only while
         ' expanded, because it depends on the current content height.
         If _groupState = GroupExpansionState.Collapsed Then
             MyBase.BackgroundImage = _collapsedBackGroundImage
         Else
-            SetupHighlightBitmap()
+            SetupExpandedBitmap()
             MyBase.BackgroundImage = _expandedBackGroundImage
         End If
     End Sub
@@ -294,7 +294,7 @@ End Class
             ' the expansion state.
             _autoSize = Value
             If _autoSize = True Then
-                Height = _bodyTop.Height + _highlightBottom.Height + GetContentHeight()
+                Height = _openTopLeft.Height + _openBottomLeft.Height + GetContentHeight()
             End If
         End Set
     End Property
@@ -473,7 +473,7 @@ End Class
     ''' <summary>
     ''' Build the background of the collapsed group.
     ''' </summary>
-    Private Sub SetupNormalBitmap()
+    Private Sub SetupCollapsedBitmap()
         Dim g As Drawing.Graphics
 
         ' Create a new bitmap.
@@ -481,16 +481,16 @@ End Class
 
         ' Draw the bitmaps
         g = Drawing.Graphics.FromImage(_collapsedBackGroundImage)
-        DrawBitmap(g, _normalLeft, _normalCenter, _normalRight, 0)
+        DrawBitmap(g, _closedTopLeft, _closedTopMiddle, _closedTopRight, 0)
         ' The second row starts directly below the header.
-        DrawBitmap(g, _highlightLeft, _highlightCenter, _highlightRight, _headerHeight)
+        DrawBitmap(g, _closedBottomLeft, _closedBottomMiddle, _closedBottomRight, _headerHeight)
         g.Dispose()
     End Sub
 
     ''' <summary>
     ''' Build the background of the expanded group.
     ''' </summary>
-    Private Sub SetupHighlightBitmap()
+    Private Sub SetupExpandedBitmap()
         Dim g As Drawing.Graphics
 
         ' Create a new bitmap.
@@ -498,11 +498,11 @@ End Class
 
         ' Draw the bitmaps
         g = Drawing.Graphics.FromImage(_expandedBackGroundImage)
-        DrawBitmap(g, _bodyTop, _bodyCenter, _bodyBottom, 0)
+        DrawBitmap(g, _openTopLeft, _openTopMiddle, _openTopRight, 0)
         ' The body tile set is repeated over the full body height using the tiling overload.
-        DrawBitmap(g, _normalTop, _normalBottom, _highlightTop, _headerHeight, _bodyRect.Height)
+        DrawBitmap(g, _openBodyLeft, _openBodyMiddle, _openBodyRight, _headerHeight, _bodyRect.Height)
         ' The bottom row is drawn at _bottomRect.Top, below the tiled body.
-        DrawBitmap(g, _highlightBottom, _collapsedBackGround, _expandedBackGround, _bottomRect.Top)
+        DrawBitmap(g, _openBottomLeft, _openBottomMiddle, _openBottomRight, _bottomRect.Top)
         g.Dispose()
     End Sub
 
@@ -669,7 +669,7 @@ End Class
 
         If _autoSize = True Then
             ' The height is the top and bottom body rows plus the content height.
-            Height = _bodyTop.Height + _highlightBottom.Height + GetContentHeight()
+            Height = _openTopLeft.Height + _openBottomLeft.Height + GetContentHeight()
         End If
     End Sub
 
@@ -741,7 +741,7 @@ End Class
 
         ' The height follows the content only while expanded with AutoSize on.
         If _groupState = GroupExpansionState.Expanded And _autoSize = True Then
-            Height = _bodyTop.Height + _highlightBottom.Height + GetContentHeight()
+            Height = _openTopLeft.Height + _openBottomLeft.Height + GetContentHeight()
         End If
 
         ' This keeps the resized group visible inside the scrolling bar.
