@@ -394,8 +394,6 @@ End Class
     ''' </summary>
     ''' <param name="e"></param>
     Protected Overrides Sub OnMouseClick(ByVal e As Windows.Forms.MouseEventArgs)
-        Dim time As System.DateTime = System.DateTime.Now
-
         ' Only clicks at or above _headerHeight toggle the group. Clicks in the body are ignored.
         If Not e.Y > _headerHeight Then
             If _groupState = GroupExpansionState.Collapsed Then
