@@ -16,7 +16,7 @@ Public Class PaddedFormHost
     Private m_paddingMode As PaddingMode2 = PaddingMode2.Standard
     Private m_drawCenter As Boolean
     Private m_sizeSync As SizeSyncMode = SizeSyncMode.SizeFromHost
-    Protected HostForm2 As Form
+    Protected m_hostForm As Form
     Private m_closed As Boolean
     Private m_moving As Boolean
     Private m_padding As System.Windows.Forms.Padding
@@ -64,10 +64,10 @@ Public Class PaddedFormHost
     ''' </summary>
     Public Property HostForm() As Form
         Get
-            Return HostForm2
+            Return m_hostForm
         End Get
         Set(ByVal value As Form)
-            HostForm2 = value
+            m_hostForm = value
             AttachHost()
         End Set
     End Property
@@ -98,16 +98,16 @@ Public Class PaddedFormHost
 #End Region
 
     Protected Overridable Sub AttachHost()
-        If (HostForm2 IsNot Nothing) Then
+        If (m_hostForm IsNot Nothing) Then
             ' With a manual start position, only the frame decides where the form appears. The
             ' form stays out of the taskbar.
-            HostForm2.StartPosition = FormStartPosition.Manual
-            HostForm2.ShowInTaskbar = False
+            m_hostForm.StartPosition = FormStartPosition.Manual
+            m_hostForm.ShowInTaskbar = False
             AdjustDropWindow()
-            AddHandler HostForm2.VisibleChanged, AddressOf HandleWindowVisibleChanged
-            AddHandler HostForm2.FormClosed, AddressOf HandleWindowClosed
-            AddHandler HostForm2.Move, AddressOf HandleHostMoving
-            AddHandler HostForm2.SizeChanged, AddressOf HandleHostSizeChanged
+            AddHandler m_hostForm.VisibleChanged, AddressOf HandleWindowVisibleChanged
+            AddHandler m_hostForm.FormClosed, AddressOf HandleWindowClosed
+            AddHandler m_hostForm.Move, AddressOf HandleHostMoving
+            AddHandler m_hostForm.SizeChanged, AddressOf HandleHostSizeChanged
         End If
     End Sub
 
@@ -153,7 +153,7 @@ Public Class PaddedFormHost
 
     Private Sub AdjustDropWindow()
         'Can only adjust if we have a valid window
-        If (HostForm2 Is Nothing) Then Return
+        If (m_hostForm Is Nothing) Then Return
 
         Dim winSize As Size
 
@@ -163,13 +163,13 @@ Public Class PaddedFormHost
                 winSize = New Size((Size.Width - m_padding.Left - m_padding.Right), Size.Height - m_padding.Top - m_padding.Bottom)
                 ' Assigning only on a difference avoids raising the host's SizeChanged when
                 ' nothing has changed.
-                If (HostForm2.Size <> winSize) Then HostForm2.Size = winSize
+                If (m_hostForm.Size <> winSize) Then m_hostForm.Size = winSize
 
             ' This is the inverse: a 360x260 host gives a 400x300 frame. Unsized changes neither
             ' size.
             Case SizeSyncMode.SizeFromHost
                 'Size the frame around the hosted form
-                Dim thisSize As New Size(HostForm2.Width + m_padding.Left + m_padding.Right, HostForm2.Height + m_padding.Top + m_padding.Bottom)
+                Dim thisSize As New Size(m_hostForm.Width + m_padding.Left + m_padding.Right, m_hostForm.Height + m_padding.Top + m_padding.Bottom)
                 If (Size <> thisSize) Then Size = thisSize
         End Select
     End Sub
@@ -179,9 +179,9 @@ Public Class PaddedFormHost
 
         ' This repeats the SizeHostFromSelf step so the frame's own resizes reach the host.
         ' RefreshFrame then redraws the image at the new size.
-        If (m_sizeSync = SizeSyncMode.SizeHostFromSelf) AndAlso (HostForm2 IsNot Nothing) Then
+        If (m_sizeSync = SizeSyncMode.SizeHostFromSelf) AndAlso (m_hostForm IsNot Nothing) Then
             Dim winSize As New Size((Size.Width - m_padding.Left - m_padding.Right), Size.Height - m_padding.Top - m_padding.Bottom)
-            If (HostForm2.Size <> winSize) Then HostForm2.Size = winSize
+            If (m_hostForm.Size <> winSize) Then m_hostForm.Size = winSize
         End If
         RefreshFrame()
     End Sub
@@ -194,7 +194,7 @@ Public Class PaddedFormHost
     Private Sub HandleWindowVisibleChanged(ByVal sender As Object, ByVal e As EventArgs)
         ' Hiding the host hides the frame as well. Hide is only called while the frame is still
         ' visible.
-        If (Not HostForm2.Visible AndAlso Me.Visible) Then Hide()
+        If (Not m_hostForm.Visible AndAlso Me.Visible) Then Hide()
     End Sub
     Private Sub HandleWindowClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs)
         ' m_closed is set in OnFormClosing, so a frame that is already closing is not closed
@@ -208,40 +208,40 @@ Public Class PaddedFormHost
             m_moving = True
             ' The frame origin is the host origin minus the left and top padding. For example, a
             ' host at 117,216 with padding 17,16 puts the frame at 100,200.
-            Location = New Point(HostForm2.Location.X - m_padding.Left, HostForm2.Location.Y - m_padding.Top)
+            Location = New Point(m_hostForm.Location.X - m_padding.Left, m_hostForm.Location.Y - m_padding.Top)
             m_moving = False
         End If
     End Sub
     Private Sub HandleHostSizeChanged(ByVal sender As Object, ByVal e As EventArgs)
         AdjustDropWindow()
     End Sub
-    Protected Overrides Sub OnFormClosing(ByVal A_0 As FormClosingEventArgs)
-        MyBase.OnFormClosing(A_0)
+    Protected Overrides Sub OnFormClosing(ByVal e As FormClosingEventArgs)
+        MyBase.OnFormClosing(e)
         m_closed = True
     End Sub
     Protected Overrides Sub OnMove(ByVal e As System.EventArgs)
         MyBase.OnMove(e)
 
-        If ((HostForm2 IsNot Nothing) AndAlso (Not m_moving)) Then
+        If ((m_hostForm IsNot Nothing) AndAlso (Not m_moving)) Then
             m_moving = True
-            HostForm2.Location = New Point(Location.X + m_padding.Left, Location.Y + m_padding.Top)
+            m_hostForm.Location = New Point(Location.X + m_padding.Left, Location.Y + m_padding.Top)
             m_moving = False
         End If
     End Sub
 
-    Protected Overrides Sub OnVisibleChanged(ByVal A_0 As EventArgs)
-        MyBase.OnVisibleChanged(A_0)
+    Protected Overrides Sub OnVisibleChanged(ByVal e As EventArgs)
+        MyBase.OnVisibleChanged(e)
 
         'Are we being shown/hidden?
-        If (HostForm2 IsNot Nothing) Then
+        If (m_hostForm IsNot Nothing) Then
 
             If Me.Visible Then
                 ' The host is placed before it is shown so it never appears at its old spot.
                 ' Show(Me) makes the frame its owner.
-                HostForm2.Location = New Point(Location.X + Padding.Left, Location.Y + Padding.Top)
-                HostForm2.Show(Me)
+                m_hostForm.Location = New Point(Location.X + Padding.Left, Location.Y + Padding.Top)
+                m_hostForm.Show(Me)
             Else
-                HostForm2.Hide()
+                m_hostForm.Hide()
             End If
         End If
     End Sub
