@@ -153,11 +153,11 @@ Public NotInheritable Class ToolTipForm
             e.Graphics.DrawPath(New Pen(Me._borderColor), gfxPath)
         End Using
 
-        Dim foreBrush = New Pen(Me.ForeColor)
+        Dim forePen = New Pen(Me.ForeColor)
 
         If Not String.IsNullOrEmpty(Me.ToolTipInfo.Title) Then
             Dim headingFont As Font = New Font(Me.Font, FontStyle.Bold)
-            g.DrawString(Me.ToolTipInfo.Title, headingFont, foreBrush.Brush, _titleRect)
+            g.DrawString(Me.ToolTipInfo.Title, headingFont, forePen.Brush, _titleRect)
         End If
 
         If Me.ToolTipInfo.Image IsNot Nothing Then
@@ -165,7 +165,7 @@ Public NotInheritable Class ToolTipForm
         End If
 
         If Not String.IsNullOrEmpty(Me.ToolTipInfo.Contents) Then
-            g.DrawString(Me.ToolTipInfo.Contents, Me.Font, foreBrush.Brush, _bodyRect)
+            g.DrawString(Me.ToolTipInfo.Contents, Me.Font, forePen.Brush, _bodyRect)
         End If
 
         If Not String.IsNullOrEmpty(Me.ToolTipInfo.Footer) Then
@@ -173,7 +173,7 @@ Public NotInheritable Class ToolTipForm
             ' body and the footer.
             g.DrawLine(New Pen(Me.BackColor), _footerRect.X, _footerRect.Y - Spacing, _footerRect.Right, _footerRect.Y - Spacing)
             g.DrawLine(New Pen(Color.White), _footerRect.X, _footerRect.Y - Spacing - 1, _footerRect.Right, _footerRect.Y - Spacing - 1)
-            g.DrawString(Me.ToolTipInfo.Footer, Me.Font, foreBrush.Brush, _footerRect)
+            g.DrawString(Me.ToolTipInfo.Footer, Me.Font, forePen.Brush, _footerRect)
         End If
 
         MyBase.OnPaint(e)
