@@ -67,7 +67,7 @@ Public NotInheritable Class VistaStyleExtender
 
     Private Sub Control_HandleCreated(ByVal sender As Object, ByVal e As EventArgs)
         ' The version gate matches ExplorerListView.ApplyFlags.
-        If CInt(AppEnvironment.WindowsVersion) < 4 Then
+        If AppEnvironment.WindowsVersion < OsVersionLevel.Win7 Then
             Return
         End If
 
