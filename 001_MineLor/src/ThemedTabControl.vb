@@ -109,7 +109,7 @@ Public Class ThemedTabControl
             If _paintPages Then
                 ' Attach paint event handler to every page
                 For Each page As TabPage In TabPages
-                    AddHandler page.Paint, AddressOf patch_Paint
+                    AddHandler page.Paint, AddressOf Page_Paint
                 Next
 
                 ' Make sure the selected tab gets a repaint
@@ -117,7 +117,7 @@ Public Class ThemedTabControl
             Else
                 ' Detach paint event handler from every page
                 For Each page As TabPage In TabPages
-                    RemoveHandler page.Paint, AddressOf patch_Paint
+                    RemoveHandler page.Paint, AddressOf Page_Paint
                 Next
 
                 ' Make sure the selected tab gets a repaint
@@ -233,14 +233,14 @@ Public Class ThemedTabControl
 
     Protected Overrides Sub OnControlAdded(ByVal e As ControlEventArgs)
         ' Only need to add paint event handler if filling pages
-        If _paintPages Then AddHandler e.Control.Paint, AddressOf patch_Paint
+        If _paintPages Then AddHandler e.Control.Paint, AddressOf Page_Paint
 
         MyBase.OnControlAdded(e)
     End Sub
 
     Protected Overrides Sub OnControlRemoved(ByVal e As ControlEventArgs)
         ' Only need to remove paint event handler if filling pages
-        If _paintPages Then RemoveHandler e.Control.Paint, AddressOf patch_Paint
+        If _paintPages Then RemoveHandler e.Control.Paint, AddressOf Page_Paint
 
         MyBase.OnControlRemoved(e)
     End Sub
@@ -249,7 +249,7 @@ Public Class ThemedTabControl
     ''' Fills each page with the selected-tab back style. The area is inflated by 2 pixels so the
     ''' fill reaches under the page border.
     ''' </summary>
-    Private Sub patch_Paint(ByVal sender As Object, ByVal e As PaintEventArgs)
+    Private Sub Page_Paint(ByVal sender As Object, ByVal e As PaintEventArgs)
         Dim page As TabPage = CType(sender, TabPage)
         Using context As RenderContext = New RenderContext(page, e.Graphics, e.ClipRectangle, sharedRenderer)
 
