@@ -220,14 +220,14 @@ Public Class ThemedTabControl
         End If
 
         ' Use current font with appropriate style: bold where this tab's caption, at full length, fits the tab
-        If CType(context, ViewContext).Graphics.MeasureString(TabPages.Item(index).Text, sharedFontActive, PointF.Empty, sharedStringFormat).Width <= rect.Width Then
+        If context.Graphics.MeasureString(TabPages.Item(index).Text, sharedFontActive, PointF.Empty, sharedStringFormat).Width <= rect.Width Then
             _tabFont = sharedFontActive
         Else
             _tabFont = sharedFontInactive
         End If
 
         ' Draw tab text
-        CType(context, ViewContext).Graphics.DrawString(TabPages.Item(index).Text, _tabFont, sharedBrushText, CType(rect, RectangleF), sharedStringFormat)
+        context.Graphics.DrawString(TabPages.Item(index).Text, _tabFont, sharedBrushText, CType(rect, RectangleF), sharedStringFormat)
 
     End Sub
 
