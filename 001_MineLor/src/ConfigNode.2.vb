@@ -89,10 +89,10 @@ Partial Public NotInheritable Class ConfigNode
             Return Me.ParseLines(File.ReadAllLines(fileName, Me.Encoding), name)
         End Function
         Public Function ParseText(ByVal text As String) As ConfigNode
-            Return Me.ParseLines(UtilityHelper.SplitOnSpace(text), Nothing)
+            Return Me.ParseLines(UtilityHelper.SplitLines(text), Nothing)
         End Function
         Public Function ParseTextNamed(ByVal text As String, ByVal name As String) As ConfigNode
-            Return Me.ParseLines(UtilityHelper.SplitOnSpace(text), name)
+            Return Me.ParseLines(UtilityHelper.SplitLines(text), name)
         End Function
 
         ''' <summary>

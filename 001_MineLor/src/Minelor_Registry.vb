@@ -454,8 +454,8 @@ Public NotInheritable Class RegistryHelper
     ''' becomes a Win32Exception.
     ''' </summary>
     Public Shared Sub LoadHive(ByVal p_hiveKey As RegistryHive, ByVal p_strSubKey As String, ByVal p_strHivePath As String)
-        UtilityHelper.ShowMessageInPanel("SeRestorePrivilege")
-        UtilityHelper.ShowMessageInPanel("SeBackupPrivilege")
+        UtilityHelper.EnablePrivilege("SeRestorePrivilege")
+        UtilityHelper.EnablePrivilege("SeBackupPrivilege")
         Dim errResult As Integer = NativeRegistry.RegLoadKey(CType(CInt(p_hiveKey), IntPtr), p_strSubKey, p_strHivePath)
         If errResult <> 0 Then
             Throw New Win32Exception(errResult)
@@ -463,8 +463,8 @@ Public NotInheritable Class RegistryHelper
     End Sub
 
     Public Shared Sub UnloadHive(ByVal p_hiveKey As RegistryHive, ByVal p_strSubKey As String)
-        UtilityHelper.ShowMessageInPanel("SeRestorePrivilege")
-        UtilityHelper.ShowMessageInPanel("SeBackupPrivilege")
+        UtilityHelper.EnablePrivilege("SeRestorePrivilege")
+        UtilityHelper.EnablePrivilege("SeBackupPrivilege")
         Dim errResult As Integer = NativeRegistry.RegUnLoadKey(CType(CInt(p_hiveKey), IntPtr), p_strSubKey)
         If errResult <> 0 Then
             Throw New Win32Exception(errResult)

@@ -14,7 +14,7 @@ Public NotInheritable Class SystemHelper
 #Region " Power "
 
     Public Shared Sub ExitWindows(ByVal flags As ExitWindowsFlags)
-        UtilityHelper.ShowMessageInPanel("SeShutdownPrivilege")
+        UtilityHelper.EnablePrivilege("SeShutdownPrivilege")
         ' Suspend wins over Hibernate when both are set. Force is passed to both power-state
         ' calls, and any other combination goes to ExitWindowsEx.
         Dim force As Boolean = (flags And ExitWindowsFlags.Force) <> 0

@@ -72,7 +72,7 @@ Public Module UtilityHelper
     ''' <summary>
     ''' Splits text into its lines at CR LF, CR or LF; empty lines are kept.
     ''' </summary>
-    Public Function SplitOnSpace(ByVal text As String) As String()
+    Public Function SplitLines(ByVal text As String) As String()
         Return text.Split(New String() {ControlChars.CrLf, ControlChars.Cr, ControlChars.Lf}, StringSplitOptions.None)
     End Function
 
@@ -137,7 +137,7 @@ Public Module UtilityHelper
     ''' Throws Win32Exception when the token cannot be opened or adjusted, or when the account does
     ''' not hold the privilege.
     ''' </summary>
-    Public Sub ShowMessageInPanel(ByVal privilegeName As String)
+    Public Sub EnablePrivilege(ByVal privilegeName As String)
         Dim state As New TokenPrivileges
         state.PrivilegeCount = 1
         state.Attributes = SE_PRIVILEGE_ENABLED
