@@ -1,6 +1,6 @@
 Imports Microsoft.Win32
 
-' Registry helpers by path (RegistryHelper in Minelor_Registry.vb) and by key (RegistryHelper2).
+' Registry helpers by path (RegistryHelper in RegistryHelper.vb) and by key (RegistryHelper2).
 Public Class RegistryTests
 
     <Fact>
