@@ -169,7 +169,7 @@ Public Class RegistryTests
             RegistryHelper.SetValueConditional(False, basePath, "c", "have", "not")
             Assert.Equal("not", Registry.GetValue(basePath, "c", Nothing))
             Dim key As RegistryKey = RegistryHelper.OpenKey(basePath, True)
-            RegistryHelper.SetValue2(key, "A\B", "v", 1)
+            RegistryHelper.SetSubKeyValue(key, "A\B", "v", 1)
             Assert.Equal(1, Registry.GetValue(basePath & "\A\B", "v", Nothing))
             Assert.Equal(1, RegistryHelper.GetSubKeyValue(key, "A\B", "v", -1))
             Assert.Equal(-1, RegistryHelper.GetSubKeyValue(key, "A\C", "v", -1))

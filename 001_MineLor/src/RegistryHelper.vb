@@ -376,7 +376,7 @@ Public NotInheritable Class RegistryHelper
             CreateKey(p_strToKey)
         End If
 
-        Dim cchValueLen As Integer
+        Dim errResult As Integer
         Dim strSubKey As String = Nothing
         ' SHCopyKey takes a parent handle plus a subkey name, so the source is given as root
         ' handle and subkey instead of an opened key.
@@ -384,19 +384,19 @@ Public NotInheritable Class RegistryHelper
         Dim destHKEY As IntPtr = OpenKeyHandle(p_strToKey, RegistryAccess.Write)
         Dim kFrom As New RegistryKeyHandle(srcHKEY)
         Try
-            Dim tempBHKEY As New RegistryKeyHandle(destHKEY)
+            Dim kTo As New RegistryKeyHandle(destHKEY)
             Try
-                cchValueLen = ShellNative.SHCopyKey(srcHKEY, strSubKey, destHKEY, 0)
+                errResult = ShellNative.SHCopyKey(srcHKEY, strSubKey, destHKEY, 0)
                 ' SHCopyKey returns a Win32 error code directly; any nonzero code becomes a
                 ' Win32Exception.
-                If cchValueLen <> 0 Then
-                    Throw New Win32Exception(cchValueLen)
+                If errResult <> 0 Then
+                    Throw New Win32Exception(errResult)
                 End If
                 Return
 
             Finally
-                If tempBHKEY IsNot Nothing Then
-                    tempBHKEY.Dispose()
+                If kTo IsNot Nothing Then
+                    kTo.Dispose()
                 End If
             End Try
 
@@ -813,16 +813,16 @@ Public NotInheritable Class RegistryHelper
         ' buffer of that size. A zero-length value gives an empty array. A missing key or value,
         ' or a size change between the two calls, gives Nothing.
         Dim cbData As Integer = 0
-        Dim temp As Integer = NativeRegistry.RegQueryValueEx(KeyHandle, p_strValueName, IntPtr.Zero, p_eValueType, Nothing, cbData)
+        Dim errResult As Integer = NativeRegistry.RegQueryValueEx(KeyHandle, p_strValueName, IntPtr.Zero, p_eValueType, Nothing, cbData)
 
 
-        Select Case temp
+        Select Case errResult
             Case 0, 234
                 Dim buffer(cbData - 1) As Byte
-                temp = NativeRegistry.RegQueryValueEx(KeyHandle, p_strValueName, IntPtr.Zero, p_eValueType, buffer, cbData)
+                errResult = NativeRegistry.RegQueryValueEx(KeyHandle, p_strValueName, IntPtr.Zero, p_eValueType, buffer, cbData)
 
                 NativeRegistry.RegCloseKey(KeyHandle)
-                If temp <> 0 Then
+                If errResult <> 0 Then
                     Return Nothing
                 End If
 
@@ -870,7 +870,7 @@ Public NotInheritable Class RegistryHelper
 
 #Region "Just SetValue"
 
-    Public Shared Sub SetValue2(ByVal subkey As RegistryKey, ByVal p_strPath As String, ByVal p_strValue As String, ByVal p_value As Object)
+    Public Shared Sub SetSubKeyValue(ByVal subkey As RegistryKey, ByVal p_strPath As String, ByVal p_strValue As String, ByVal p_value As Object)
         ' The path under subkey is created if it does not exist yet.
         subkey.CreateSubKey(p_strPath).SetValue(p_strValue, p_value)
     End Sub
