@@ -830,11 +830,11 @@ Public NotInheritable Class HotKeyWindow : Inherits NativeWindow : Implements ID
 
     Protected Overrides Sub WndProc(ByRef m As Message)
 
-        ' 1024 is WindowMessage.User, sent by RegisterCore and UnregisterById. wParam 0 means
+        ' WindowMessage.User is sent by RegisterCore and UnregisterById. wParam 0 means
         ' register and lParam carries HotKey.Value. wParam 1 means unregister and lParam carries
         ' the id. Going through SendMessage runs RegisterHotKey on the thread that owns this
         ' window, which RegisterHotKey requires.
-        If m.Msg = 1024 Then
+        If m.Msg = WindowMessage.User Then
             If m.WParam = CType(0, IntPtr) Then
                 ' The id is the number of handlers stored so far. RegisterCore adds a handler only
                 ' after this succeeds, so a failed registration uses up no id and ids stay equal

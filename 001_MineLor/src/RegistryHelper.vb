@@ -535,7 +535,7 @@ Public NotInheritable Class RegistryHelper
         Dim osVersion As OsVersionLevel = AppEnvironment.WindowsVersion
         ' Lower levels rename by copy then delete. This is not atomic, so a failure between the
         ' two steps leaves both keys in place.
-        If osVersion < 2 Then
+        If osVersion < OsVersionLevel.WinXP Then
             CopyKey(p_strParentKey & "\" & p_strOldName, p_strParentKey & "\" & p_strNewName)
             DeleteKey(p_strParentKey & "\" & p_strOldName)
         Else

@@ -514,7 +514,7 @@ Public NotInheritable Class SystemHelper
         ' Zero access opens the file for its metadata only; sharing allows files already open
         ' elsewhere.
         Dim hFile As IntPtr = NativeMethods.CreateFile(file, 0, FileShareMode.ReadWrite, IntPtr.Zero, _
-                                                       Priority.OpenExisting, 0, IntPtr.Zero)
+                                                       Priority.OpenExisting, FileFlags.None, IntPtr.Zero)
         Dim fi As FileMetadata
         ' Without a handle the function returns 0.
         If hFile <> IntPtr.Zero Then
