@@ -370,30 +370,30 @@ Public NotInheritable Class GraphicsUtil
     ''' <param name="size">kich thuoc tuong doi</param>
     ''' <param name="bounds">kich thuoc quy chieu</param>
     Public Shared Function FitSizeWithin(ByVal size As Size, ByVal bounds As Size) As Size
-        Dim _SizeResult2 As Size
+        Dim _SizeResult As Size
 
-        _SizeResult2 = size
+        _SizeResult = size
         If size.Width > bounds.Width AndAlso size.Height > bounds.Height Then
             ' When both sides are too big, the side with the larger overflow ratio is fitted.
             ' 2000x1000 into 800x600 has ratios 2.5 and 1.67, giving 800x400.
             If size.Width / bounds.Width > size.Height / bounds.Height Then
-                _SizeResult2.Width = bounds.Width
-                _SizeResult2.Height = CInt(_SizeResult2.Width * (size.Height / size.Width))
+                _SizeResult.Width = bounds.Width
+                _SizeResult.Height = CInt(_SizeResult.Width * (size.Height / size.Width))
             Else
-                _SizeResult2.Height = bounds.Height
-                _SizeResult2.Width = CInt(_SizeResult2.Height * (size.Width / size.Height))
+                _SizeResult.Height = bounds.Height
+                _SizeResult.Width = CInt(_SizeResult.Height * (size.Width / size.Height))
             End If
         Else
             ' Only one side overflows here. A size that already fits is returned unchanged.
             If size.Width > bounds.Width Then
-                _SizeResult2.Width = bounds.Width
-                _SizeResult2.Height = CInt(_SizeResult2.Width * (size.Height / size.Width))
+                _SizeResult.Width = bounds.Width
+                _SizeResult.Height = CInt(_SizeResult.Width * (size.Height / size.Width))
             ElseIf size.Height > bounds.Height Then
-                _SizeResult2.Height = bounds.Height
-                _SizeResult2.Width = CInt(_SizeResult2.Height * (size.Width / size.Height))
+                _SizeResult.Height = bounds.Height
+                _SizeResult.Width = CInt(_SizeResult.Height * (size.Width / size.Height))
             End If
         End If
-        Return _SizeResult2
+        Return _SizeResult
     End Function
 #End Region
 
@@ -719,7 +719,7 @@ Public NotInheritable Class HotKeyWindow : Inherits NativeWindow : Implements ID
 
     Public Event HotKeyPressed As HotKeyEventHandler
 
-    Private _Delegate As New List(Of [Delegate])
+    Private _handlers As New List(Of [Delegate])
     Private _hotKeys As New List(Of HotKey)
     Private _disposed As Boolean = False
 
@@ -775,7 +775,7 @@ Public NotInheritable Class HotKeyWindow : Inherits NativeWindow : Implements ID
 
         ' The two lists grow only on success, keeping their indexes equal to the ids given out.
         If _intHotKeyID > -1 Then
-            Me._Delegate.Add(handler)
+            Me._handlers.Add(handler)
             Me._hotKeys.Add(hotKey)
             Return _intHotKeyID
         End If
@@ -794,7 +794,7 @@ Public NotInheritable Class HotKeyWindow : Inherits NativeWindow : Implements ID
         For _intIndexKey As Integer = 0 To Me._hotKeys.Count - 1
             If Me._hotKeys(_intIndexKey) = key Then
                 ' The slot is overwritten with Empty instead of removed, so later entries keep
-                ' index equal to id. The matching handler stays in _Delegate for the same reason.
+                ' index equal to id. The matching handler stays in _handlers for the same reason.
                 Me._hotKeys(_intIndexKey) = CType(HotKey.Empty, HotKey)
                 Return Me.UnregisterById(_intIndexKey)
             End If
@@ -839,7 +839,7 @@ Public NotInheritable Class HotKeyWindow : Inherits NativeWindow : Implements ID
                 ' The id is the number of handlers stored so far. RegisterCore adds a handler only
                 ' after this succeeds, so a failed registration uses up no id and ids stay equal
                 ' to list positions.
-                Dim _IntHotkeyID As Integer = Me._Delegate.Count
+                Dim _IntHotkeyID As Integer = Me._handlers.Count
                 Dim _HotKey As HotKey = New HotKey(m.LParam.ToInt32())
                 If NativeMethods2.RegisterHotKey( _
                     Me.Handle, _IntHotkeyID, _
@@ -857,20 +857,20 @@ Public NotInheritable Class HotKeyWindow : Inherits NativeWindow : Implements ID
                 End If
             End If
         ElseIf m.Msg = 786 Then
-            Dim _CKSKeyResult As New HotKey( _
+            Dim _PressedHotKey As New HotKey( _
                             CType(CInt(PointConverter.LoWord(m.LParam.ToInt32())), HotKeyModifiers), _
                             CType(CInt(PointConverter.HiWord(m.LParam.ToInt32())), Keys))
-            ' wParam is the id given out at registration. It doubles as the index into _Delegate,
+            ' wParam is the id given out at registration. It doubles as the index into _handlers,
             ' which only works because ids are handed out as 0, 1, 2 in the order the delegates
             ' are added.
-            Dim _DelegateHandler As [Delegate] = Me._Delegate.Item(m.WParam.ToInt32())
+            Dim _DelegateHandler As [Delegate] = Me._handlers.Item(m.WParam.ToInt32())
             If _DelegateHandler Is Nothing Then
-                RaiseEvent HotKeyPressed(Me, _CKSKeyResult)
+                RaiseEvent HotKeyPressed(Me, _PressedHotKey)
             Else
                 If TypeOf _DelegateHandler Is MethodInvoker Then
                     DirectCast(_DelegateHandler, MethodInvoker).Invoke()  'Call the delegate that specifically handles this hotkey.
                 Else
-                    DirectCast(_DelegateHandler, KeyCallback).Invoke(_CKSKeyResult)  'Call the delegate that specifically handles this hotkey.
+                    DirectCast(_DelegateHandler, KeyCallback).Invoke(_PressedHotKey)  'Call the delegate that specifically handles this hotkey.
                 End If
             End If   'If
 
@@ -891,7 +891,7 @@ Public NotInheritable Class HotKeyWindow : Inherits NativeWindow : Implements ID
             If disposing Then
                 ' Every id ever given out is unregistered, including ones already removed one by
                 ' one.
-                For _IntKeyID As Integer = 0 To Me._Delegate.Count - 1
+                For _IntKeyID As Integer = 0 To Me._handlers.Count - 1
                     NativeMethods2.UnregisterHotKey(Me.Handle, _IntKeyID)
                 Next
             End If

@@ -64,8 +64,8 @@ Public Class KeyboardHook : Inherits HookBase
         Dim _StructHookData As KeyboardHookData
         Dim _KeysResult As Keys
         Dim _intScanCode As Integer
-        Dim _ThreadActionCKSKey As ActionCallback2(Of HotKey)
-        Dim _Result2 As [Delegate]
+        Dim _ThreadActionHotKey As ActionCallback2(Of HotKey)
+        Dim _DelegateHandler As [Delegate]
 
         _StructHookData = CType(Runtime.InteropServices.Marshal.PtrToStructure(lParam, GetType(KeyboardHookData)), KeyboardHookData)
         _KeysResult = _StructHookData.KeyCode
@@ -92,26 +92,26 @@ Public Class KeyboardHook : Inherits HookBase
                     End If
 
                     _intScanCode = _StructHookData.ScanCode
-                    For Each _StructCKSKey As HotKey In Me._hotKeys.Keys
+                    For Each _StructHotKey As HotKey In Me._hotKeys.Keys
                         ' The match is on scan code, not virtual key, and the modifiers must be
                         ' equal exactly. A hotkey for Ctrl+X does not fire on Ctrl+Shift+X.
-                        If _StructCKSKey.Modifiers = Me._modifiers AndAlso _StructCKSKey.ScanCode = _intScanCode Then
-                            _Result2 = Me._hotKeys(_StructCKSKey)
-                            If _Result2 IsNot Nothing Then
-                                If TypeOf _Result2 Is KeyCallback Then
+                        If _StructHotKey.Modifiers = Me._modifiers AndAlso _StructHotKey.ScanCode = _intScanCode Then
+                            _DelegateHandler = Me._hotKeys(_StructHotKey)
+                            If _DelegateHandler IsNot Nothing Then
+                                If TypeOf _DelegateHandler Is KeyCallback Then
                                     ' Callbacks run on the thread pool, so the hook procedure
                                     ' returns at once. A low-level hook that takes too long holds
                                     ' up keyboard input for the whole desktop. Callbacks therefore
                                     ' never run on the UI thread.
-                                    DirectCast(_Result2, KeyCallback).BeginInvoke(_StructCKSKey, Nothing, Nothing)
-                                ElseIf TypeOf _Result2 Is MethodInvoker Then
-                                    DirectCast(_Result2, MethodInvoker).BeginInvoke(Nothing, Nothing)
+                                    DirectCast(_DelegateHandler, KeyCallback).BeginInvoke(_StructHotKey, Nothing, Nothing)
+                                ElseIf TypeOf _DelegateHandler Is MethodInvoker Then
+                                    DirectCast(_DelegateHandler, MethodInvoker).BeginInvoke(Nothing, Nothing)
                                 End If
                             End If
                             ' The event is raised for every match, including keys registered with
                             ' no callback.
-                            _ThreadActionCKSKey = New ActionCallback2(Of HotKey)(AddressOf Me.OnHotKeyDetected)
-                            _ThreadActionCKSKey.BeginInvoke(_StructCKSKey, Nothing, Nothing)
+                            _ThreadActionHotKey = New ActionCallback2(Of HotKey)(AddressOf Me.OnHotKeyDetected)
+                            _ThreadActionHotKey.BeginInvoke(_StructHotKey, Nothing, Nothing)
                         End If
                     Next
                 End If
