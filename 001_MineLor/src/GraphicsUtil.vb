@@ -62,8 +62,7 @@ Public NotInheritable Class GraphicsUtil
     Public Shared Function RoundToRectangle(ByVal rect As RectangleF) As Rectangle
         ' CInt rounds half to even, and each field is rounded on its own. X 0.5 with Width 2.5
         ' gives X 0 and Width 2.
-        Dim _rect As Rectangle = New Rectangle(CInt(rect.X), CInt(rect.Y), CInt(rect.Width), CInt(rect.Height))
-        Return _rect
+        Return New Rectangle(CInt(rect.X), CInt(rect.Y), CInt(rect.Width), CInt(rect.Height))
     End Function
     ''' <summary>
     ''' Builds a region of all pixels whose ARGB value differs from transparentColor, one row at a
@@ -750,12 +749,12 @@ Public NotInheritable Class HotKeyWindow : Inherits NativeWindow : Implements ID
 
     Public Function Register(ByVal hotKey As HotKey, ByVal callback As KeyCallback) As Integer
 
-        Return Me.RegisterCore(hotKey, CType(callback, [Delegate]))
+        Return Me.RegisterCore(hotKey, callback)
 
     End Function
     Public Function RegisterInvoker(ByVal hotKey As HotKey, ByVal invoker As MethodInvoker) As Integer
 
-        Return Me.RegisterCore(hotKey, CType(invoker, [Delegate]))
+        Return Me.RegisterCore(hotKey, invoker)
 
     End Function
     Public Function RegisterWithoutHandler(ByVal hotKey As HotKey) As Integer
