@@ -55,8 +55,8 @@ Public NotInheritable Class SystemHelper
     ''' <summary>Retrieves the icon of the application that creates this process.</summary>
     Public Shared Function GetWindowIcon(ByVal targetProcess As Process) As Icon
         ' Uses the main window handle even when it is zero.
-        Dim ww As New Window2(targetProcess.MainWindowHandle)
-        Return ww.GetIcon(False)
+        Dim window As New Window2(targetProcess.MainWindowHandle)
+        Return window.GetIcon(False)
     End Function
 
     ''' <summary>Retrieves the icon of the application that creates this process.</summary>
@@ -73,8 +73,8 @@ Public NotInheritable Class SystemHelper
             Return GetFileIcon(fileName, large)
         End If
 
-        Dim ww As New Window2(targetProcess.MainWindowHandle)
-        Return ww.GetIcon(Not large)
+        Dim window As New Window2(targetProcess.MainWindowHandle)
+        Return window.GetIcon(Not large)
     End Function
 
 #End Region
@@ -111,10 +111,10 @@ Public NotInheritable Class SystemHelper
         If indexLastComma < 0 Then Return regSZ
         ' A module or string that fails to load leaves the raw text as the result.
         Try
-            Using rf As New NativeResourceModule(Environment.ExpandEnvironmentVariables(regSZ.Substring(1, indexLastComma - 1)))
+            Using resourceModule As New NativeResourceModule(Environment.ExpandEnvironmentVariables(regSZ.Substring(1, indexLastComma - 1)))
                 ' A non-numeric id raises InvalidCastException, which the Win32Exception handler
                 ' below does not catch.
-                Dim resValue As String = rf.LoadString(CInt(regSZ.Substring(indexLastComma + 2)))
+                Dim resValue As String = resourceModule.LoadString(CInt(regSZ.Substring(indexLastComma + 2)))
                 ' Empty strings are neither cached nor returned; the raw text is returned instead.
                 If resValue.Length > 0 Then
                     If updateMUICache Then
@@ -500,8 +500,8 @@ Public NotInheritable Class SystemHelper
     Public Shared Function DeleteService(ByVal serviceName As String) As Boolean
         Dim hSCM As IntPtr = NativeRegistry.OpenSCManager(Nothing, Nothing, &HF003F)
         If hSCM <> IntPtr.Zero Then
-            Dim hSCE As IntPtr = NativeRegistry.OpenService(hSCM, serviceName, &HF01FF)
-            If hSCE <> IntPtr.Zero AndAlso NativeRegistry.DeleteService(hSCE) > 0 Then
+            Dim hService As IntPtr = NativeRegistry.OpenService(hSCM, serviceName, &HF01FF)
+            If hService <> IntPtr.Zero AndAlso NativeRegistry.DeleteService(hService) > 0 Then
                 ' After the service is deleted, its registry key is removed too. Every other path
                 ' returns False.
                 Registry.LocalMachine.OpenSubKey("SYSTEM\CurrentControlSet\Services", True).DeleteSubKeyTree(serviceName)
