@@ -2,7 +2,7 @@ Imports System.IO
 
 #Region "ShellItem"
 Public NotInheritable Class ShellItem
-    Private path1 As String
+    Private _path As String
     Private _info As ShellFileInfo
     Private isExtension As String
 
@@ -10,7 +10,7 @@ Public NotInheritable Class ShellItem
         If itemPath Is Nothing Then
             Throw New NullReferenceException()
         End If
-        path1 = itemPath
+        _path = itemPath
         ' Only a string whose sole dot is its first character counts as a bare extension. For
         ' example ".txt" qualifies, while "a.txt" and ".tar.gz" (last dot at 4) do not.
         isExtension = itemPath.LastIndexOf("."c) = 0
@@ -23,23 +23,23 @@ Public NotInheritable Class ShellItem
         If isExtension Then
             ' With the use-attributes flag the shell answers from the name and the given attribute
             ' without touching the disk, so a bare extension still returns icon and type data.
-            PathResolver.SHGetFileInfo(path1, FileFlags.Directory, _info, ShellFileInfo.CB_SIZE, flag Or ShellFileInfoFlags.USEFILEATTRIBUTES)
+            PathResolver.SHGetFileInfo(_path, FileFlags.Directory, _info, ShellFileInfo.CB_SIZE, flag Or ShellFileInfoFlags.USEFILEATTRIBUTES)
         Else
-            PathResolver.SHGetFileInfo(path1, FileFlags.None, _info, ShellFileInfo.CB_SIZE, flag)
+            PathResolver.SHGetFileInfo(_path, FileFlags.None, _info, ShellFileInfo.CB_SIZE, flag)
         End If
     End Sub
 
     Public ReadOnly Property IconLocation(Optional ByVal includeIndex As Boolean = False) As String
         Get
             If isExtension Then
-                Return SystemHelper.GetDefaultIconPath(path1)
+                Return SystemHelper.GetDefaultIconPath(_path)
             End If
             Dim index As Integer
             Dim location As String
             Dim folder As IShellFolder
             Dim flags As IShellFolder.ShellFolderAttributes
-            If Directory.Exists(path1) Then
-                Dim item As New ShellFolderItem(path1)
+            If Directory.Exists(_path) Then
+                Dim item As New ShellFolderItem(_path)
                 folder = CType(item.GetUIObject(SpecialFolder.ExtractIcon), IShellFolder)
                 location = New String(ControlChars.NullChar, 1024)
                 folder.GetIconLocation(IShellFolder.ShellFolderDisplayFlags.None, location, location.Length, index, flags)
@@ -52,7 +52,7 @@ Public NotInheritable Class ShellItem
                 ' This produces the "path,index" form, for example "shell32.dll,3".
                 Return String.Concat(location, ",", CStr(index))
             End If
-            Return SystemHelper.GetAssociatedIconPath(path1)
+            Return SystemHelper.GetAssociatedIconPath(_path)
         End Get
     End Property
 
@@ -101,10 +101,10 @@ Public NotInheritable Class ShellItem
     Private Function GetAssoData(ByVal type As AssociationQueryType) As String
         Dim sExt As String
         If isExtension Then
-            sExt = Me.path1
+            sExt = Me._path
         Else
             ' A file with no extension yields an empty string here, and the query then fails.
-            sExt = System.IO.Path.GetExtension(Me.path1)
+            sExt = System.IO.Path.GetExtension(Me._path)
         End If
         Dim iRet As Integer
         ' The first call passes no buffer and only returns the needed length, terminator included.
