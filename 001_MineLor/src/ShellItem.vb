@@ -4,7 +4,7 @@ Imports System.IO
 Public NotInheritable Class ShellItem
     Private _path As String
     Private _info As ShellFileInfo
-    Private isExtension As String
+    Private isExtension As Boolean
 
     Public Sub New(ByVal itemPath As String)
         If itemPath Is Nothing Then
