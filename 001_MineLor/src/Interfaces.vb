@@ -5,7 +5,7 @@ Imports System.Runtime.InteropServices
 ''' breaks every later call.
 ''' </summary>
 <ComImport(), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), Guid("000214E3-0000-0000-C000-000000000046")>
-Public Interface IShellExtension
+Public Interface IShellView
     Sub GetWindow(<Out()> ByRef windowHandle As IntPtr)
     Sub ContextSensitiveHelp(ByVal enterMode As Boolean)
     ''' <summary>
@@ -27,7 +27,7 @@ Public Interface IShellExtension
 End Interface
 
 <ComImport(), InterfaceType(ComInterfaceType.InterfaceIsIUnknown), Guid("000214f4-0000-0000-c000-000000000046")>
-Public Interface IShellMenuHandler
+Public Interface IContextMenu2
     Inherits IContextMenu
 
     ' A COM import interface gets no vtable slots from its base, so the three IContextMenu
