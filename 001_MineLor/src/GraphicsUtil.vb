@@ -435,10 +435,10 @@ Public NotInheritable Class GraphicsUtil
         GraphicsUtil.DrawPolylineHandle(_IntPtrContextDC, points, count)
         graphics.ReleaseHdc(_IntPtrContextDC)
     End Sub
-    Public Shared Sub DrawThickRectangle(ByVal graphics As Graphics, ByVal width As Integer, ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer)
-        GraphicsUtil.DrawPolylinesWithPen(graphics, width, New LineSegment(x1, y1, x2, y2))
+    Public Shared Sub DrawThickLine(ByVal graphics As Graphics, ByVal width As Integer, ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer)
+        GraphicsUtil.DrawSegmentsWithPen(graphics, width, New LineSegment(x1, y1, x2, y2))
     End Sub
-    Public Shared Sub DrawPolylinesWithPen(ByVal graphics As Graphics, ByVal width As Integer, ByVal ParamArray segments As LineSegment())
+    Public Shared Sub DrawSegmentsWithPen(ByVal graphics As Graphics, ByVal width As Integer, ByVal ParamArray segments As LineSegment())
         Dim _IntPtrContextDC As IntPtr
         Dim _IntPtrPenHandle As IntPtr
         Dim _IntPtrOldPenHandle As IntPtr
@@ -453,7 +453,7 @@ Public NotInheritable Class GraphicsUtil
         GdiMethods.DeleteObject(_IntPtrPenHandle)
         graphics.ReleaseHdc(_IntPtrContextDC)
     End Sub
-    Public Shared Sub DrawRectangleLines(ByVal graphics As Graphics, ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer)
+    Public Shared Sub DrawLine(ByVal graphics As Graphics, ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer)
         GraphicsUtil.DrawSegments(graphics, New LineSegment(x1, y1, x2, y2))
     End Sub
     Public Shared Sub DrawSegments(ByVal graphics As Graphics, ByVal ParamArray segments As LineSegment())
