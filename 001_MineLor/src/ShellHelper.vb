@@ -249,14 +249,14 @@ Public NotInheritable Class ShellHelper
     Public Shared Sub ShowProperties(ByVal pathToFileOrFolder As String)
         ' Paths that are neither a directory nor an existing file are ignored without error.
         If ShellNative.PathIsDirectory(pathToFileOrFolder) OrElse ShellNative.PathFileExists(pathToFileOrFolder) Then
-            Dim s As New ShellExecuteInfo
-            s.lpFile = pathToFileOrFolder
-            s.nShow = ShowCommands.Show
+            Dim executeInfo As New ShellExecuteInfo
+            executeInfo.lpFile = pathToFileOrFolder
+            executeInfo.nShow = ShowCommands.Show
             ' The "properties" verb runs through the item's context menu handlers, which needs
             ' SEE_MASK_INVOKEIDLIST.
-            s.fMask = ShellExecuteMaskFlags.SEE_MASK_INVOKEIDLIST
-            s.lpVerb = "properties"
-            PathResolver.ShellExecuteEx(s)
+            executeInfo.fMask = ShellExecuteMaskFlags.SEE_MASK_INVOKEIDLIST
+            executeInfo.lpVerb = "properties"
+            PathResolver.ShellExecuteEx(executeInfo)
         End If
     End Sub
 
