@@ -12,7 +12,7 @@ Public NotInheritable Class ErrorReporter
     ''' <summary>
     ''' Returns the reporter of this process, created on first use.
     ''' </summary>
-    Public Shared Function a() As ErrorReporter
+    Public Shared Function Instance() As ErrorReporter
         SyncLock _lock
             If _instance Is Nothing Then _instance = New ErrorReporter
             Return _instance
@@ -23,7 +23,7 @@ Public NotInheritable Class ErrorReporter
     ''' Shows <paramref name="exception"/> to the user. Reports from several threads are shown one
     ''' after another.
     ''' </summary>
-    Public Sub a(ByVal exception As Exception)
+    Public Sub Report(ByVal exception As Exception)
         If exception Is Nothing Then Return
         Dim report As New System.Text.StringBuilder
         report.AppendLine(exception.Message)

@@ -68,7 +68,7 @@ Public Class FormApplicationBase
     Public Overridable Sub Run()
         If Prepare() Then
             If UseSingleInstance Then
-                SingleInstanceGuard.a(_args, New MainCallback(AddressOf RunApplication), New MainCallback(AddressOf Runner))
+                SingleInstanceGuard.Run(_args, New MainCallback(AddressOf RunApplication), New MainCallback(AddressOf Runner))
             Else
                 RunApplication(Args)
             End If

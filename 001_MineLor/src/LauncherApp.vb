@@ -42,7 +42,7 @@ Public NotInheritable Class LauncherApp
 
     Protected Overrides Sub OnThreadException(sender As Object, e As ThreadExceptionEventArgs)
         UtilityHelper.LogException(e.Exception)
-        ErrorReporter.a().a(e.Exception)
+        ErrorReporter.Instance().Report(e.Exception)
         MyBase.OnThreadException(sender, e)
     End Sub
 
@@ -52,7 +52,7 @@ Public NotInheritable Class LauncherApp
 
         RaiseEvent ExceptionHandling(Me, handlingArgs)
         If handlingArgs.LogException Then UtilityHelper.LogException(CType(e.ExceptionObject, Exception))
-        If handlingArgs.ReportException Then ErrorReporter.a().a(CType(e.ExceptionObject, Exception))
+        If handlingArgs.ReportException Then ErrorReporter.Instance().Report(CType(e.ExceptionObject, Exception))
 
         MyBase.OnUnhandledException(sender, e)
     End Sub

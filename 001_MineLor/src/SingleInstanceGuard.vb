@@ -38,7 +38,7 @@ Public NotInheritable Class SingleInstanceGuard
     ''' every later start to <paramref name="nextInstance"/> (on a background thread). When another
     ''' instance runs, hands it <paramref name="arguments"/> and returns at once.
     ''' </summary>
-    Public Shared Sub a(ByVal arguments As String(), ByVal firstInstance As MainCallback, ByVal nextInstance As MainCallback)
+    Public Shared Sub Run(ByVal arguments As String(), ByVal firstInstance As MainCallback, ByVal nextInstance As MainCallback)
         If arguments Is Nothing Then arguments = New String() {}
         Dim identity As Byte() = Text.Encoding.UTF8.GetBytes(Application.ExecutablePath.ToLowerInvariant() & "|" & Environment.UserDomainName & "\" & Environment.UserName)
         Dim token As Byte()
@@ -148,7 +148,7 @@ Public NotInheritable Class SingleInstanceGuard
                 Try
                     _nextInstance(arguments)
                 Catch ex As Exception
-                    ErrorReporter.a().a(ex)
+                    ErrorReporter.Instance().Report(ex)
                 End Try
             End If
         Loop
