@@ -68,7 +68,7 @@ Public Class FormApplicationBase
     Public Overridable Sub Run()
         If Prepare() Then
             If UseSingleInstance Then
-                SingleInstanceGuard.Run(_args, New MainCallback(AddressOf RunApplication), New MainCallback(AddressOf Runner))
+                SingleInstanceGuard.Run(_args, New Action(Of String())(AddressOf RunApplication), New Action(Of String())(AddressOf Runner))
             Else
                 RunApplication(Args)
             End If
@@ -133,7 +133,7 @@ Public Class FormApplicationBase
         RemoveHandler DirectCast(sender, Form).Shown, AddressOf WithForm_Shown
         ' The second thread may still be building its form: wait until that form has its window.
         SpinWait.SpinUntil(Function() _backgroundForm IsNot Nothing AndAlso _backgroundForm.IsHandleCreated)
-        BackgroundForm.Invoke(New ActionCallback(AddressOf _backgroundForm.Dispose))
+        BackgroundForm.Invoke(New Action(AddressOf _backgroundForm.Dispose))
         _backgroundForm = Nothing
         GetMainForm.Activate()
     End Sub
@@ -147,7 +147,7 @@ Public Class FormApplicationBase
         If _onUiThread Then
             ProcessArguments()
         Else
-            _synchronizer.Invoke(New ActionCallback(AddressOf ProcessArguments), New Object() {})
+            _synchronizer.Invoke(New Action(AddressOf ProcessArguments), New Object() {})
         End If
     End Sub
 

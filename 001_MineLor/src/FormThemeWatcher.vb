@@ -94,7 +94,7 @@ Public NotInheritable Class FormThemeWatcher
         Dim form As Form = _form
         If form Is Nothing Then Return
         If form.IsHandleCreated AndAlso form.InvokeRequired Then
-            form.BeginInvoke(New ActionCallback(AddressOf RaiseThemeChanged))
+            form.BeginInvoke(New Action(AddressOf RaiseThemeChanged))
         Else
             RaiseThemeChanged()
         End If

@@ -64,7 +64,7 @@ Public Class KeyboardHook : Inherits HookBase
         Dim _StructHookData As KeyboardHookData
         Dim _KeysResult As Keys
         Dim _intScanCode As Integer
-        Dim _ThreadActionCKSKey As ActionCallback2(Of HotKey)
+        Dim _ThreadActionCKSKey As Action(Of HotKey)
         Dim _Result2 As [Delegate]
 
         _StructHookData = CType(Runtime.InteropServices.Marshal.PtrToStructure(lParam, GetType(KeyboardHookData)), KeyboardHookData)
@@ -110,7 +110,7 @@ Public Class KeyboardHook : Inherits HookBase
                             End If
                             ' The event is raised for every match, including keys registered with
                             ' no callback.
-                            _ThreadActionCKSKey = New ActionCallback2(Of HotKey)(AddressOf Me.OnHotKeyDetected)
+                            _ThreadActionCKSKey = New Action(Of HotKey)(AddressOf Me.OnHotKeyDetected)
                             _ThreadActionCKSKey.BeginInvoke(_StructCKSKey, Nothing, Nothing)
                         End If
                     Next

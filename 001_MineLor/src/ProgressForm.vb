@@ -19,7 +19,7 @@ Public NotInheritable Class ProgressForm
         ShowPauseButton = 4
     End Enum
     Private _t As Threading.Thread
-    Private _CB As ActionCallback
+    Private _CB As Action
     Private _bIsPaused As Boolean
     Private _bCanceled As Boolean
     Private _mouseMovementOffset As Point
@@ -41,7 +41,7 @@ Public NotInheritable Class ProgressForm
     Public Sub ShowProgress(ByVal iFlags As ProgressOptions)
         ShowProgress(iFlags, Nothing, Nothing)
     End Sub
-    Public Sub ShowProgress(ByVal iFlags As ProgressOptions, ByVal t As Thread, ByVal cb As ActionCallback)
+    Public Sub ShowProgress(ByVal iFlags As ProgressOptions, ByVal t As Thread, ByVal cb As Action)
         L.Text = (Me.Text & AppEnvironment.NewLine & UtilityHelper.GetResourceString(ErrorCode.Calculating))
         PB.Visible = (iFlags And ProgressOptions.ShowProgressBar) <> 0
         ButPause.Visible = (iFlags And ProgressOptions.ShowPauseButton) <> 0
@@ -70,7 +70,7 @@ Public NotInheritable Class ProgressForm
         End While
         ' StopNow sets _bCanceled, so a cancelled run is not stopped a second time here.
         If _bCanceled = False Then
-            Invoke(New ActionCallback2(Of Boolean)(AddressOf Me.StopNow), New Object() {False})
+            Invoke(New Action(Of Boolean)(AddressOf Me.StopNow), New Object() {False})
         End If
     End Sub
     Private Sub ButCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ButCancel.Click
@@ -91,7 +91,7 @@ Public NotInheritable Class ProgressForm
 
     Public Sub Cancel()
         ' Invoke runs StopNow on the UI thread even when Cancel is called from another thread.
-        Invoke(New ActionCallback2(Of Boolean)(AddressOf Me.StopNow), New Object() {True})
+        Invoke(New Action(Of Boolean)(AddressOf Me.StopNow), New Object() {True})
     End Sub
     Private Sub StopNow(ByVal bCancel As Boolean)
         _bCanceled = True

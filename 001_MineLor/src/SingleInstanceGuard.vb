@@ -24,9 +24,9 @@ Public NotInheritable Class SingleInstanceGuard
 
     Private ReadOnly _token As Byte()
     Private ReadOnly _listener As TcpListener
-    Private ReadOnly _nextInstance As MainCallback
+    Private ReadOnly _nextInstance As Action(Of String())
 
-    Private Sub New(ByVal token As Byte(), ByVal listener As TcpListener, ByVal nextInstance As MainCallback)
+    Private Sub New(ByVal token As Byte(), ByVal listener As TcpListener, ByVal nextInstance As Action(Of String()))
         _token = token
         _listener = listener
         _nextInstance = nextInstance
@@ -38,7 +38,7 @@ Public NotInheritable Class SingleInstanceGuard
     ''' every later start to <paramref name="nextInstance"/> (on a background thread). When another
     ''' instance runs, hands it <paramref name="arguments"/> and returns at once.
     ''' </summary>
-    Public Shared Sub Run(ByVal arguments As String(), ByVal firstInstance As MainCallback, ByVal nextInstance As MainCallback)
+    Public Shared Sub Run(ByVal arguments As String(), ByVal firstInstance As Action(Of String()), ByVal nextInstance As Action(Of String()))
         If arguments Is Nothing Then arguments = New String() {}
         Dim identity As Byte() = Text.Encoding.UTF8.GetBytes(Application.ExecutablePath.ToLowerInvariant() & "|" & Environment.UserDomainName & "\" & Environment.UserName)
         Dim token As Byte()
