@@ -13,14 +13,14 @@ Public NotInheritable Class AppRegistry
     Private Shared _policiesWritable As Boolean
 
     Private Const GlobalKeyName As String = "Global"
-    Private Shared A_Storage As ConfigNode
-    Private Shared A_GlobalNode As ConfigNode
-    Private Shared A_UserKey As RegistryKey
-    Private Shared A_MachineKey As RegistryKey
-    Private Shared A_UserGlobalKey As RegistryKey
-    Private Shared A_MachineGlobalKey As RegistryKey
-    Private Shared A_StorageHelper As NodeSettings
-    Private Shared A_SubStorageHelper As NodeSettings
+    Private Shared _storage As ConfigNode
+    Private Shared _globalNode As ConfigNode
+    Private Shared _userKey As RegistryKey
+    Private Shared _machineKey As RegistryKey
+    Private Shared _userGlobalKey As RegistryKey
+    Private Shared _machineGlobalKey As RegistryKey
+    Private Shared _storageHelper As NodeSettings
+    Private Shared _subStorageHelper As NodeSettings
 
     Public Shared ReadOnly LocalDataPath As String = IO.Path.Combine(AppInfo.UserDataFolder, "RegToy")
     Public Shared ReadOnly RoamingDataPath As String = IO.Path.Combine(AppInfo.CommonDataFolder, "RegToy")
@@ -35,21 +35,21 @@ Public NotInheritable Class AppRegistry
     ''' </summary>
     Public Shared ReadOnly Property GetUserKey() As RegistryKey
         Get
-            If A_UserKey Is Nothing Then
+            If _userKey Is Nothing Then
                 Dim writable As Boolean = True
-                A_UserKey = RegistryHelper.OpenOrCreateKey(UserRegistryRoot, writable, True)
+                _userKey = RegistryHelper.OpenOrCreateKey(UserRegistryRoot, writable, True)
             End If
-            Return A_UserKey
+            Return _userKey
         End Get
     End Property
 
     Public Shared ReadOnly Property GetMachineKey() As RegistryKey
         Get
-            If A_MachineKey Is Nothing Then
+            If _machineKey Is Nothing Then
                 Dim writable As Boolean = True
-                A_MachineKey = RegistryHelper.OpenOrCreateKey(MachineRegistryRoot, writable, True)
+                _machineKey = RegistryHelper.OpenOrCreateKey(MachineRegistryRoot, writable, True)
             End If
-            Return A_MachineKey
+            Return _machineKey
         End Get
     End Property
 
@@ -58,15 +58,15 @@ Public NotInheritable Class AppRegistry
     ''' </summary>
     Public Shared ReadOnly Property GetUserGlobalKey() As RegistryKey
         Get
-            If A_UserGlobalKey Is Nothing Then A_UserGlobalKey = GetUserKey.CreateSubKey(GlobalKeyName)
-            Return A_UserGlobalKey
+            If _userGlobalKey Is Nothing Then _userGlobalKey = GetUserKey.CreateSubKey(GlobalKeyName)
+            Return _userGlobalKey
         End Get
     End Property
 
     Public Shared ReadOnly Property SubKeyGlobal() As RegistryKey
         Get
-            If A_MachineGlobalKey Is Nothing Then A_MachineGlobalKey = GetMachineKey.CreateSubKey(GlobalKeyName)
-            Return A_MachineGlobalKey
+            If _machineGlobalKey Is Nothing Then _machineGlobalKey = GetMachineKey.CreateSubKey(GlobalKeyName)
+            Return _machineGlobalKey
         End Get
     End Property
 
@@ -82,44 +82,44 @@ Public NotInheritable Class AppRegistry
 
     Public Shared ReadOnly Property Storage() As ConfigNode
         Get
-            If A_Storage Is Nothing Then
-                A_Storage = ConfigNode.RegistryTree.FromRegistryPath(UserRegistryRoot)
-                If A_Storage Is Nothing Then
-                    Dim a As New ConfigNode
-                    a.GetTypedValue(Of String)("RegToy")
-                    A_Storage = a
+            If _storage Is Nothing Then
+                _storage = ConfigNode.RegistryTree.FromRegistryPath(UserRegistryRoot)
+                If _storage Is Nothing Then
+                    Dim newStorage As New ConfigNode
+                    newStorage.GetTypedValue(Of String)("RegToy")
+                    _storage = newStorage
                 End If
             End If
-            Return A_Storage
+            Return _storage
         End Get
     End Property
 
     Public Shared ReadOnly Property StorageHelper() As NodeSettings
         Get
-            If A_StorageHelper Is Nothing Then A_StorageHelper = New NodeSettings(Storage)
-            Return A_StorageHelper
+            If _storageHelper Is Nothing Then _storageHelper = New NodeSettings(Storage)
+            Return _storageHelper
         End Get
     End Property
 
     Public Shared ReadOnly Property GetGlobalSettingsNode() As ConfigNode
         Get
-            If A_GlobalNode Is Nothing Then A_GlobalNode = Storage.Nodes.GetOrAddChild(GlobalKeyName)
-            Return A_GlobalNode
+            If _globalNode Is Nothing Then _globalNode = Storage.Nodes.GetOrAddChild(GlobalKeyName)
+            Return _globalNode
         End Get
     End Property
 
     Public Shared ReadOnly Property SubStorageHelper() As NodeSettings
         Get
-            If A_SubStorageHelper Is Nothing Then A_SubStorageHelper = New NodeSettings(GetGlobalSettingsNode)
-            Return A_SubStorageHelper
+            If _subStorageHelper Is Nothing Then _subStorageHelper = New NodeSettings(GetGlobalSettingsNode)
+            Return _subStorageHelper
         End Get
     End Property
 
-    Public Shared Sub SetPolicyPassword(a1 As String)
-        If String.IsNullOrEmpty(a1) Then
+    Public Shared Sub SetPolicyPassword(password As String)
+        If String.IsNullOrEmpty(password) Then
             If PoliciesKeyRegToy IsNot Nothing AndAlso PoliciesKeyRegToy.GetValue(String.Empty) IsNot Nothing Then PoliciesKeyRegToy.DeleteValue(String.Empty)
         Else
-            Registry.SetValue(PoliciesKeyGlobal, String.Empty, MD5.Create().ComputeHash(Text.Encoding.Unicode.GetBytes(a1)), RegistryValueKind.Binary)
+            Registry.SetValue(PoliciesKeyGlobal, String.Empty, MD5.Create().ComputeHash(Text.Encoding.Unicode.GetBytes(password)), RegistryValueKind.Binary)
         End If
     End Sub
 

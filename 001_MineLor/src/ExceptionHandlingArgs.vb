@@ -6,7 +6,7 @@ Public NotInheritable Class ExceptionHandlingArgs
 
     Public Exception As Exception
 
-    Public Sub New(a0 As Exception)
-        Exception = a0
+    Public Sub New(ex As Exception)
+        Exception = ex
     End Sub
 End Class

@@ -68,7 +68,7 @@ Public Class FormApplicationBase
     Public Overridable Sub Run()
         If Prepare() Then
             If UseSingleInstance Then
-                SingleInstanceGuard.Run(_args, New Action(Of String())(AddressOf RunApplication), New Action(Of String())(AddressOf Runner))
+                SingleInstanceGuard.Run(_args, New Action(Of String())(AddressOf RunApplication), New Action(Of String())(AddressOf ReceiveArguments))
             Else
                 RunApplication(Args)
             End If
@@ -89,12 +89,12 @@ Public Class FormApplicationBase
             _synchronizer = New UiSynchronizer
         End If
 
-        Dim af As New CancellablePathEventArgs(arguments)
-        OnStarting(af)
+        Dim startingArgs As New CancellablePathEventArgs(arguments)
+        OnStarting(startingArgs)
 
-        Dim withForm As Form
+        Dim mainForm As Form
         Dim backgroundFormLoadThread As Thread
-        If Not af.Cancel AndAlso MainFormType IsNot Nothing Then
+        If Not startingArgs.Cancel AndAlso MainFormType IsNot Nothing Then
             If _appContext Is Nothing Then _appContext = New ApplicationContext
 
             If SecondaryFormType IsNot Nothing Then
@@ -102,11 +102,11 @@ Public Class FormApplicationBase
                 backgroundFormLoadThread.Start()
             End If
 
-            withForm = UtilityHelper.CreateInstance(Of Form)(MainFormType)
-            withForm.ShowInTaskbar = ShowInTaskbar
-            If DisplayMode <> DisplayMode.Hidden Then AddHandler withForm.Load, AddressOf ApplyDisplayMode
-            If SecondaryFormType IsNot Nothing Then AddHandler withForm.Shown, AddressOf WithForm_Shown
-            SetMainForm(withForm)
+            mainForm = UtilityHelper.CreateInstance(Of Form)(MainFormType)
+            mainForm.ShowInTaskbar = ShowInTaskbar
+            If DisplayMode <> DisplayMode.Hidden Then AddHandler mainForm.Load, AddressOf ApplyDisplayMode
+            If SecondaryFormType IsNot Nothing Then AddHandler mainForm.Shown, AddressOf MainForm_Shown
+            SetMainForm(mainForm)
             Application.Run(_appContext)
             SetMainForm(Nothing)
         End If
@@ -129,8 +129,8 @@ Public Class FormApplicationBase
         Application.Run(_backgroundForm)
     End Sub
 
-    Private Sub WithForm_Shown(sender As Object, e As EventArgs)
-        RemoveHandler DirectCast(sender, Form).Shown, AddressOf WithForm_Shown
+    Private Sub MainForm_Shown(sender As Object, e As EventArgs)
+        RemoveHandler DirectCast(sender, Form).Shown, AddressOf MainForm_Shown
         ' The second thread may still be building its form: wait until that form has its window.
         SpinWait.SpinUntil(Function() _backgroundForm IsNot Nothing AndAlso _backgroundForm.IsHandleCreated)
         BackgroundForm.Invoke(New Action(AddressOf _backgroundForm.Dispose))
@@ -142,7 +142,7 @@ Public Class FormApplicationBase
         RaiseEvent Starting(Me, e)
     End Sub
 
-    Private Sub Runner(arguments As String())
+    Private Sub ReceiveArguments(arguments As String())
         _args = arguments
         If _onUiThread Then
             ProcessArguments()
@@ -152,21 +152,21 @@ Public Class FormApplicationBase
     End Sub
 
     Private Sub ProcessArguments()
-        Dim a As New PathEventArgs(_args)
-        OnArgumentsReceived(a)
+        Dim receivedArgs As New PathEventArgs(_args)
+        OnArgumentsReceived(receivedArgs)
 
         If _appContext.MainForm IsNot Nothing Then
-            Dim ac As New Window2(_appContext.MainForm)
-            If a.AllowUndo Then
-                ac.Activate()
-                ac.Flash()
+            Dim mainWindow As New Window2(_appContext.MainForm)
+            If receivedArgs.AllowUndo Then
+                mainWindow.Activate()
+                mainWindow.Flash()
             End If
 
-            If a.AllowCancel AndAlso ac.IsMinimized() Then
-                ac.SetShowState(ShowCommands.e)
+            If receivedArgs.AllowCancel AndAlso mainWindow.IsMinimized() Then
+                mainWindow.SetShowState(ShowCommands.e)
             End If
-            If a.ShowProgress AndAlso Not ac.IsVisible() Then
-                ac.SetVisible(True)
+            If receivedArgs.ShowProgress AndAlso Not mainWindow.IsVisible() Then
+                mainWindow.SetVisible(True)
             End If
         End If
     End Sub
@@ -195,9 +195,9 @@ Public Class FormApplicationBase
         End Get
     End Property
 
-    Public Sub SetMainForm(a1 As Form)
+    Public Sub SetMainForm(mainForm As Form)
         If _appContext.MainForm IsNot Nothing Then RemoveHandler _appContext.MainForm.FormClosed, AddressOf MainForm_FormClosed
-        _appContext.MainForm = a1
+        _appContext.MainForm = mainForm
         If _appContext.MainForm IsNot Nothing Then AddHandler _appContext.MainForm.FormClosed, AddressOf MainForm_FormClosed
     End Sub
 

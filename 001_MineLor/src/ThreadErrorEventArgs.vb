@@ -7,11 +7,11 @@ Public Class ThreadErrorEventArgs
 
 #Region " Constructor "
     ''' <summary>
-    ''' Continuable comes from ae; the exception goes to the base class.
+    ''' Continuable is set here; the exception goes to the base class.
     ''' </summary>
-    Public Sub New(ByVal ae As Boolean, ByVal e As Exception)
+    Public Sub New(ByVal continuable As Boolean, ByVal e As Exception)
         MyBase.New(e)
-        Me.Continuable = ae
+        Me.Continuable = continuable
     End Sub
 #End Region
 End Class
