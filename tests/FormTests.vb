@@ -5,7 +5,7 @@ Imports Microsoft.Win32
 
 ''' <summary>
 ''' The library's forms: CommonForm and its theme menu, ProgressForm, BorderlessOverlayForm,
-''' ToolTipForm with InfoIcon, and OptionsForm.
+''' ToolTipForm with InfoIcon, and PolicyPasswordForm.
 ''' </summary>
 Public Class FormTests
 
@@ -291,14 +291,14 @@ Public Class FormTests
         Dim okResult, cancelResult As DialogResult
         UiThread.Run(
             Sub()
-                Using f As New OptionsForm(hash)
+                Using f As New PolicyPasswordForm(hash)
                     UiThread.OnceOpen(Function(x) x Is f, Sub(x)
                                                              x.Controls.OfType(Of TextBox)().Single().Text = "secret"
                                                              UiThread.Press(x, "OK")
                                                          End Sub)
                     okResult = f.ShowDialog()
                 End Using
-                Using f As New OptionsForm(hash)
+                Using f As New PolicyPasswordForm(hash)
                     UiThread.OnceOpen(Function(x) x Is f, Sub(x)
                                                              x.Controls.OfType(Of TextBox)().Single().Text = "secret"
                                                              UiThread.Press(x, "Cancel")

@@ -375,19 +375,19 @@ Public Class HostTests
     Public Sub RunOfAProtectedToolGoesThroughThePolicyPrompt()
         Dim policy As RegistryKey = Registry.LocalMachine.CreateSubKey("SOFTWARE\Policies\VELDEDEX\RegToy")
         Dim savedHash As Object = policy.GetValue(String.Empty)
-        Dim wasPermitted As Boolean = AppRegistry.IsAppPermitted(Tool)
+        Dim wasPermitted As Boolean = AppRegistry.IsAppProtected(Tool)
         Dim password As String = Guid.NewGuid().ToString("N")
         Dim created As Integer = ProbeForm.Instances
         Try
             AppRegistry.SetPolicyPassword(password)
-            AppRegistry.SetAppPermitted(Tool, True)
+            AppRegistry.SetAppProtected(Tool, True)
 
             ' Cancel at the prompt: the tool does not start.
             Dim cancelled As New LauncherApp({}, GetType(ProbeForm), Tool)
             Dim started As Boolean
             AddHandler cancelled.Starting, Sub(s, e) started = True
             UiThread.Run(Sub()
-                             UiThread.OnceOpen(Function(f) TypeOf f Is OptionsForm, Sub(f) UiThread.Press(f, "Cancel"))
+                             UiThread.OnceOpen(Function(f) TypeOf f Is PolicyPasswordForm, Sub(f) UiThread.Press(f, "Cancel"))
                              cancelled.Run()
                          End Sub)
             Assert.False(started)
@@ -397,7 +397,7 @@ Public Class HostTests
             Dim allowed As New LauncherApp({}, GetType(ProbeForm), Tool)
             ProbeForm.WhenShown = Sub(f) f.CloseLater()
             UiThread.Run(Sub()
-                             UiThread.OnceOpen(Function(f) TypeOf f Is OptionsForm,
+                             UiThread.OnceOpen(Function(f) TypeOf f Is PolicyPasswordForm,
                                                Sub(f)
                                                    f.Controls.OfType(Of TextBox)().Single().Text = password
                                                    UiThread.Press(f, "OK")
@@ -406,7 +406,7 @@ Public Class HostTests
                          End Sub)
             Assert.Equal(created + 1, ProbeForm.Instances)
         Finally
-            AppRegistry.SetAppPermitted(Tool, wasPermitted)
+            AppRegistry.SetAppProtected(Tool, wasPermitted)
             If savedHash Is Nothing Then
                 policy.DeleteValue(String.Empty, False)
             Else

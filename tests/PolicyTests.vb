@@ -2,7 +2,7 @@ Imports System.Security.Cryptography
 Imports Microsoft.Win32
 Imports MineLor.RegToy
 
-' Policy password and protected tools (AppRegistry, AppSettings, OptionsForm), as LauncherApp
+' Policy password and protected tools (AppRegistry, AppSettings, PolicyPasswordForm), as LauncherApp
 ' asks for it before a tool starts.
 Public Class PolicyTests
 
@@ -23,7 +23,7 @@ Public Class PolicyTests
     Public Sub ProtectedToolStartsOnlyAfterTheRightPassword()
         Using KeepPolicy()
             AppRegistry.SetPolicyPassword("abc")
-            AppRegistry.SetAppPermitted(ApplicationName.RandomScreenSaver, True)
+            AppRegistry.SetAppProtected(ApplicationName.RandomScreenSaver, True)
             Assert.Equal(16, AppRegistry.GetPolicyPasswordHash().Length)
             Assert.True(New AppSettings(ApplicationName.RandomScreenSaver).IsPolicyEnabled)
 
@@ -57,7 +57,7 @@ Public Class PolicyTests
             Assert.Null(AppRegistry.GetPolicyPasswordHash())
             Assert.False(tool.IsPolicyEnabled)
             Using user As New PolicyUser("abc")
-                Assert.True(tool.ShowOptionsDialog())
+                Assert.True(tool.AskPolicyPassword())
                 Assert.Equal(0, user.Typed)
             End Using
 
@@ -67,7 +67,7 @@ Public Class PolicyTests
             End Using
             Assert.Equal(RegistryValueKind.Binary, TestRegistry.OpenRaw(PolicyKey, False).GetValueKind(String.Empty))
             tool.SetPolicyEnabled(False)
-            Assert.False(AppRegistry.IsAppPermitted(ApplicationName.RandomScreenSaver))
+            Assert.False(AppRegistry.IsAppProtected(ApplicationName.RandomScreenSaver))
             Assert.False(tool.IsPolicyEnabled)
 
             ' Options always counts as protected.
@@ -88,7 +88,7 @@ Public Class PolicyTests
     End Sub
 
     ''' <summary>
-    ''' Plays the user at the policy dialog from a timer: types the password into the OptionsForm
+    ''' Plays the user at the policy dialog from a timer: types the password into the PolicyPasswordForm
     ''' and presses OK; a message box (a wrong password) is closed and the dialog then cancelled.
     ''' After 10 s every open form is closed, so a test never hangs.
     ''' </summary>
@@ -118,7 +118,7 @@ Public Class PolicyTests
             End If
 
             Dim message As Form = forms.FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm")
-            Dim dialog As OptionsForm = forms.OfType(Of OptionsForm)().FirstOrDefault()
+            Dim dialog As PolicyPasswordForm = forms.OfType(Of PolicyPasswordForm)().FirstOrDefault()
             If message IsNot Nothing Then
                 MessageCaptions.Add(message.Text)
                 message.Close()

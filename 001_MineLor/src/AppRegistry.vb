@@ -138,12 +138,12 @@ Public NotInheritable Class AppRegistry
         Return True
     End Function
 
-    Public Shared Function IsAppPermitted(name As ApplicationName) As Boolean
+    Public Shared Function IsAppProtected(name As ApplicationName) As Boolean
         If PoliciesKeyRegToy Is Nothing Then Return False
         Return name = ApplicationName.Options OrElse PoliciesKeyRegToy.GetValue(name.ToString) IsNot Nothing
     End Function
 
-    Public Shared Sub SetAppPermitted(name As ApplicationName, value As Boolean)
+    Public Shared Sub SetAppProtected(name As ApplicationName, value As Boolean)
         If name <> ApplicationName.Options Then
             If PoliciesKeyRegToy IsNot Nothing AndAlso _policiesWritable Then
                 If value Then

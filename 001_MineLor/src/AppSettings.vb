@@ -72,7 +72,7 @@ Public NotInheritable Class AppSettings
 
     Public ReadOnly Property IsPolicyEnabled As Boolean
         Get
-            If Not AppRegistry.HasPolicyPassword() OrElse Not AppRegistry.IsAppPermitted(_appName) Then
+            If Not AppRegistry.HasPolicyPassword() OrElse Not AppRegistry.IsAppProtected(_appName) Then
                 Return False
             End If
             Return True
@@ -80,12 +80,12 @@ Public NotInheritable Class AppSettings
     End Property
 
     Public Sub SetPolicyEnabled(value As Boolean)
-        AppRegistry.SetAppPermitted(_appName, value)
+        AppRegistry.SetAppProtected(_appName, value)
     End Sub
 
-    Public Function ShowOptionsDialog() As Boolean
+    Public Function AskPolicyPassword() As Boolean
         If IsPolicyEnabled Then
-            Dim dialog As New OptionsForm(AppRegistry.GetPolicyPasswordHash())
+            Dim dialog As New PolicyPasswordForm(AppRegistry.GetPolicyPasswordHash())
             Return dialog.ShowDialog() = DialogResult.OK
         End If
         Return True

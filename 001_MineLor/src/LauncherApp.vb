@@ -8,7 +8,7 @@ Public NotInheritable Class LauncherApp
 
     Private _settings As AppSettings
     Private _isStartup As Boolean
-    Public ShowOptionsDialog As Boolean = True
+    Public AskPolicyPassword As Boolean = True
     Public IsActive As Boolean = True
 
     Sub New(arguments As String(), formType As Type, appName As ApplicationName)
@@ -36,7 +36,7 @@ Public NotInheritable Class LauncherApp
     End Property
 
     Protected Overrides Function Prepare() As Boolean
-        If ShowOptionsDialog Then Return MyBase.Prepare() AndAlso _settings.ShowOptionsDialog()
+        If AskPolicyPassword Then Return MyBase.Prepare() AndAlso _settings.AskPolicyPassword()
         Return MyBase.Prepare()
     End Function
 

@@ -6,7 +6,7 @@ Imports System.Security.Cryptography
 ''' it) equals the stored hash; a wrong password leaves the dialog open, and Cancel or closing the
 ''' window gives Cancel.
 ''' </summary>
-Public NotInheritable Class OptionsForm
+Public NotInheritable Class PolicyPasswordForm
     Inherits Form
 
     Private ReadOnly _hash As Byte()
