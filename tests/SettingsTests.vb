@@ -35,7 +35,7 @@ Public Class SettingsTests
             Finally
                 AppDomain.Unload(domain)
             End Try
-            settings.Settings.GetValue("Lib6Node", CObj(3))
+            settings.Settings.SetValue("Lib6Node", CObj(3))
             Assert.Equal(3, settings.Config.GetRawValue("Lib6Node"))
             settings.Config.Settings.RemoveSetting("Lib6Node")
         End Using
@@ -167,7 +167,7 @@ Public Class SettingsTests
         Assert.Equal(1, raised)
 
         ' A section is a child node of its own.
-        settings.OpenSection("Sub").GetValue("s", CObj("v"))
+        settings.OpenSection("Sub").SetValue("s", CObj("v"))
         Assert.Equal("v", node.GetChild("Sub").GetRawValue("s"))
     End Sub
 

@@ -14,7 +14,7 @@ Public Class RegistrySettings
         Return RegistryHelper2.GetValue(Of T)(RootKey, name, defaultValue)
     End Function
 
-    Public Overrides Sub GetValue(ByVal name As String, ByVal value As Object)
+    Public Overrides Sub SetValue(ByVal name As String, ByVal value As Object)
         ' Writes directly to RootKey under name.
         RootKey.SetValue(name, value)
     End Sub

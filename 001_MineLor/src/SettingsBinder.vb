@@ -29,10 +29,9 @@ Public MustInherit Class SettingsBinder
     Public MustOverride Function OpenSection(ByVal name As String) As SettingsBinder
     Public MustOverride Function GetValue(Of T)(ByVal name As String, ByVal defaultValue As T) As T
     ''' <summary>
-    ''' Despite its name, this overload writes value under name. SaveAll, ResetAll and the change
-    ''' handlers all store through it.
+    ''' Writes value under name. SaveAll, ResetAll and the change handlers all store through it.
     ''' </summary>
-    Public MustOverride Sub GetValue(ByVal name As String, ByVal value As Object)
+    Public MustOverride Sub SetValue(ByVal name As String, ByVal value As Object)
 
     ''' <summary>
     ''' When BindToCheckEvent is True, every change of Checked is written at once, except while
@@ -147,7 +146,7 @@ Public MustInherit Class SettingsBinder
         NewEventSetting.Target = Obj
         NewEventSetting.Key = Setting
         NewEventSetting.Value = DefaultValue
-        NewEventSetting.IsComputed = OnlyGetValue
+        NewEventSetting.IsReadOnly = OnlyGetValue
         EventSettings.Add(NewEventSetting)
         Return NewEventSetting
     End Function
@@ -233,37 +232,37 @@ Public MustInherit Class SettingsBinder
         Dim cob As ComboBox
         Dim list As ListView
         For Each Item In EventSettings
-            If Item.IsComputed = False Then
+            If Item.IsReadOnly = False Then
                 Select Case Item.Mode
                     Case BindingMode.Control
                         Select Case Item.Kind
                             Case ControlKind.CheckState
                                 If TypeOf Item.Target Is CheckBox Then
                                     chkbox = CType(Item.Target, CheckBox)
-                                    GetValue(Item.Key, CObj(chkbox.Checked))
+                                    SetValue(Item.Key, chkbox.Checked)
                                 ElseIf TypeOf Item.Target Is KryptonCheckBox Then
                                     kr_chkbox = CType(Item.Target, KryptonCheckBox)
-                                    GetValue(Item.Key, CObj(kr_chkbox.Checked))
+                                    SetValue(Item.Key, kr_chkbox.Checked)
                                 End If
                             Case ControlKind.TextValue
                                 txtbox = CType(Item.Target, TextBox)
-                                GetValue(Item.Key, CObj(txtbox.Text))
+                                SetValue(Item.Key, txtbox.Text)
                             Case ControlKind.NumericValue
                                 If TypeOf Item.Target Is NumericUpDown Then
                                     num = CType(Item.Target, NumericUpDown)
-                                    GetValue(Item.Key, CObj(num.Value))
+                                    SetValue(Item.Key, num.Value)
                                 ElseIf TypeOf Item.Target Is ComboBox Then
                                     cob = CType(Item.Target, ComboBox)
-                                    GetValue(Item.Key, CObj(cob.SelectedIndex))
+                                    SetValue(Item.Key, cob.SelectedIndex)
                                 End If
                             Case ControlKind.ListItems
                                 list = CType(Item.Target, ListView)
-                                GetValue(Item.Key, CObj(UtilityHelper.GetItemTexts(list)))
+                                SetValue(Item.Key, UtilityHelper.GetItemTexts(list))
                         End Select
                     Case BindingMode.Raw
-                        GetValue(Item.Key, Item.Target)
+                        SetValue(Item.Key, Item.Target)
                     Case BindingMode.Computed
-                        GetValue(Item.Key, CType(Item.Target, IValueControl).Value)
+                        SetValue(Item.Key, CType(Item.Target, IValueControl).Value)
                 End Select
             End If
         Next
@@ -274,8 +273,8 @@ Public MustInherit Class SettingsBinder
     ''' </summary>
     Public Sub ResetAll()
         For Each Item In EventSettings
-            If Item.IsComputed = False Then
-                GetValue(Item.Key, Item.Value)
+            If Item.IsReadOnly = False Then
+                SetValue(Item.Key, Item.Value)
             End If
         Next
         LoadAll()
@@ -286,7 +285,7 @@ Public MustInherit Class SettingsBinder
         Public Value As Object
         Public Mode As BindingMode
         Public Kind As ControlKind
-        Public IsComputed As Boolean
+        Public IsReadOnly As Boolean
     End Class
     ''' <summary>
     ''' Several entries may share one target. The change handlers use only the first one found.
@@ -300,7 +299,7 @@ Public MustInherit Class SettingsBinder
             ' Only the first entry bound to this control is written. Any later entry for the same
             ' control is not updated on change.
             If Item.Target Is Obj Then
-                GetValue(Item.Key, CObj(Obj.Checked))
+                SetValue(Item.Key, Obj.Checked)
                 RaiseEvent BindingChanged(Item)
                 Exit Sub
             Else
@@ -313,7 +312,7 @@ Public MustInherit Class SettingsBinder
         Dim Obj As KryptonCheckBox = CType(sender, KryptonCheckBox)
         For Each Item In EventSettings
             If Item.Target Is Obj Then
-                GetValue(Item.Key, CObj(Obj.Checked))
+                SetValue(Item.Key, Obj.Checked)
                 RaiseEvent BindingChanged(Item)
                 Exit Sub
             Else
@@ -326,7 +325,7 @@ Public MustInherit Class SettingsBinder
         Dim Obj As NumericUpDown = CType(sender, NumericUpDown)
         For Each Item In EventSettings
             If Item.Target Is Obj Then
-                GetValue(Item.Key, CObj(Obj.Value))
+                SetValue(Item.Key, Obj.Value)
                 RaiseEvent BindingChanged(Item)
                 Exit Sub
             Else
@@ -339,7 +338,7 @@ Public MustInherit Class SettingsBinder
         Dim Obj As ComboBox = CType(sender, ComboBox)
         For Each Item In EventSettings
             If Item.Target Is Obj Then
-                GetValue(Item.Key, CObj(Obj.SelectedIndex))
+                SetValue(Item.Key, Obj.SelectedIndex)
                 RaiseEvent BindingChanged(Item)
                 Exit Sub
             Else
