@@ -119,7 +119,7 @@ Public Class LocalizationTests
                 Dim late As New Label With {.Name = "Late"}
                 later.Controls.Add(late)
                 TranslationManager.RegisterControl(later, "Later")
-                TranslationManager.UnregisterTree(later)
+                TranslationManager.TranslateNow(later)
                 Assert.Equal("Translated", late.Text)
             End Using
         End Using

@@ -181,7 +181,7 @@ Public NotInheritable Class TranslationManager
             ' Only components remove themselves on disposal. Any other ITranslatable stays in the
             ' dictionary until UnregisterComponent is called.
             If TypeOf translatable Is Component Then
-                AddHandler CType(translatable, Component).Disposed, AddressOf DisposeTranslated
+                AddHandler CType(translatable, Component).Disposed, AddressOf Registered_Disposed
             End If
         End If
     End Sub
@@ -207,12 +207,12 @@ Public NotInheritable Class TranslationManager
             _registeredTexts.Add(ctrl, key)
             ' The handler is added only on first registration, so a control registered twice is
             ' removed once when it is disposed.
-            AddHandler ctrl.Disposed, AddressOf DisposeTranslated
+            AddHandler ctrl.Disposed, AddressOf Registered_Disposed
         End If
     End Sub
 
     ' Chính Control đó sẽ Handle sự kiện Disposed
-    Private Shared Sub DisposeTranslated(ByVal sender As Object, ByVal e As EventArgs)
+    Private Shared Sub Registered_Disposed(ByVal sender As Object, ByVal e As EventArgs)
         Remove_Internal(sender)
     End Sub
 
@@ -277,7 +277,7 @@ Public NotInheritable Class TranslationManager
     End Sub
 
     Public Shared Sub ApplyLanguage()
-        Dim conv As Object
+        Dim registered As Object
         RaiseEvent LanguageChanging()
 
         ' The two events fire even under the built-in language, so listeners run on every change.
@@ -285,16 +285,16 @@ Public NotInheritable Class TranslationManager
             ' The keys are enumerated while translating, so nothing reached from here may
             ' register, unregister or dispose a registered object. The dictionary would change
             ' under the loop and the enumeration would throw.
-            For Each conv In _registeredTexts.Keys
-                TranslateRegistered(conv)
-            Next conv
+            For Each registered In _registeredTexts.Keys
+                TranslateRegistered(registered)
+            Next registered
         End If
 
         RaiseEvent LanguageChanged()
     End Sub
 
     ' Kích hoạt đa ngôn ngữ tức thì cho một Control được thêm sau khi thay đổi ngôn ngữ
-    Public Shared Sub UnregisterTree(ByVal obj As Object)
+    Public Shared Sub TranslateNow(ByVal obj As Object)
         If TranslationManager.UseDefaultLanguage Then Exit Sub
 
         ' A registered object is translated with its registration. Otherwise, only the direct
@@ -326,28 +326,28 @@ Public NotInheritable Class TranslationManager
         If TypeOf obj Is ITranslatable Then
             TranslateComponent(CType(obj, ITranslatable))
         ElseIf TypeOf obj Is Control Then
-            Dim s As ConfigNode = _translation.GetChild(_registeredTexts(obj))
-            If s IsNot Nothing Then TranslateControl(CType(obj, Control), s)
+            Dim section As ConfigNode = _translation.GetChild(_registeredTexts(obj))
+            If section IsNot Nothing Then TranslateControl(CType(obj, Control), section)
         ElseIf TypeOf obj Is String() Then
-            Dim value As ConfigNode = _translation.GetChild(_registeredTexts(obj))
-            If value IsNot Nothing Then TranslateStringArray(DirectCast(obj, String()), value)
+            Dim section As ConfigNode = _translation.GetChild(_registeredTexts(obj))
+            If section IsNot Nothing Then TranslateStringArray(DirectCast(obj, String()), section)
         End If
     End Sub
 
     Public Shared Sub TranslateComponent(ByVal translatable As ITranslatable)
         If _translation Is Nothing Then Exit Sub
 
-        Dim manage As ConfigNode = Nothing
+        Dim section As ConfigNode = Nothing
         If Not String.IsNullOrEmpty(translatable.TranslationKey) Then
-            manage = _translation.GetChild(translatable.TranslationKey)
+            section = _translation.GetChild(translatable.TranslationKey)
         End If
         ' OnTranslating and OnTranslated run only when the key names an existing section, one
         ' before the children and one after. Without a section, only ITranslatable children are
         ' visited, each with its own key.
-        If manage IsNot Nothing Then translatable.OnTranslating(manage)
+        If section IsNot Nothing Then translatable.OnTranslating(section)
 
         If TypeOf translatable Is Control Then
-            If manage Is Nothing Then
+            If section Is Nothing Then
                 For Each child As Control In DirectCast(translatable, Control).Controls
                     If TypeOf child Is ITranslatable Then
                         TranslateComponent(DirectCast(child, ITranslatable))
@@ -355,90 +355,90 @@ Public NotInheritable Class TranslationManager
                 Next child
             Else
                 For Each child As Control In DirectCast(translatable, Control).Controls
-                    TranslateControl(child, manage)
+                    TranslateControl(child, section)
                 Next child
             End If
         End If
 
-        If manage IsNot Nothing Then translatable.OnTranslated(manage)
+        If section IsNot Nothing Then translatable.OnTranslated(section)
     End Sub
 
     Public Shared Sub TranslateObject(ByVal obj As Object, ByVal key As String)
         If TranslationManager.UseDefaultLanguage Then Exit Sub
 
         If TypeOf obj Is Control Then
-            Dim s As ConfigNode = _translation.GetChild(key)
-            If s IsNot Nothing Then TranslateControl(CType(obj, Control), s)
+            Dim section As ConfigNode = _translation.GetChild(key)
+            If section IsNot Nothing Then TranslateControl(CType(obj, Control), section)
         ElseIf TypeOf obj Is String() Then
-            Dim value As ConfigNode = _translation.GetChild(key)
-            If value IsNot Nothing Then TranslateStringArray(DirectCast(obj, String()), value)
+            Dim section As ConfigNode = _translation.GetChild(key)
+            If section IsNot Nothing Then TranslateStringArray(DirectCast(obj, String()), section)
         End If
     End Sub
 
     ' Tìm (Chỉ áp dụng được trong File Manage Or IniSection)
-    Public Shared Sub TryTranslate(ByVal manage As ConfigNode, ByRef output As String, ByVal key As String)
+    Public Shared Sub TryTranslate(ByVal section As ConfigNode, ByRef output As String, ByVal key As String)
         ' output is left unchanged when the key is missing, so callers set the default text before
         ' the call.
-        Dim value As ConfigNode.Setting = manage.Settings.FindSetting(key)
+        Dim value As ConfigNode.Setting = section.Settings.FindSetting(key)
         If value IsNot Nothing Then output = GetEntryText(value)
     End Sub
 
-    Public Shared Sub TranslateControl(ByVal ctrl As Control, ByVal manage As ConfigNode)
+    Public Shared Sub TranslateControl(ByVal ctrl As Control, ByVal section As ConfigNode)
         ' Branch order matters. A ComboBox, TreeView, ListView, DataGridView or ToolStrip that
         ' also implements ITranslatable is translated by its type branch, never through
         ' TranslateComponent. Only the final branch recurses into child controls.
         If TypeOf ctrl Is ComboBox Then
-            TranslateComboBox(DirectCast(ctrl, ComboBox), manage)
+            TranslateComboBox(DirectCast(ctrl, ComboBox), section)
         ElseIf TypeOf ctrl Is KryptonComboBox Then
-            TranslateKryptonComboBox(DirectCast(ctrl, KryptonComboBox), manage)
+            TranslateKryptonComboBox(DirectCast(ctrl, KryptonComboBox), section)
         ElseIf TypeOf ctrl Is TreeView Then
-            TranslateTreeView(DirectCast(ctrl, TreeView), manage)
+            TranslateTreeView(DirectCast(ctrl, TreeView), section)
         ElseIf TypeOf ctrl Is ListView Then
-            TranslateListView(DirectCast(ctrl, ListView), manage)
+            TranslateListView(DirectCast(ctrl, ListView), section)
         ElseIf TypeOf ctrl Is DataGridView Then
-            TranslateDataGridView(DirectCast(ctrl, DataGridView), manage)
+            TranslateDataGridView(DirectCast(ctrl, DataGridView), section)
         ElseIf TypeOf ctrl Is ToolStrip Then
-            TranslateToolStrip(DirectCast(ctrl, ToolStrip), manage)
+            TranslateToolStrip(DirectCast(ctrl, ToolStrip), section)
         ElseIf TypeOf ctrl Is ITranslatable Then
             TranslateComponent(DirectCast(ctrl, ITranslatable))
         Else
-            Dim value As ConfigNode.Setting = manage.Settings.FindSetting(ctrl.Name)
+            Dim value As ConfigNode.Setting = section.Settings.FindSetting(ctrl.Name)
             If value IsNot Nothing Then ctrl.Text = GetEntryText(value)
             For Each child As Control In ctrl.Controls
-                TranslateControl(child, manage)
+                TranslateControl(child, section)
             Next child
         End If
     End Sub
 
-    Public Shared Sub TranslateControls(ByVal manage As ConfigNode, ByVal ParamArray controls() As Control)
+    Public Shared Sub TranslateControls(ByVal section As ConfigNode, ByVal ParamArray controls() As Control)
         ' Unlike TranslateControl, there is no KryptonComboBox branch here. Such a box takes the
         ' last branch: its Text is set from its Name entry and its children are walked.
         For Each ctrl As Control In controls
             If TypeOf ctrl Is ComboBox Then
-                TranslateComboBox(DirectCast(ctrl, ComboBox), manage)
+                TranslateComboBox(DirectCast(ctrl, ComboBox), section)
             ElseIf TypeOf ctrl Is TreeView Then
-                TranslateTreeView(DirectCast(ctrl, TreeView), manage)
+                TranslateTreeView(DirectCast(ctrl, TreeView), section)
             ElseIf TypeOf ctrl Is ListView Then
-                TranslateListView(DirectCast(ctrl, ListView), manage)
+                TranslateListView(DirectCast(ctrl, ListView), section)
             ElseIf TypeOf ctrl Is DataGridView Then
-                TranslateDataGridView(DirectCast(ctrl, DataGridView), manage)
+                TranslateDataGridView(DirectCast(ctrl, DataGridView), section)
             ElseIf TypeOf ctrl Is ToolStrip Then
-                TranslateToolStrip(DirectCast(ctrl, ToolStrip), manage)
+                TranslateToolStrip(DirectCast(ctrl, ToolStrip), section)
             ElseIf TypeOf ctrl Is ITranslatable Then
                 TranslateComponent(DirectCast(ctrl, ITranslatable))
             Else
-                Dim value As ConfigNode.Setting = manage.Settings.FindSetting(ctrl.Name)
+                Dim value As ConfigNode.Setting = section.Settings.FindSetting(ctrl.Name)
                 If value IsNot Nothing Then ctrl.Text = GetEntryText(value)
                 For Each child As Control In ctrl.Controls
-                    TranslateControl(child, manage)
+                    TranslateControl(child, section)
                 Next child
             End If
         Next ctrl
     End Sub
 
-    Public Shared Sub TranslateComboBox(ByVal box As ComboBox, ByVal manage As ConfigNode)
+    Public Shared Sub TranslateComboBox(ByVal box As ComboBox, ByVal section As ConfigNode)
         Dim oldIndex As Integer = box.SelectedIndex
-        Dim value As ConfigNode.Setting = manage.Settings.FindSetting(box.Name)
+        Dim value As ConfigNode.Setting = section.Settings.FindSetting(box.Name)
         If value IsNot Nothing Then
             Dim items() As String = UtilityHelper.SplitByString(GetEntryText(value), AppEnvironment.NewLine)
             ' Only the first Min(items, lines) entries are replaced. For example, 3 items and the
@@ -454,9 +454,9 @@ Public NotInheritable Class TranslationManager
         If oldIndex >= 0 Then box.SelectedIndex = oldIndex
     End Sub
 
-    Public Shared Sub TranslateToolStripComboBox(ByVal box As ToolStripComboBox, ByVal manage As ConfigNode)
+    Public Shared Sub TranslateToolStripComboBox(ByVal box As ToolStripComboBox, ByVal section As ConfigNode)
         Dim oldIndex As Integer = box.SelectedIndex
-        Dim value As ConfigNode.Setting = manage.Settings.FindSetting(box.Name)
+        Dim value As ConfigNode.Setting = section.Settings.FindSetting(box.Name)
         If value IsNot Nothing Then
             Dim items() As String = UtilityHelper.SplitByString(GetEntryText(value), AppEnvironment.NewLine)
             Dim count As Integer = Math.Min(box.Items.Count, items.Length) - 1
@@ -467,9 +467,9 @@ Public NotInheritable Class TranslationManager
         If oldIndex >= 0 Then box.SelectedIndex = oldIndex
     End Sub
 
-    Public Shared Sub TranslateKryptonComboBox(ByVal box As KryptonComboBox, ByVal manage As ConfigNode)
+    Public Shared Sub TranslateKryptonComboBox(ByVal box As KryptonComboBox, ByVal section As ConfigNode)
         Dim oldIndex As Integer = box.SelectedIndex
-        Dim value As ConfigNode.Setting = manage.Settings.FindSetting(box.Name)
+        Dim value As ConfigNode.Setting = section.Settings.FindSetting(box.Name)
         If value IsNot Nothing Then
             Dim items() As String = UtilityHelper.SplitByString(GetEntryText(value), AppEnvironment.NewLine)
             Dim count As Integer = Math.Min(box.ComboBox.Items.Count, items.Length) - 1
@@ -480,22 +480,22 @@ Public NotInheritable Class TranslationManager
         If oldIndex >= 0 Then box.SelectedIndex = oldIndex
     End Sub
 
-    Public Shared Sub TranslateTreeView(ByVal tree As TreeView, ByVal manage As ConfigNode)
+    Public Shared Sub TranslateTreeView(ByVal tree As TreeView, ByVal section As ConfigNode)
         Dim value As ConfigNode.Setting
         For Each node As TreeNode In UtilityHelper.GetAllNodes(tree)
-            value = manage.Settings.FindSetting(node.Name)
+            value = section.Settings.FindSetting(node.Name)
             If value IsNot Nothing Then node.Text = GetEntryText(value)
         Next node
     End Sub
 
-    Public Shared Sub TranslateListView(ByVal list As ListView, ByVal manage As ConfigNode)
+    Public Shared Sub TranslateListView(ByVal list As ListView, ByVal section As ConfigNode)
 
         ' Các Column
         Dim value As ConfigNode.Setting
         For Each Column As ColumnHeader In list.Columns
             ' Column keys are "<list name>.CH<column index>" and item keys are "<list name>.I<item
             ' index>", for example "lvFiles.CH0" and "lvFiles.I2".
-            value = manage.Settings.FindSetting(list.Name & ".CH" & Column.Index)
+            value = section.Settings.FindSetting(list.Name & ".CH" & Column.Index)
             If value IsNot Nothing Then Column.Text = GetEntryText(value)
         Next Column
 
@@ -504,51 +504,51 @@ Public NotInheritable Class TranslationManager
         ' This is reached only when VirtualMode is off, so a virtual list never has its items
         ' translated. Only an item's own Text is set; subitems are not touched.
         For Each item As ListViewItem In list.Items
-            value = manage.Settings.FindSetting(list.Name & ".I" & item.Index)
+            value = section.Settings.FindSetting(list.Name & ".I" & item.Index)
             If value IsNot Nothing Then item.Text = GetEntryText(value)
         Next item
     End Sub
 
-    Public Shared Sub TranslateDataGridView(ByVal grid As DataGridView, ByVal manage As ConfigNode)
+    Public Shared Sub TranslateDataGridView(ByVal grid As DataGridView, ByVal section As ConfigNode)
         Dim value As ConfigNode.Setting
         ' Các Column
         For Each column As DataGridViewColumn In grid.Columns
             ' Only header text is translated, keyed "<grid name>.CH<column index>"; cell values
             ' are not touched.
-            value = manage.Settings.FindSetting(grid.Name & ".CH" & column.Index)
+            value = section.Settings.FindSetting(grid.Name & ".CH" & column.Index)
             If value IsNot Nothing Then column.HeaderText = GetEntryText(value)
         Next column
     End Sub
 
     ' Giao diện
-    Public Shared Sub TranslateToolStrip(ByVal strip As ToolStrip, ByVal manage As ConfigNode)
-        TranslateToolStripItems(strip.Items, manage)
+    Public Shared Sub TranslateToolStrip(ByVal strip As ToolStrip, ByVal section As ConfigNode)
+        TranslateToolStripItems(strip.Items, section)
     End Sub
 
-    Public Shared Sub TranslateToolStripItems(ByVal items As ToolStripItemCollection, ByVal manage As ConfigNode)
+    Public Shared Sub TranslateToolStripItems(ByVal items As ToolStripItemCollection, ByVal section As ConfigNode)
         Dim value As ConfigNode.Setting
         For Each Item As ToolStripItem In items
             ' A ToolStripComboBox gets both its Text and its item list from the entry under its
             ' Name. Drop-down items are walked recursively through every level.
-            value = manage.Settings.FindSetting(Item.Name)
+            value = section.Settings.FindSetting(Item.Name)
             If value IsNot Nothing Then Item.Text = GetEntryText(value)
 
             If TypeOf Item Is ToolStripDropDownItem Then
-                TranslateToolStripItems(CType(Item, ToolStripDropDownItem).DropDownItems, manage)
+                TranslateToolStripItems(CType(Item, ToolStripDropDownItem).DropDownItems, section)
             ElseIf TypeOf Item Is ToolStripComboBox Then
-                TranslateToolStripComboBox(DirectCast(Item, ToolStripComboBox), manage)
+                TranslateToolStripComboBox(DirectCast(Item, ToolStripComboBox), section)
             End If
 
         Next Item
     End Sub
 
-    Public Shared Sub TranslateStringArray(ByVal strArr() As String, ByVal manage As ConfigNode)
+    Public Shared Sub TranslateStringArray(ByVal strArr() As String, ByVal section As ConfigNode)
         Dim value As ConfigNode.Setting
         For i As Integer = 0 To strArr.Length - 1
             ' Entries are keyed by element index: "0", "1", and so on. The array is changed in
             ' place, so every holder of the same reference sees the new text; elements without an
             ' entry keep theirs.
-            value = manage.Settings.FindSetting(i.ToString)
+            value = section.Settings.FindSetting(i.ToString)
             If value IsNot Nothing Then strArr(i) = GetEntryText(value)
         Next i
     End Sub
@@ -570,7 +570,7 @@ Public NotInheritable Class TranslationManager
     End Sub
 
     ' Tìm key, chuỗi thay thế và dùng chả' đó thay thế
-    Public Shared Sub SetJoinedText(ByVal ctrl As Control, ByVal StringReplace As String, ByVal ParamArray texts() As CommonText)
+    Public Shared Sub SetJoinedText(ByVal ctrl As Control, ByVal separator As String, ByVal ParamArray texts() As CommonText)
         Dim sb As New StringBuilder
         Dim value As ConfigNode.Setting
         For Each Item As CommonText In texts
@@ -580,12 +580,12 @@ Public NotInheritable Class TranslationManager
             Else
                 sb.Append(value.Value)
             End If
-            sb.Append(StringReplace)
+            sb.Append(separator)
         Next Item
         ' Each text is followed by the separator, then every trailing copy of the separator's
         ' first character is trimmed. For example, separator "/" with texts A and B gives "A/B/"
         ' and then "A/B". A missing common word is written as its enum name.
-        ctrl.Text = sb.ToString.TrimEnd(CChar(StringReplace))
+        ctrl.Text = sb.ToString.TrimEnd(CChar(separator))
     End Sub
 
     ' Tìm (Chỉ áp dụng cho phiên dịch thông thường)
@@ -670,10 +670,10 @@ Public NotInheritable Class TranslationManager
     End Function
 
     ' Lấy IniValue có sẳn từ bản dịch
-    Public Shared Function LoadTranslationValue(ByVal language As String, ByVal sectionName As String) As ConfigNode
-        Dim manage As ConfigNode = LoadTranslationFile(language)
-        If manage IsNot Nothing Then
-            Return manage.GetChild(sectionName)
+    Public Shared Function LoadTranslationSection(ByVal language As String, ByVal sectionName As String) As ConfigNode
+        Dim translation As ConfigNode = LoadTranslationFile(language)
+        If translation IsNot Nothing Then
+            Return translation.GetChild(sectionName)
         End If
         Return Nothing
     End Function
@@ -687,10 +687,10 @@ Public NotInheritable Class TranslationManager
     End Function
 
     ' Lấy IniValue từ IniManager hiện tại
-    Public Shared Function GetCurrentTranslationValue(ByVal sectionName As String) As ConfigNode
-        Dim manage As ConfigNode = LoadCurrentTranslationFile()
-        If manage IsNot Nothing Then
-            Return manage.GetChild(sectionName)
+    Public Shared Function GetCurrentTranslationSection(ByVal sectionName As String) As ConfigNode
+        Dim translation As ConfigNode = LoadCurrentTranslationFile()
+        If translation IsNot Nothing Then
+            Return translation.GetChild(sectionName)
         End If
         Return Nothing
     End Function
@@ -721,13 +721,13 @@ End Class
 Public NotInheritable Class NativeResourceModule : Implements IDisposable
 
     Private ReadOnly _Module As IntPtr
-    Private ReadOnly freeList As Boolean
+    Private ReadOnly ownsModule As Boolean
     Private disposed As Boolean = False
     Private _Resources As NativeResourceType()
 
     Public Sub New(ByVal Filename As String)
         ' A module that is already loaded is reused and is not freed on Dispose. Only a module
-        ' opened here by LoadLibrary sets freeList.
+        ' opened here by LoadLibrary sets ownsModule.
         Me._Module = NativeMethods.GetModuleHandle(Filename)
 
         If Me._Module = IntPtr.Zero Then
@@ -738,7 +738,7 @@ Public NotInheritable Class NativeResourceModule : Implements IDisposable
                 Throw New Win32Exception()
             Else
                 'Only free if we've opened it
-                Me.freeList = True
+                Me.ownsModule = True
             End If
         End If
     End Sub
@@ -750,7 +750,6 @@ Public NotInheritable Class NativeResourceModule : Implements IDisposable
     End Property
 
     Public Function GetDelegate(Of T)(ByVal Name As String) As T
-        Dim result As T
         Dim funcAddress As IntPtr = NativeMethods.GetProcAddress(Me._Module, Name)
 
         If funcAddress = IntPtr.Zero Then
@@ -759,14 +758,13 @@ Public NotInheritable Class NativeResourceModule : Implements IDisposable
 
         ' T must be a delegate type that matches the export's signature. The detour through Object
         ' lets the generic T be converted.
-        result = CType(CObj(Marshal.GetDelegateForFunctionPointer(funcAddress, GetType(T))), T)
-        Return result
+        Return CType(CObj(Marshal.GetDelegateForFunctionPointer(funcAddress, GetType(T))), T)
     End Function
 
     ''' <summary>
     ''' Returns IntPtr.Zero for a missing export instead of throwing.
     ''' </summary>
-    Public Function GetDelegate(ByVal Name As String) As IntPtr
+    Public Function GetFunctionAddress(ByVal Name As String) As IntPtr
         Return NativeMethods.GetProcAddress(Me._Module, Name)
     End Function
 
@@ -908,7 +906,7 @@ Public NotInheritable Class NativeResourceModule : Implements IDisposable
         If Not Me.disposed Then
             ' Only a module opened here by LoadLibrary is freed, and only through Dispose.
             ' disposed is set either way, so later calls do nothing.
-            If disposing AndAlso Me.freeList Then
+            If disposing AndAlso Me.ownsModule Then
                 NativeMethods.FreeLibrary(Me._Module)
             End If
         End If

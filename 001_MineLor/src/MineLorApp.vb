@@ -339,7 +339,7 @@ Public NotInheritable Class AppEnvironment
             If _commonMessage Is Nothing Then
                 _commonMessage = New String() {"Bạn cần điền dô chỗ này", "Chỗ này không hợp lệ", "Bạn phải chọn ít nhất 1 cái", "Bạn đã gõ mật mã không giống nhau", "Bạn có chắc 0 ?", "Bạn không có quyền Admin !", "Đang chạy , chờ chút ..."}
                 TranslationManager.RegisterStringArray(_commonMessage, "#CommonMessage")
-                TranslationManager.UnregisterTree(_commonMessage)
+                TranslationManager.TranslateNow(_commonMessage)
             End If
             Return _commonMessage
         End Get
