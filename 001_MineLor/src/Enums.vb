@@ -91,23 +91,19 @@ Public Enum LayoutMode As Integer
     Stretch = 16
 End Enum
 
+''' <summary>SHFileOperation flags (FOF_*).</summary>
 <Flags()>
-Public Enum WindowStyleFlags As Integer
-    Flag1 = 1
-    Flag2 = 2
-    Flag4 = 4
-    Flag8 = 8
-    Flag16 = 16
-    Flag32 = 32
-    Flag64 = 64
-    Flag128 = 128
-    Flag256 = 256
-    Flag512 = 512
-    Flag1024 = 1024
-    Flag2048 = 2048
-    Flag4096 = 4096
-    Flag8192 = 8192
-    Flag16384 = 16384
+Public Enum FileOperationFlags As Integer
+    FOF_MULTIDESTFILES = 1
+    FOF_CONFIRMMOUSE = 2
+    FOF_RENAMEONCOLLISION = 8
+    FOF_WANTMAPPINGHANDLE = 32
+    FOF_FILESONLY = 128
+    FOF_SIMPLEPROGRESS = 256
+    FOF_NOCOPYSECURITYATTRIBS = 2048
+    FOF_NORECURSION = 4096
+    FOF_NO_CONNECTED_ELEMENTS = 8192
+    FOF_WANTNUKEWARNING = 16384
     FOF_SILENT = 4
     FOF_NOCONFIRMATION = 16
     FOF_ALLOWUNDO = 64

@@ -60,13 +60,13 @@ Public NotInheritable Class ShellHelper
     Public Shared Sub DeleteFile(ByVal file As String, ByVal allowUndo As Boolean)
         ' No confirmation, progress or error dialogs appear, so every failure has to surface as an
         ' exception from ExecuteFileOperation.
-        Dim flags As WindowStyleFlags = WindowStyleFlags.FOF_SILENT Or _
-                                        WindowStyleFlags.FOF_NOCONFIRMATION Or _
-                                        WindowStyleFlags.FOF_NOERRORUI
+        Dim flags As FileOperationFlags = FileOperationFlags.FOF_SILENT Or _
+                                        FileOperationFlags.FOF_NOCONFIRMATION Or _
+                                        FileOperationFlags.FOF_NOERRORUI
         If allowUndo Then
             ' With undo allowed the file goes to the Recycle Bin instead of being removed for
             ' good.
-            flags = flags Or WindowStyleFlags.FOF_ALLOWUNDO
+            flags = flags Or FileOperationFlags.FOF_ALLOWUNDO
         End If
         ExecuteFileOperation(file, flags)
     End Sub
@@ -74,7 +74,7 @@ Public NotInheritable Class ShellHelper
     ''' <summary>Deletes a file.</summary>
     ''' <param name="file">Path of the file to be deleted.</param>
     ''' <param name="flags">A combination of flags that define how the operation is carried out.</param>
-    Public Shared Sub ExecuteFileOperation(ByVal file As String, ByVal flags As WindowStyleFlags)
+    Public Shared Sub ExecuteFileOperation(ByVal file As String, ByVal flags As FileOperationFlags)
         ' The operation is always a delete; only the flags vary.
         Dim fileop As New MenuItemInfo
         fileop.Kind = MenuItemKind.FO_DELETE
@@ -132,10 +132,10 @@ Public NotInheritable Class ShellHelper
     Public Shared Sub DeleteFiles(ByVal files() As String, ByVal allowUndo As Boolean)
         ' Unlike the single-file overload, FOF_SILENT is not set, so the shell can show progress
         ' for a long batch.
-        Dim flags As WindowStyleFlags = WindowStyleFlags.FOF_NOCONFIRMATION Or _
-                                        WindowStyleFlags.FOF_NOERRORUI
+        Dim flags As FileOperationFlags = FileOperationFlags.FOF_NOCONFIRMATION Or _
+                                        FileOperationFlags.FOF_NOERRORUI
         If allowUndo Then
-            flags = flags Or WindowStyleFlags.FOF_ALLOWUNDO
+            flags = flags Or FileOperationFlags.FOF_ALLOWUNDO
         End If
         ExecuteFileOperation(files, flags)
     End Sub
@@ -143,7 +143,7 @@ Public NotInheritable Class ShellHelper
     ''' <summary>Deletes multiple files.</summary>
     ''' <param name="files">The paths of the files to be deleted.</param>
     ''' <param name="flags">A combination of flags that define how the operation is carried out.</param>
-    Public Shared Sub ExecuteFileOperation(ByVal files() As String, ByVal flags As WindowStyleFlags)
+    Public Shared Sub ExecuteFileOperation(ByVal files() As String, ByVal flags As FileOperationFlags)
         Dim fileop As New MenuItemInfo
         fileop.Kind = MenuItemKind.FO_DELETE
         ' Paths are separated by null characters and the list ends with one more. A path that
@@ -167,19 +167,19 @@ Public NotInheritable Class ShellHelper
     Public Shared Sub MoveFile(ByVal file As String, ByVal destFile As String)
         ' Defaults create missing folders without asking and suppress error dialogs; other
         ' confirmations can still appear.
-        MoveFile(file, destFile, WindowStyleFlags.FOF_NOCONFIRMMKDIR Or WindowStyleFlags.FOF_NOERRORUI)
+        MoveFile(file, destFile, FileOperationFlags.FOF_NOCONFIRMMKDIR Or FileOperationFlags.FOF_NOERRORUI)
     End Sub
 
     ''' <summary>
     ''' With silent False the flags start at zero, so the shell may show any of its dialogs.
     ''' </summary>
     Public Shared Sub MoveFile(ByVal file As String, ByVal destFile As String, ByVal silent As Boolean, ByVal allowUndo As Boolean)
-        Dim flags As WindowStyleFlags
+        Dim flags As FileOperationFlags
         If silent Then
-            flags = WindowStyleFlags.FOF_SILENT Or WindowStyleFlags.FOF_NOCONFIRMATION Or WindowStyleFlags.FOF_NOCONFIRMMKDIR Or WindowStyleFlags.FOF_NOERRORUI
+            flags = FileOperationFlags.FOF_SILENT Or FileOperationFlags.FOF_NOCONFIRMATION Or FileOperationFlags.FOF_NOCONFIRMMKDIR Or FileOperationFlags.FOF_NOERRORUI
         End If
         If allowUndo Then
-            flags = flags Or WindowStyleFlags.FOF_ALLOWUNDO
+            flags = flags Or FileOperationFlags.FOF_ALLOWUNDO
         End If
         MoveFile(file, destFile, flags)
     End Sub
@@ -187,7 +187,7 @@ Public NotInheritable Class ShellHelper
     ''' <summary>
     ''' The result of SHFileOperation is not checked, so a failed move does not throw.
     ''' </summary>
-    Public Shared Sub MoveFile(ByVal file As String, ByVal destFile As String, ByVal flags As WindowStyleFlags)
+    Public Shared Sub MoveFile(ByVal file As String, ByVal destFile As String, ByVal flags As FileOperationFlags)
         Dim fileop As New MenuItemInfo
         fileop.Kind = MenuItemKind.FO_MOVE
         fileop.Text = file & AppEnvironment.NullChar
@@ -201,14 +201,14 @@ Public NotInheritable Class ShellHelper
     ''' <param name="files">The paths of the files to be moved.</param>
     ''' <param name="destFolder">The destination folder.</param>
     Public Shared Sub MoveFiles(ByVal files() As String, ByVal destFolder As String)
-        MoveFiles(files, destFolder, WindowStyleFlags.FOF_NOCONFIRMMKDIR Or WindowStyleFlags.FOF_NOERRORUI)
+        MoveFiles(files, destFolder, FileOperationFlags.FOF_NOCONFIRMMKDIR Or FileOperationFlags.FOF_NOERRORUI)
     End Sub
 
     ''' <summary>
     ''' Same list rule as the multi-file delete; the result is not checked, so failures do not
     ''' throw.
     ''' </summary>
-    Public Shared Sub MoveFiles(ByVal files() As String, ByVal destFolder As String, ByVal flags As WindowStyleFlags)
+    Public Shared Sub MoveFiles(ByVal files() As String, ByVal destFolder As String, ByVal flags As FileOperationFlags)
         Dim fileopstruct As New MenuItemInfo
         fileopstruct.Kind = MenuItemKind.FO_MOVE
         fileopstruct.Text = String.Join(Convert.ToChar(0), files) & Convert.ToChar(0)

@@ -60,7 +60,7 @@ Public Structure MenuItemInfo
     Public Text As String
     <MarshalAs(UnmanagedType.LPTStr)>
     Public Description As String
-    Public Style As WindowStyleFlags
+    Public Style As FileOperationFlags
     ''' <summary>
     ''' Marshaled as a 4-byte Win32 BOOL, not a 1-byte value.
     ''' </summary>
