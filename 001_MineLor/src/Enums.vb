@@ -223,38 +223,38 @@ Public Enum ExtendedStyle As Integer
 End Enum
 
 ''' <summary>
-''' HighBit is the sign bit, negative as an Integer. MaxValue is Integer.MaxValue, which is every
-''' bit except the sign.
+''' SHChangeNotify event ids (SHCNE_*). SHCNE_INTERRUPT is the sign bit, negative as an Integer.
+''' SHCNE_ALLEVENTS is Integer.MaxValue, which is every bit except the sign.
 ''' </summary>
-Public Enum CommonFlags As Integer
-    Flag1 = 1
-    Flag2 = 2
-    Flag4 = 4
-    Flag8 = 8
-    Flag16 = 16
-    Flag32 = 32
-    Flag64 = 64
-    Flag128 = 128
-    Flag256 = 256
-    Flag512 = 512
-    Flag1024 = 1024
-    Flag2048 = 2048
-    Flag4096 = 4096
-    Flag8192 = 8192
-    Flag16384 = 16384
-    Flag32768 = 32768
-    Flag65536 = 65536
-    Flag131072 = 131072
-    Flag262144 = 262144
-    Flag67108864 = 67108864
-    Flag134217728 = 134217728
-    CombinationA = 145439
-    CombinationB = 201687520
-    MaxValue = 2147483647
+Public Enum ChangeNotifyEvents As Integer
+    SHCNE_RENAMEITEM = 1
+    SHCNE_CREATE = 2
+    SHCNE_DELETE = 4
+    SHCNE_MKDIR = 8
+    SHCNE_RMDIR = 16
+    SHCNE_MEDIAINSERTED = 32
+    SHCNE_MEDIAREMOVED = 64
+    SHCNE_DRIVEREMOVED = 128
+    SHCNE_DRIVEADD = 256
+    SHCNE_NETSHARE = 512
+    SHCNE_NETUNSHARE = 1024
+    SHCNE_ATTRIBUTES = 2048
+    SHCNE_UPDATEDIR = 4096
+    SHCNE_UPDATEITEM = 8192
+    SHCNE_SERVERDISCONNECT = 16384
+    SHCNE_UPDATEIMAGE = 32768
+    SHCNE_DRIVEADDGUI = 65536
+    SHCNE_RENAMEFOLDER = 131072
+    SHCNE_FREESPACE = 262144
+    SHCNE_EXTENDED_EVENT = 67108864
+    SHCNE_ASSOCCHANGED = 134217728
+    SHCNE_DISKEVENTS = 145439
+    SHCNE_GLOBALEVENTS = 201687520
+    SHCNE_ALLEVENTS = 2147483647
     ''' <summary>
     ''' The Integer value of this member is -2147483648.
     ''' </summary>
-    HighBit = &H80000000
+    SHCNE_INTERRUPT = &H80000000
 End Enum
 
 Public Enum YesNo As Integer

@@ -45,7 +45,7 @@ Public NotInheritable Class SystemHelper
 
     Public Shared Sub NotifyShellChanged()
         ' Tells the shell that file associations changed so cached icons and types are refreshed.
-        PathResolver.SHChangeNotify(CommonFlags.Flag134217728, ChangeNotifyFlags.IdList, IntPtr.Zero, IntPtr.Zero)
+        PathResolver.SHChangeNotify(ChangeNotifyEvents.SHCNE_ASSOCCHANGED, ChangeNotifyFlags.IdList, IntPtr.Zero, IntPtr.Zero)
     End Sub
 
 #End Region
