@@ -135,12 +135,6 @@ Public Enum ExtensionFlags As Integer
     NoVerbs = 8
 End Enum
 
-Public Enum SortOrder As Integer
-    None = 0
-    Ascending = 1
-    Descending = 2
-End Enum
-
 ''' <summary>
 ''' Left, None and Normal all equal 0, so ToString of 0 may return any of them. Popup is the sign
 ''' bit, -2147483648 as an Integer.
@@ -374,44 +368,6 @@ Public Enum TrackPopupFlags As Integer
     VerNegAnimation = 8192
     VerPosAnimation = 4096
     Vertical = 64
-End Enum
-
-''' <summary>
-''' Mask is 2^30 - 1 = 1073741823, the sum of Flag1 through Flag536870912.
-''' </summary>
-Public Enum AttributeFlags As Integer
-    Flag1 = 1
-    Flag2 = 2
-    Flag4 = 4
-    Flag8 = 8
-    Flag16 = 16
-    Flag32 = 32
-    Flag32Alternate = 32
-    Flag64 = 64
-    Flag128 = 128
-    Flag256 = 256
-    Flag512 = 512
-    Flag1024 = 1024
-    Flag2048 = 2048
-    Flag4096 = 4096
-    Flag8192 = 8192
-    Flag16384 = 16384
-    Flag32768 = 32768
-    Flag65536 = 65536
-    Flag131072 = 131072
-    Flag262144 = 262144
-    Flag524288 = 524288
-    Flag1048576 = 1048576
-    Flag2097152 = 2097152
-    Flag4194304 = 4194304
-    Flag8388608 = 8388608
-    Flag16777216 = 16777216
-    Flag33554432 = 33554432
-    Flag67108864 = 67108864
-    Flag134217728 = 134217728
-    Flag268435456 = 268435456
-    Flag536870912 = 536870912
-    Mask = 1073741823
 End Enum
 
 Public Enum ViewMode As Integer

@@ -230,7 +230,7 @@ Public NotInheritable Class Window2
     End Property
 
     Public Function IsNotToolWindow() As Boolean
-        Return (TitleBarInfo.aax(0) And AttributeFlags.Flag32768) = 0
+        Return (TitleBarInfo.aax(0) And AccessibleStates.Invisible) = 0
     End Function
 
     Public Property Height As Integer
