@@ -279,7 +279,7 @@ End Enum
 ''' First and InsertItemA share 4352. A and W members are the ANSI and UTF-16 forms of the same
 ''' tree-view message.
 ''' </summary>
-Public Enum CharacterCode As Integer
+Public Enum TreeViewMessage As Integer
     First = 4352
     InsertItemA = 4352
     DeleteItem = 4353
