@@ -63,7 +63,7 @@ Public NotInheritable Class AppRegistry
         End Get
     End Property
 
-    Public Shared ReadOnly Property SubKeyGlobal() As RegistryKey
+    Public Shared ReadOnly Property GetMachineGlobalKey() As RegistryKey
         Get
             If _machineGlobalKey Is Nothing Then _machineGlobalKey = GetMachineKey.CreateSubKey(GlobalKeyName)
             Return _machineGlobalKey
