@@ -91,23 +91,19 @@ Public Enum LayoutMode As Integer
     Stretch = 16
 End Enum
 
+''' <summary>SHFileOperation flags (FOF_*).</summary>
 <Flags()>
-Public Enum WindowStyleFlags As Integer
-    Flag1 = 1
-    Flag2 = 2
-    Flag4 = 4
-    Flag8 = 8
-    Flag16 = 16
-    Flag32 = 32
-    Flag64 = 64
-    Flag128 = 128
-    Flag256 = 256
-    Flag512 = 512
-    Flag1024 = 1024
-    Flag2048 = 2048
-    Flag4096 = 4096
-    Flag8192 = 8192
-    Flag16384 = 16384
+Public Enum FileOperationFlags As Integer
+    FOF_MULTIDESTFILES = 1
+    FOF_CONFIRMMOUSE = 2
+    FOF_RENAMEONCOLLISION = 8
+    FOF_WANTMAPPINGHANDLE = 32
+    FOF_FILESONLY = 128
+    FOF_SIMPLEPROGRESS = 256
+    FOF_NOCOPYSECURITYATTRIBS = 2048
+    FOF_NORECURSION = 4096
+    FOF_NO_CONNECTED_ELEMENTS = 8192
+    FOF_WANTNUKEWARNING = 16384
     FOF_SILENT = 4
     FOF_NOCONFIRMATION = 16
     FOF_ALLOWUNDO = 64
@@ -137,12 +133,6 @@ Public Enum ExtensionFlags As Integer
     VerbsOnly = 2
     Explore = 4
     NoVerbs = 8
-End Enum
-
-Public Enum SortOrder As Integer
-    None = 0
-    Ascending = 1
-    Descending = 2
 End Enum
 
 ''' <summary>
@@ -227,38 +217,38 @@ Public Enum ExtendedStyle As Integer
 End Enum
 
 ''' <summary>
-''' HighBit is the sign bit, negative as an Integer. MaxValue is Integer.MaxValue, which is every
-''' bit except the sign.
+''' SHChangeNotify event ids (SHCNE_*). SHCNE_INTERRUPT is the sign bit, negative as an Integer.
+''' SHCNE_ALLEVENTS is Integer.MaxValue, which is every bit except the sign.
 ''' </summary>
-Public Enum CommonFlags As Integer
-    Flag1 = 1
-    Flag2 = 2
-    Flag4 = 4
-    Flag8 = 8
-    Flag16 = 16
-    Flag32 = 32
-    Flag64 = 64
-    Flag128 = 128
-    Flag256 = 256
-    Flag512 = 512
-    Flag1024 = 1024
-    Flag2048 = 2048
-    Flag4096 = 4096
-    Flag8192 = 8192
-    Flag16384 = 16384
-    Flag32768 = 32768
-    Flag65536 = 65536
-    Flag131072 = 131072
-    Flag262144 = 262144
-    Flag67108864 = 67108864
-    Flag134217728 = 134217728
-    CombinationA = 145439
-    CombinationB = 201687520
-    MaxValue = 2147483647
+Public Enum ChangeNotifyEvents As Integer
+    SHCNE_RENAMEITEM = 1
+    SHCNE_CREATE = 2
+    SHCNE_DELETE = 4
+    SHCNE_MKDIR = 8
+    SHCNE_RMDIR = 16
+    SHCNE_MEDIAINSERTED = 32
+    SHCNE_MEDIAREMOVED = 64
+    SHCNE_DRIVEREMOVED = 128
+    SHCNE_DRIVEADD = 256
+    SHCNE_NETSHARE = 512
+    SHCNE_NETUNSHARE = 1024
+    SHCNE_ATTRIBUTES = 2048
+    SHCNE_UPDATEDIR = 4096
+    SHCNE_UPDATEITEM = 8192
+    SHCNE_SERVERDISCONNECT = 16384
+    SHCNE_UPDATEIMAGE = 32768
+    SHCNE_DRIVEADDGUI = 65536
+    SHCNE_RENAMEFOLDER = 131072
+    SHCNE_FREESPACE = 262144
+    SHCNE_EXTENDED_EVENT = 67108864
+    SHCNE_ASSOCCHANGED = 134217728
+    SHCNE_DISKEVENTS = 145439
+    SHCNE_GLOBALEVENTS = 201687520
+    SHCNE_ALLEVENTS = 2147483647
     ''' <summary>
     ''' The Integer value of this member is -2147483648.
     ''' </summary>
-    HighBit = &H80000000
+    SHCNE_INTERRUPT = &H80000000
 End Enum
 
 Public Enum YesNo As Integer
@@ -289,7 +279,7 @@ End Enum
 ''' First and InsertItemA share 4352. A and W members are the ANSI and UTF-16 forms of the same
 ''' tree-view message.
 ''' </summary>
-Public Enum CharacterCode As Integer
+Public Enum TreeViewMessage As Integer
     First = 4352
     InsertItemA = 4352
     DeleteItem = 4353
@@ -378,44 +368,6 @@ Public Enum TrackPopupFlags As Integer
     VerNegAnimation = 8192
     VerPosAnimation = 4096
     Vertical = 64
-End Enum
-
-''' <summary>
-''' Mask is 2^30 - 1 = 1073741823, the sum of Flag1 through Flag536870912.
-''' </summary>
-Public Enum AttributeFlags As Integer
-    Flag1 = 1
-    Flag2 = 2
-    Flag4 = 4
-    Flag8 = 8
-    Flag16 = 16
-    Flag32 = 32
-    Flag32Alternate = 32
-    Flag64 = 64
-    Flag128 = 128
-    Flag256 = 256
-    Flag512 = 512
-    Flag1024 = 1024
-    Flag2048 = 2048
-    Flag4096 = 4096
-    Flag8192 = 8192
-    Flag16384 = 16384
-    Flag32768 = 32768
-    Flag65536 = 65536
-    Flag131072 = 131072
-    Flag262144 = 262144
-    Flag524288 = 524288
-    Flag1048576 = 1048576
-    Flag2097152 = 2097152
-    Flag4194304 = 4194304
-    Flag8388608 = 8388608
-    Flag16777216 = 16777216
-    Flag33554432 = 33554432
-    Flag67108864 = 67108864
-    Flag134217728 = 134217728
-    Flag268435456 = 268435456
-    Flag536870912 = 536870912
-    Mask = 1073741823
 End Enum
 
 Public Enum ViewMode As Integer

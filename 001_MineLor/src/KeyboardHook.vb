@@ -64,7 +64,7 @@ Public Class KeyboardHook : Inherits HookBase
         Dim _StructHookData As KeyboardHookData
         Dim _KeysResult As Keys
         Dim _intScanCode As Integer
-        Dim _ThreadActionHotKey As ActionCallback2(Of HotKey)
+        Dim _ThreadActionHotKey As Action(Of HotKey)
         Dim _DelegateHandler As [Delegate]
 
         _StructHookData = CType(Runtime.InteropServices.Marshal.PtrToStructure(lParam, GetType(KeyboardHookData)), KeyboardHookData)
@@ -110,7 +110,7 @@ Public Class KeyboardHook : Inherits HookBase
                             End If
                             ' The event is raised for every match, including keys registered with
                             ' no callback.
-                            _ThreadActionHotKey = New ActionCallback2(Of HotKey)(AddressOf Me.OnHotKeyDetected)
+                            _ThreadActionHotKey = New Action(Of HotKey)(AddressOf Me.OnHotKeyDetected)
                             _ThreadActionHotKey.BeginInvoke(_StructHotKey, Nothing, Nothing)
                         End If
                     Next

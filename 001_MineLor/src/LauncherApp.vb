@@ -8,7 +8,7 @@ Public NotInheritable Class LauncherApp
 
     Private _settings As AppSettings
     Private _isStartup As Boolean
-    Public ShowOptionsDialog As Boolean = True
+    Public AskPolicyPassword As Boolean = True
     Public IsActive As Boolean = True
 
     Sub New(arguments As String(), formType As Type, appName As ApplicationName)
@@ -36,13 +36,13 @@ Public NotInheritable Class LauncherApp
     End Property
 
     Protected Overrides Function Prepare() As Boolean
-        If ShowOptionsDialog Then Return MyBase.Prepare() AndAlso _settings.ShowOptionsDialog()
+        If AskPolicyPassword Then Return MyBase.Prepare() AndAlso _settings.AskPolicyPassword()
         Return MyBase.Prepare()
     End Function
 
     Protected Overrides Sub OnThreadException(sender As Object, e As ThreadExceptionEventArgs)
         UtilityHelper.LogException(e.Exception)
-        ErrorReporter.a().a(e.Exception)
+        ErrorReporter.Instance().Report(e.Exception)
         MyBase.OnThreadException(sender, e)
     End Sub
 
@@ -52,7 +52,7 @@ Public NotInheritable Class LauncherApp
 
         RaiseEvent ExceptionHandling(Me, handlingArgs)
         If handlingArgs.LogException Then UtilityHelper.LogException(CType(e.ExceptionObject, Exception))
-        If handlingArgs.ReportException Then ErrorReporter.a().a(CType(e.ExceptionObject, Exception))
+        If handlingArgs.ReportException Then ErrorReporter.Instance().Report(CType(e.ExceptionObject, Exception))
 
         MyBase.OnUnhandledException(sender, e)
     End Sub
