@@ -19,7 +19,7 @@ Public NotInheritable Class NativeMethods2
     ''' Reads a window long at pointer width. User32 exports GetWindowLongPtrW only in 64-bit
     ''' Windows; a 32-bit process reads GetWindowLongW.
     ''' </summary>
-    Public Shared Function a(ByVal hWnd As IntPtr, ByVal nIndex As aa7) As IntPtr
+    Public Shared Function a(ByVal hWnd As IntPtr, ByVal nIndex As WindowLongIndex) As IntPtr
         If IntPtr.Size = 8 Then
             Return GetWindowLongPtr(hWnd, nIndex)
         End If
@@ -30,7 +30,7 @@ Public NotInheritable Class NativeMethods2
     ''' Reads a class long (for example the class icon) at pointer width: GetClassLongPtrW in a
     ''' 64-bit process, GetClassLongW in a 32-bit one.
     ''' </summary>
-    Public Shared Function a(ByVal hWnd As IntPtr, ByVal nIndex As dm) As IntPtr
+    Public Shared Function a(ByVal hWnd As IntPtr, ByVal nIndex As ClassLongIndex) As IntPtr
         If IntPtr.Size = 8 Then
             Return GetClassLongPtr64(hWnd, nIndex)
         End If
@@ -38,29 +38,29 @@ Public NotInheritable Class NativeMethods2
     End Function
 
     <DllImport("user32.dll", EntryPoint:="GetClassLongPtrW", SetLastError:=True)>
-    Private Shared Function GetClassLongPtr64(ByVal hWnd As IntPtr, ByVal nIndex As dm) As IntPtr
+    Private Shared Function GetClassLongPtr64(ByVal hWnd As IntPtr, ByVal nIndex As ClassLongIndex) As IntPtr
     End Function
 
     <DllImport("user32.dll", EntryPoint:="GetClassLongW", SetLastError:=True)>
-    Private Shared Function GetClassLong32(ByVal hWnd As IntPtr, ByVal nIndex As dm) As Integer
+    Private Shared Function GetClassLong32(ByVal hWnd As IntPtr, ByVal nIndex As ClassLongIndex) As Integer
     End Function
 
     ''' <summary>Exported by 64-bit user32 only.</summary>
     <DllImport("user32.dll", EntryPoint:="GetWindowLongPtrW", SetLastError:=True)>
-    Public Shared Function GetWindowLongPtr(ByVal hWnd As IntPtr, ByVal nIndex As aa7) As IntPtr
+    Public Shared Function GetWindowLongPtr(ByVal hWnd As IntPtr, ByVal nIndex As WindowLongIndex) As IntPtr
     End Function
 
     <DllImport("user32.dll", EntryPoint:="GetWindowLongW", SetLastError:=True)>
-    Public Shared Function GetWindowLong(ByVal hWnd As IntPtr, ByVal nIndex As aa7) As Integer
+    Public Shared Function GetWindowLong(ByVal hWnd As IntPtr, ByVal nIndex As WindowLongIndex) As Integer
     End Function
 
     ''' <summary>Exported by 64-bit user32 only.</summary>
     <DllImport("user32.dll", EntryPoint:="SetWindowLongPtrW", SetLastError:=True)>
-    Public Shared Function SetWindowLongPtr(ByVal hWnd As IntPtr, ByVal nIndex As aa7, ByVal dwNewLong As IntPtr) As IntPtr
+    Public Shared Function SetWindowLongPtr(ByVal hWnd As IntPtr, ByVal nIndex As WindowLongIndex, ByVal dwNewLong As IntPtr) As IntPtr
     End Function
 
     <DllImport("user32.dll", EntryPoint:="SetWindowLongW", SetLastError:=True)>
-    Public Shared Function SetWindowLong(ByVal hWnd As IntPtr, ByVal nIndex As aa7, ByVal dwNewLong As Integer) As Integer
+    Public Shared Function SetWindowLong(ByVal hWnd As IntPtr, ByVal nIndex As WindowLongIndex, ByVal dwNewLong As Integer) As Integer
     End Function
 
 #End Region
@@ -116,11 +116,11 @@ Public NotInheritable Class NativeMethods2
     End Function
 
     <DllImport("user32.dll", SetLastError:=True)>
-    Public Shared Function GetWindow(ByVal hWnd As IntPtr, ByVal uCmd As q0) As IntPtr
+    Public Shared Function GetWindow(ByVal hWnd As IntPtr, ByVal uCmd As WindowRelation) As IntPtr
     End Function
 
     <DllImport("user32.dll")>
-    Public Shared Function GetAncestor(ByVal hWnd As IntPtr, ByVal gaFlags As sj) As IntPtr
+    Public Shared Function GetAncestor(ByVal hWnd As IntPtr, ByVal gaFlags As AncestorRelation) As IntPtr
     End Function
 
     <DllImport("user32.dll", SetLastError:=True)>
@@ -164,7 +164,7 @@ Public NotInheritable Class NativeMethods2
     End Function
 
     <DllImport("user32.dll", SetLastError:=True)>
-    Public Shared Function SetWindowPos(ByVal hWnd As IntPtr, ByVal hWndInsertAfter As IntPtr, ByVal x As Integer, ByVal y As Integer, ByVal cx As Integer, ByVal cy As Integer, ByVal uFlags As s1) As Boolean
+    Public Shared Function SetWindowPos(ByVal hWnd As IntPtr, ByVal hWndInsertAfter As IntPtr, ByVal x As Integer, ByVal y As Integer, ByVal cx As Integer, ByVal cy As Integer, ByVal uFlags As SetWindowPosFlags) As Boolean
     End Function
 
     <DllImport("user32.dll", SetLastError:=True)>
@@ -216,11 +216,11 @@ Public NotInheritable Class NativeMethods2
     End Function
 
     <DllImport("user32.dll", SetLastError:=True)>
-    Public Shared Function GetLayeredWindowAttributes(ByVal hwnd As IntPtr, ByRef pcrKey As Integer, ByRef pbAlpha As Byte, ByRef pdwFlags As a) As Boolean
+    Public Shared Function GetLayeredWindowAttributes(ByVal hwnd As IntPtr, ByRef pcrKey As Integer, ByRef pbAlpha As Byte, ByRef pdwFlags As LayeredWindowFlags) As Boolean
     End Function
 
     <DllImport("user32.dll", SetLastError:=True)>
-    Public Shared Function SetLayeredWindowAttributes(ByVal hwnd As IntPtr, ByVal crKey As Integer, ByVal bAlpha As Byte, ByVal dwFlags As a) As Boolean
+    Public Shared Function SetLayeredWindowAttributes(ByVal hwnd As IntPtr, ByVal crKey As Integer, ByVal bAlpha As Byte, ByVal dwFlags As LayeredWindowFlags) As Boolean
     End Function
 
     <DllImport("user32.dll", SetLastError:=True)>
@@ -346,7 +346,7 @@ Public NotInheritable Class NativeMethods2
     End Function
 
     <DllImport("user32.dll")>
-    Public Shared Function RedrawWindow(ByVal hWnd As IntPtr, ByVal lprcUpdate As IntPtr, ByVal hrgnUpdate As IntPtr, ByVal flags As iq) As Boolean
+    Public Shared Function RedrawWindow(ByVal hWnd As IntPtr, ByVal lprcUpdate As IntPtr, ByVal hrgnUpdate As IntPtr, ByVal flags As RedrawFlags) As Boolean
     End Function
 
 #End Region

@@ -1,116 +1,114 @@
 Imports System.Runtime.InteropServices
 
-' Records and flag sets that Window2 passes to user32, under the short names Window2 uses.
+' Records and flag sets that Window2 passes to user32.
 
 ''' <summary>SetLayeredWindowAttributes flags (LWA_*).</summary>
 <Flags()>
-Public Enum a As Integer
+Public Enum LayeredWindowFlags As Integer
     ''' <summary>LWA_COLORKEY.</summary>
-    a = 1
+    ColorKey = 1
     ''' <summary>LWA_ALPHA.</summary>
-    b = 2
+    Alpha = 2
 End Enum
 
 ''' <summary>GetWindowLong / SetWindowLong indexes (GWL_*, GWLP_*).</summary>
-Public Enum aa7 As Integer
+Public Enum WindowLongIndex As Integer
     ''' <summary>GWL_EXSTYLE.</summary>
-    a = -20
+    ExtendedStyle = -20
     ''' <summary>GWLP_HWNDPARENT: the owner of a top-level window.</summary>
-    c = -8
+    Owner = -8
     ''' <summary>GWL_STYLE.</summary>
-    e = -16
-    ''' <summary>GWLP_HWNDPARENT.</summary>
-    g = -8
+    Style = -16
 End Enum
 
 ''' <summary>GetClassLong indexes (GCLP_*).</summary>
-Public Enum dm As Integer
+Public Enum ClassLongIndex As Integer
     GCLP_HICON = -14
     GCLP_HICONSM = -34
 End Enum
 
 ''' <summary>Extended window styles (WS_EX_*), read and written through GWL_EXSTYLE.</summary>
 <Flags()>
-Public Enum dv As Integer
+Public Enum ExtendedWindowStyles As Integer
     ''' <summary>WS_EX_TOPMOST.</summary>
-    u = &H8
+    Topmost = &H8
     ''' <summary>WS_EX_TOOLWINDOW.</summary>
-    t = &H80
+    ToolWindow = &H80
     ''' <summary>WS_EX_APPWINDOW.</summary>
-    b = &H40000
+    AppWindow = &H40000
     ''' <summary>WS_EX_LAYERED.</summary>
-    h = &H80000
+    Layered = &H80000
 End Enum
 
 ''' <summary>RedrawWindow flags (RDW_*).</summary>
 <Flags()>
-Public Enum iq As Integer
+Public Enum RedrawFlags As Integer
     ''' <summary>RDW_INVALIDATE.</summary>
-    a = &H1
+    Invalidate = &H1
     ''' <summary>RDW_ERASE.</summary>
-    c = &H4
+    EraseBackground = &H4
     ''' <summary>RDW_ALLCHILDREN.</summary>
-    h = &H80
+    AllChildren = &H80
     ''' <summary>RDW_UPDATENOW.</summary>
-    i = &H100
+    UpdateNow = &H100
     ''' <summary>RDW_FRAME.</summary>
-    k = &H400
+    Frame = &H400
 End Enum
 
 ''' <summary>WM_NCHITTEST results (HT*).</summary>
-Public Enum p2 As Integer
+Public Enum HitTestResult As Integer
     HTNOWHERE = 0
 End Enum
 
 ''' <summary>GetWindow relations (GW_*).</summary>
-Public Enum q0 As Integer
+Public Enum WindowRelation As Integer
     ''' <summary>GW_OWNER.</summary>
-    e = 4
+    Owner = 4
 End Enum
 
 ''' <summary>SetWindowPos flags (SWP_*).</summary>
 <Flags()>
-Public Enum s1 As Integer
+Public Enum SetWindowPosFlags As Integer
     ''' <summary>SWP_NOSIZE.</summary>
-    b = &H1
+    NoSize = &H1
     ''' <summary>SWP_NOMOVE.</summary>
-    c = &H2
+    NoMove = &H2
     ''' <summary>SWP_NOZORDER.</summary>
-    d = &H4
+    NoZOrder = &H4
     ''' <summary>SWP_NOACTIVATE.</summary>
-    f = &H10
+    NoActivate = &H10
     ''' <summary>SWP_SHOWWINDOW.</summary>
-    g = &H40
+    ShowWindow = &H40
     ''' <summary>SWP_NOOWNERZORDER.</summary>
-    k = &H200
+    NoOwnerZOrder = &H200
     ''' <summary>SWP_NOSENDCHANGING.</summary>
-    l = &H400
+    NoSendChanging = &H400
     ''' <summary>SWP_DEFERERASE.</summary>
-    o = &H2000
+    DeferErase = &H2000
 End Enum
 
 ''' <summary>FlashWindowEx flags (FLASHW_*).</summary>
 <Flags()>
-Public Enum s6 As Integer
+Public Enum FlashWindowFlags As Integer
     ''' <summary>FLASHW_ALL: caption and taskbar button.</summary>
-    d = 3
+    All = 3
 End Enum
 
 ''' <summary>GetAncestor relations (GA_*).</summary>
-Public Enum sj As Integer
+Public Enum AncestorRelation As Integer
     ''' <summary>GA_PARENT.</summary>
-    a = 1
+    Parent = 1
     ''' <summary>GA_ROOT.</summary>
-    b = 2
+    Root = 2
     ''' <summary>GA_ROOTOWNER.</summary>
-    c = 3
+    RootOwner = 3
 End Enum
 
 ''' <summary>SCROLLINFO.fMask (SIF_*).</summary>
 <Flags()>
-Public Enum ut As Integer
+Public Enum ScrollInfoMask As Integer
     ''' <summary>SIF_ALL: range, page, position and track position.</summary>
-    f = &H17
+    All = &H17
 End Enum
 
 ''' <summary>WINDOWINFO: a = cbSize, acj = rcWindow, b = rcClient.</summary>
@@ -136,7 +134,7 @@ End Structure
 Public NotInheritable Class kw
     Public cbSize As Integer = Marshal.SizeOf(GetType(kw))
     Public sp As IntPtr
-    Public sr As s6
+    Public sr As FlashWindowFlags
     Public b As Integer
     Public dwTimeout As Integer
 End Class
@@ -156,7 +154,7 @@ End Structure
 <StructLayout(LayoutKind.Sequential)>
 Public NotInheritable Class y0
     Public cbSize As Integer = Marshal.SizeOf(GetType(y0))
-    Public yj As ut
+    Public yj As ScrollInfoMask
     Public nMin As Integer
     Public nMax As Integer
     Public nPage As Integer

@@ -11,7 +11,7 @@ Imports System.Runtime.InteropServices
 Public NotInheritable Class Window2
     Implements IWin32Window, IDisposable
 
-    Public Const DefaultRedrawFlags As iq = iq.a Or iq.c Or iq.h Or iq.i Or iq.k
+    Public Const DefaultRedrawFlags As RedrawFlags = RedrawFlags.Invalidate Or RedrawFlags.EraseBackground Or RedrawFlags.AllChildren Or RedrawFlags.UpdateNow Or RedrawFlags.Frame
 
     Private _handle As IntPtr
     Private _process As Process
@@ -90,35 +90,35 @@ Public NotInheritable Class Window2
     End Sub
 
     ''' <summary>
-    ''' Reports 255 when the window lacks dv.h, or when the stored attributes lack the a.b flag (for
-    ''' example, only a color key is set). Throws Win32Exception when the attribute query fails.
+    ''' Reports 255 when the window lacks the Layered style, or when the stored attributes lack the
+    ''' Alpha flag (for example, only a color key is set). Throws Win32Exception when the attribute query fails.
     ''' </summary>
     Public Property Opacity As Byte
         Get
             Dim alpha As Byte
-            Dim flags As a
-            If HasStyle(dv.h) Then
+            Dim flags As LayeredWindowFlags
+            If HasStyle(ExtendedWindowStyles.Layered) Then
                 Dim windowHandle As IntPtr = _handle
                 Dim colorKey As Integer = 0
                 If Not NativeMethods2.GetLayeredWindowAttributes(windowHandle, colorKey, alpha, flags) Then
                     Throw New Win32Exception()
                 End If
-                If (flags And a.b) <> 0 Then
+                If (flags And LayeredWindowFlags.Alpha) <> 0 Then
                     Return alpha
                 End If
             End If
             Return 255
         End Get
         Set(value As Byte)
-            ' Returning to 255 drops dv.h only while no TransparencyKey is active, so a color key
-            ' survives a return to full opacity.
+            ' Returning to 255 drops the Layered style only while no TransparencyKey is active, so a
+            ' color key survives a return to full opacity.
             If value = 255 Then
                 If TransparencyKey = Color.Transparent Then
-                    SetStyleFlag(dv.h, False)
+                    SetStyleFlag(ExtendedWindowStyles.Layered, False)
                 End If
             Else
-                SetStyleFlag(dv.h, True)
-                NativeMethods2.SetLayeredWindowAttributes(_handle, 0, value, a.b)
+                SetStyleFlag(ExtendedWindowStyles.Layered, True)
+                NativeMethods2.SetLayeredWindowAttributes(_handle, 0, value, LayeredWindowFlags.Alpha)
             End If
         End Set
     End Property
@@ -130,7 +130,7 @@ Public NotInheritable Class Window2
             Return rect
         End Get
         Set(value As NativeRect)
-            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, value.xx, value.xy, value.d(), value.b(), s1.d Or s1.f Or s1.k Or s1.l)
+            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, value.xx, value.xy, value.d(), value.b(), SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.NoOwnerZOrder Or SetWindowPosFlags.NoSendChanging)
         End Set
     End Property
 
@@ -141,7 +141,7 @@ Public NotInheritable Class Window2
             If (ExtendedStyle And TooltipOption.q) <> 0 Then
                 Return SystemInformation.FrameBorderSize
             End If
-            If (Style And dv.t) <> 0 Then
+            If (Style And ExtendedWindowStyles.ToolWindow) <> 0 Then
                 Return SystemInformation.FixedFrameBorderSize
             End If
             Dim borderHeight As Integer
@@ -214,7 +214,7 @@ Public NotInheritable Class Window2
     Public Property ScrollInfo As y0
         Get
             Dim info As New y0()
-            info.yj = ut.f
+            info.yj = ScrollInfoMask.All
             NativeMethods2.GetScrollInfo(_handle, Quality.Normal, info)
             Return info
         End Get
@@ -241,7 +241,7 @@ Public NotInheritable Class Window2
         End Get
         Set(value As Integer)
             ' Passes the current Width so only the height changes.
-            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, 0, 0, Width, value, s1.c Or s1.d Or s1.f Or s1.k Or s1.l Or s1.o)
+            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, 0, 0, Width, value, SetWindowPosFlags.NoMove Or SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.NoOwnerZOrder Or SetWindowPosFlags.NoSendChanging Or SetWindowPosFlags.DeferErase)
         End Set
     End Property
 
@@ -253,7 +253,7 @@ Public NotInheritable Class Window2
     Public Function GetIcon(Optional small As Boolean = False) As Icon
         Dim iconHandle As IntPtr = SendMessage(WindowMessage.by, New IntPtr(If(small, 2, 1)), IntPtr.Zero)
         If iconHandle = IntPtr.Zero Then
-            iconHandle = NativeMethods2.a(_handle, CType(If(small, -34, -14), dm))
+            iconHandle = NativeMethods2.a(_handle, CType(If(small, -34, -14), ClassLongIndex))
         End If
         Dim result As Icon
         If iconHandle = IntPtr.Zero Then
@@ -334,7 +334,7 @@ Public NotInheritable Class Window2
             Return result
         End Get
         Set(value As Point)
-            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, value.X, value.Y, 0, 0, s1.b Or s1.d Or s1.f)
+            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, value.X, value.Y, 0, 0, SetWindowPosFlags.NoSize Or SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate)
         End Set
     End Property
 
@@ -380,12 +380,12 @@ Public NotInheritable Class Window2
 
     Public ReadOnly Property Owner As Window2
         Get
-            Return FromHandle(NativeMethods2.GetWindow(_handle, q0.e))
+            Return FromHandle(NativeMethods2.GetWindow(_handle, WindowRelation.Owner))
         End Get
     End Property
 
     Public Function GetParent() As Window2
-        Return FromHandle(NativeMethods2.GetAncestor(_handle, sj.a))
+        Return FromHandle(NativeMethods2.GetAncestor(_handle, AncestorRelation.Parent))
     End Function
 
     Public Sub SetParent(parent As Window2)
@@ -393,7 +393,7 @@ Public NotInheritable Class Window2
     End Sub
 
     Public Function GetParentHandle() As IntPtr
-        Return NativeMethods2.GetAncestor(_handle, sj.a)
+        Return NativeMethods2.GetAncestor(_handle, AncestorRelation.Parent)
     End Function
 
     Public Sub SetParentHandle(parentHandle As IntPtr)
@@ -455,38 +455,38 @@ Public NotInheritable Class Window2
 
     Public ReadOnly Property RootOwner As Window2
         Get
-            Return FromHandle(NativeMethods2.GetAncestor(_handle, sj.c))
+            Return FromHandle(NativeMethods2.GetAncestor(_handle, AncestorRelation.RootOwner))
         End Get
     End Property
 
     Public ReadOnly Property Root As Window2
         Get
-            Return FromHandle(NativeMethods2.GetAncestor(_handle, sj.b))
+            Return FromHandle(NativeMethods2.GetAncestor(_handle, AncestorRelation.Root))
         End Get
     End Property
 
     ''' <summary>
-    ''' The order of the tests matters: any owner hides the window, then dv.b shows it, then dv.t
-    ''' hides it. Everything else is shown.
+    ''' The order of the tests matters: any owner hides the window, then AppWindow shows it, then
+    ''' ToolWindow hides it. Everything else is shown.
     ''' </summary>
     Public Function IsShownInTaskbar() As Boolean
         If Owner IsNot Nothing Then
             Return False
         End If
-        Dim windowStyle As dv = Style
-        If (windowStyle And dv.b) <> 0 Then
+        Dim windowStyle As ExtendedWindowStyles = Style
+        If (windowStyle And ExtendedWindowStyles.AppWindow) <> 0 Then
             Return True
         End If
-        If (windowStyle And dv.t) <> 0 Then
+        If (windowStyle And ExtendedWindowStyles.ToolWindow) <> 0 Then
             Return False
         End If
         Return True
     End Function
 
     ''' <summary>
-    ''' Hiding assigns this wrapper's hidden owner through aa7.c, because an owned window reports
-    ''' False above. Showing undoes only that owner. A window owned by some other window is left as
-    ''' it is.
+    ''' Hiding assigns this wrapper's hidden owner through WindowLongIndex.Owner, because an owned
+    ''' window reports False above. Showing undoes only that owner. A window owned by some other
+    ''' window is left as it is.
     ''' </summary>
     Public Sub SetShownInTaskbar(value As Boolean)
         If IsShownInTaskbar() = value Then
@@ -495,14 +495,14 @@ Public NotInheritable Class Window2
         Dim currentOwner As Window2 = Owner
         If value Then
             If currentOwner Is Nothing Then
-                SetStyleFlag(dv.b, True)
+                SetStyleFlag(ExtendedWindowStyles.AppWindow, True)
             ElseIf currentOwner.Handle = HiddenOwner.Handle Then
                 ' Picks the pointer-sized setter on 64-bit. The same split appears in Style and
                 ' ExtendedStyle.
                 If SystemHelper.Is64BitOperatingSystem Then
-                    NativeMethods2.SetWindowLongPtr(_handle, aa7.c, IntPtr.Zero)
+                    NativeMethods2.SetWindowLongPtr(_handle, WindowLongIndex.Owner, IntPtr.Zero)
                 Else
-                    NativeMethods2.SetWindowLong(_handle, aa7.c, 0)
+                    NativeMethods2.SetWindowLong(_handle, WindowLongIndex.Owner, 0)
                 End If
                 ' Visibility is cycled only for a window that is already visible. A hidden window
                 ' stays hidden.
@@ -512,9 +512,9 @@ Public NotInheritable Class Window2
                 End If
             End If
         ElseIf SystemHelper.Is64BitOperatingSystem Then
-            NativeMethods2.SetWindowLongPtr(_handle, aa7.c, HiddenOwner.Handle)
+            NativeMethods2.SetWindowLongPtr(_handle, WindowLongIndex.Owner, HiddenOwner.Handle)
         Else
-            NativeMethods2.SetWindowLong(_handle, aa7.c, HiddenOwner.Handle.ToInt32())
+            NativeMethods2.SetWindowLong(_handle, WindowLongIndex.Owner, HiddenOwner.Handle.ToInt32())
         End If
     End Sub
 
@@ -526,7 +526,7 @@ Public NotInheritable Class Window2
             Return result
         End Get
         Set(value As Size)
-            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, 0, 0, value.Width, value.Height, s1.c Or s1.d Or s1.f Or s1.k Or s1.l Or s1.o)
+            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, 0, 0, value.Width, value.Height, SetWindowPosFlags.NoMove Or SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.NoOwnerZOrder Or SetWindowPosFlags.NoSendChanging Or SetWindowPosFlags.DeferErase)
         End Set
     End Property
 
@@ -535,31 +535,31 @@ Public NotInheritable Class Window2
             If SystemHelper.Is64BitOperatingSystem Then
                 ' CInt throws OverflowException if the pointer-sized value does not fit in 32
                 ' bits.
-                Return CType(CInt(NativeMethods2.GetWindowLongPtr(_handle, aa7.e).ToInt64()), TooltipOption)
+                Return CType(CInt(NativeMethods2.GetWindowLongPtr(_handle, WindowLongIndex.Style).ToInt64()), TooltipOption)
             End If
-            Return CType(NativeMethods2.GetWindowLong(_handle, aa7.e), TooltipOption)
+            Return CType(NativeMethods2.GetWindowLong(_handle, WindowLongIndex.Style), TooltipOption)
         End Get
         Set(value As TooltipOption)
             If SystemHelper.Is64BitOperatingSystem Then
-                NativeMethods2.SetWindowLongPtr(_handle, aa7.e, New IntPtr(CInt(value)))
+                NativeMethods2.SetWindowLongPtr(_handle, WindowLongIndex.Style, New IntPtr(CInt(value)))
             Else
-                NativeMethods2.SetWindowLong(_handle, aa7.e, CInt(value))
+                NativeMethods2.SetWindowLong(_handle, WindowLongIndex.Style, CInt(value))
             End If
         End Set
     End Property
 
-    Public Property Style As dv
+    Public Property Style As ExtendedWindowStyles
         Get
             If SystemHelper.Is64BitOperatingSystem Then
-                Return CType(CInt(NativeMethods2.GetWindowLongPtr(_handle, aa7.a).ToInt64()), dv)
+                Return CType(CInt(NativeMethods2.GetWindowLongPtr(_handle, WindowLongIndex.ExtendedStyle).ToInt64()), ExtendedWindowStyles)
             End If
-            Return CType(NativeMethods2.GetWindowLong(_handle, aa7.a), dv)
+            Return CType(NativeMethods2.GetWindowLong(_handle, WindowLongIndex.ExtendedStyle), ExtendedWindowStyles)
         End Get
-        Set(value As dv)
+        Set(value As ExtendedWindowStyles)
             If SystemHelper.Is64BitOperatingSystem Then
-                NativeMethods2.SetWindowLongPtr(_handle, aa7.a, New IntPtr(CInt(value)))
+                NativeMethods2.SetWindowLongPtr(_handle, WindowLongIndex.ExtendedStyle, New IntPtr(CInt(value)))
             Else
-                NativeMethods2.SetWindowLong(_handle, aa7.a, CInt(value))
+                NativeMethods2.SetWindowLong(_handle, WindowLongIndex.ExtendedStyle, CInt(value))
             End If
         End Set
     End Property
@@ -610,7 +610,7 @@ Public NotInheritable Class Window2
     End Property
 
     Public Function IsTopmost() As Boolean
-        Return (Style And dv.u) <> 0
+        Return (Style And ExtendedWindowStyles.Topmost) <> 0
     End Function
 
     Public Sub SetTopmost(value As Boolean)
@@ -619,38 +619,38 @@ Public NotInheritable Class Window2
             Return
         End If
         If value Then
-            NativeMethods2.SetWindowPos(_handle, New IntPtr(-1), 0, 0, 0, 0, s1.b Or s1.c)
+            NativeMethods2.SetWindowPos(_handle, New IntPtr(-1), 0, 0, 0, 0, SetWindowPosFlags.NoSize Or SetWindowPosFlags.NoMove)
         Else
-            NativeMethods2.SetWindowPos(_handle, New IntPtr(-2), 0, 0, 0, 0, s1.b Or s1.c)
+            NativeMethods2.SetWindowPos(_handle, New IntPtr(-2), 0, 0, 0, 0, SetWindowPosFlags.NoSize Or SetWindowPosFlags.NoMove)
         End If
     End Sub
 
     Public Property TransparencyKey As Color
         Get
-            If ((Not NativeMethods2.a(_handle, aa7.a).ToInt32()) And 524288) <> 0 Then
+            If ((Not NativeMethods2.a(_handle, WindowLongIndex.ExtendedStyle).ToInt32()) And 524288) <> 0 Then
                 Return Color.Transparent
             End If
             Dim windowHandle As IntPtr = _handle
-            Dim flags As a
+            Dim flags As LayeredWindowFlags
             Dim colorKey As Integer
             Dim alpha As Byte = 0
             NativeMethods2.GetLayeredWindowAttributes(windowHandle, colorKey, alpha, flags)
-            If (flags And a.a) <> 0 Then
+            If (flags And LayeredWindowFlags.ColorKey) <> 0 Then
                 Return ColorTranslator.FromWin32(colorKey)
             End If
             Return Color.Transparent
         End Get
         Set(value As Color)
-            ' A value with alpha 0 (Color.Transparent, Color.Empty) clears the key. dv.h is dropped
-            ' only when Opacity is already 255, mirroring the Opacity setter.
+            ' A value with alpha 0 (Color.Transparent, Color.Empty) clears the key. The Layered style
+            ' is dropped only when Opacity is already 255, mirroring the Opacity setter.
             If value.A = 0 Then
                 If Opacity = 255 Then
-                    SetStyleFlag(dv.h, False)
+                    SetStyleFlag(ExtendedWindowStyles.Layered, False)
                 End If
             Else
-                SetStyleFlag(dv.h, True)
-                ' Sends alpha 0 together with the a.a flag alone.
-                NativeMethods2.SetLayeredWindowAttributes(_handle, ColorTranslator.ToWin32(value), 0, a.a)
+                SetStyleFlag(ExtendedWindowStyles.Layered, True)
+                ' Sends alpha 0 together with the ColorKey flag alone.
+                NativeMethods2.SetLayeredWindowAttributes(_handle, ColorTranslator.ToWin32(value), 0, LayeredWindowFlags.ColorKey)
             End If
         End Set
     End Property
@@ -706,13 +706,13 @@ Public NotInheritable Class Window2
             Return rect.xz - rect.xx
         End Get
         Set(value As Integer)
-            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, 0, 0, value, Height, s1.c Or s1.d Or s1.f Or s1.k Or s1.l Or s1.o)
+            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, 0, 0, value, Height, SetWindowPosFlags.NoMove Or SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.NoOwnerZOrder Or SetWindowPosFlags.NoSendChanging Or SetWindowPosFlags.DeferErase)
         End Set
     End Property
 
     Public ReadOnly Property OwnerHandle As IntPtr
         Get
-            Return NativeMethods2.a(_handle, aa7.g)
+            Return NativeMethods2.a(_handle, WindowLongIndex.Owner)
         End Get
     End Property
 
@@ -793,7 +793,7 @@ Public NotInheritable Class Window2
     Public Sub FlashCount(count As Integer)
         Dim info As New kw()
         info.sp = _handle
-        info.sr = s6.d
+        info.sr = FlashWindowFlags.All
         info.b = count
         NativeMethods2.FlashWindowEx(info)
     End Sub
@@ -811,7 +811,7 @@ Public NotInheritable Class Window2
         Return (ExtendedStyle And flag) <> 0
     End Function
 
-    Public Function HasStyle(flag As dv) As Boolean
+    Public Function HasStyle(flag As ExtendedWindowStyles) As Boolean
         Return (Style And flag) <> 0
     End Function
 
@@ -862,8 +862,8 @@ Public NotInheritable Class Window2
         ReleaseDeviceContext(hdc)
     End Sub
 
-    Public Function HitTest(point As Point) As p2
-        Return CType(SendMessage(WindowMessage.d3, IntPtr.Zero, PointConverter.a(point.X, point.Y)).ToInt32(), p2)
+    Public Function HitTest(point As Point) As HitTestResult
+        Return CType(SendMessage(WindowMessage.d3, IntPtr.Zero, PointConverter.a(point.X, point.Y)).ToInt32(), HitTestResult)
     End Function
 
     Public Sub Invalidate()
@@ -884,7 +884,7 @@ Public NotInheritable Class Window2
         If redrawFirst Then
             ' Redrawing first means the inversion applies to current contents. Inverting the same
             ' rectangle twice restores the original pixels.
-            Redraw(iq.a Or iq.i Or iq.k)
+            Redraw(RedrawFlags.Invalidate Or RedrawFlags.UpdateNow Or RedrawFlags.Frame)
         End If
         Dim hdc As IntPtr = GetWindowDeviceContext()
         Dim rect As Rectangle
@@ -931,11 +931,11 @@ Public NotInheritable Class Window2
         Redraw(regionHandle, DefaultRedrawFlags)
     End Sub
 
-    Public Sub Redraw(flags As iq)
+    Public Sub Redraw(flags As RedrawFlags)
         Redraw(IntPtr.Zero, flags)
     End Sub
 
-    Public Sub Redraw(regionHandle As IntPtr, flags As iq)
+    Public Sub Redraw(regionHandle As IntPtr, flags As RedrawFlags)
         NativeMethods2.RedrawWindow(_handle, IntPtr.Zero, regionHandle, flags)
     End Sub
 
@@ -948,7 +948,7 @@ Public NotInheritable Class Window2
     End Sub
 
     Public Sub SendToBottom()
-        NativeMethods2.SetWindowPos(_handle, New IntPtr(1), 0, 0, 0, 0, s1.b Or s1.c Or s1.f Or s1.k)
+        NativeMethods2.SetWindowPos(_handle, New IntPtr(1), 0, 0, 0, 0, SetWindowPosFlags.NoSize Or SetWindowPosFlags.NoMove Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.NoOwnerZOrder)
     End Sub
 
     Public Sub AlignTo(monitor As MonitorInfo, Optional mode As ResizeMode = ResizeMode.Absolute)
@@ -982,11 +982,11 @@ Public NotInheritable Class Window2
                 windowBounds.Height = CInt(windowBounds.Height * scale)
                 resize = True
         End Select
-        ' Without resize, s1.b is added and the zero width and height are passed.
+        ' Without resize, NoSize is added and the zero width and height are passed.
         If resize Then
-            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, windowBounds.X, windowBounds.Y, windowBounds.Width, windowBounds.Height, s1.d Or s1.f Or s1.k)
+            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, windowBounds.X, windowBounds.Y, windowBounds.Width, windowBounds.Height, SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.NoOwnerZOrder)
         Else
-            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, windowBounds.X, windowBounds.Y, 0, 0, s1.b Or s1.d Or s1.f Or s1.k)
+            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, windowBounds.X, windowBounds.Y, 0, 0, SetWindowPosFlags.NoSize Or SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.NoOwnerZOrder)
         End If
     End Sub
 
@@ -1002,7 +1002,7 @@ Public NotInheritable Class Window2
         NativeMethods2.SetFocus(_handle)
     End Sub
 
-    Public Function SetLayeredAttributes(colorKey As Integer, alpha As Byte, flags As a) As Boolean
+    Public Function SetLayeredAttributes(colorKey As Integer, alpha As Byte, flags As LayeredWindowFlags) As Boolean
         Return NativeMethods2.SetLayeredWindowAttributes(_handle, colorKey, alpha, flags)
     End Function
 
@@ -1020,11 +1020,11 @@ Public NotInheritable Class Window2
         End If
     End Sub
 
-    Public Sub SetStyleFlag(flag As dv, enable As Boolean)
+    Public Sub SetStyleFlag(flag As ExtendedWindowStyles, enable As Boolean)
         If enable Then
             Style = Style Or flag
         Else
-            Style = CType(CInt(Style) And Not CInt(flag), dv)
+            Style = CType(CInt(Style) And Not CInt(flag), ExtendedWindowStyles)
         End If
     End Sub
 
@@ -1051,7 +1051,7 @@ Public NotInheritable Class Window2
     End Sub
 
     Public Sub ShowInactive()
-        NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, 0, 0, 0, 0, s1.b Or s1.c Or s1.d Or s1.f Or s1.g Or s1.k)
+        NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, 0, 0, 0, 0, SetWindowPosFlags.NoSize Or SetWindowPosFlags.NoMove Or SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.ShowWindow Or SetWindowPosFlags.NoOwnerZOrder)
     End Sub
 
     Public Sub Update()
