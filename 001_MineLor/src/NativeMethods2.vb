@@ -184,7 +184,7 @@ Public NotInheritable Class NativeMethods2
     End Function
 
     <DllImport("user32.dll")>
-    Public Shared Function FlashWindowEx(<[In]()> ByVal pwfi As kw) As Boolean
+    Public Shared Function FlashWindowEx(<[In]()> ByVal pwfi As NativeFlashInfo) As Boolean
     End Function
 
     <DllImport("user32.dll", SetLastError:=True)>
@@ -196,11 +196,11 @@ Public NotInheritable Class NativeMethods2
     End Function
 
     <DllImport("user32.dll", SetLastError:=True)>
-    Public Shared Function GetWindowInfo(ByVal hwnd As IntPtr, ByRef pwi As ea) As Boolean
+    Public Shared Function GetWindowInfo(ByVal hwnd As IntPtr, ByRef pwi As NativeWindowInfo) As Boolean
     End Function
 
     <DllImport("user32.dll", SetLastError:=True)>
-    Public Shared Function GetTitleBarInfo(ByVal hwnd As IntPtr, ByRef pti As no) As Boolean
+    Public Shared Function GetTitleBarInfo(ByVal hwnd As IntPtr, ByRef pti As NativeTitleBarInfo) As Boolean
     End Function
 
     <DllImport("user32.dll", CharSet:=CharSet.Unicode, SetLastError:=True)>
@@ -224,11 +224,11 @@ Public NotInheritable Class NativeMethods2
     End Function
 
     <DllImport("user32.dll", SetLastError:=True)>
-    Public Shared Function GetScrollInfo(ByVal hwnd As IntPtr, ByVal nBar As Integer, <[In](), Out()> ByVal lpsi As y0) As Boolean
+    Public Shared Function GetScrollInfo(ByVal hwnd As IntPtr, ByVal nBar As Integer, <[In](), Out()> ByVal lpsi As NativeScrollInfo) As Boolean
     End Function
 
     <DllImport("user32.dll")>
-    Public Shared Function SetScrollInfo(ByVal hwnd As IntPtr, ByVal nBar As Integer, <[In]()> ByVal lpsi As y0, ByVal redraw As Boolean) As Integer
+    Public Shared Function SetScrollInfo(ByVal hwnd As IntPtr, ByVal nBar As Integer, <[In]()> ByVal lpsi As NativeScrollInfo, ByVal redraw As Boolean) As Integer
     End Function
 
     <DllImport("user32.dll")>

@@ -111,12 +111,12 @@ Public Enum ScrollInfoMask As Integer
     All = &H17
 End Enum
 
-''' <summary>WINDOWINFO: a = cbSize, acj = rcWindow, b = rcClient.</summary>
+''' <summary>WINDOWINFO.</summary>
 <StructLayout(LayoutKind.Sequential)>
-Public Structure ea
-    Public a As Integer
-    Public acj As NativeRect
-    Public b As NativeRect
+Public Structure NativeWindowInfo
+    Public cbSize As Integer
+    Public rcWindow As NativeRect
+    Public rcClient As NativeRect
     Public dwStyle As Integer
     Public dwExStyle As Integer
     Public dwWindowStatus As Integer
@@ -126,35 +126,30 @@ Public Structure ea
     Public wCreatorVersion As UShort
 End Structure
 
-''' <summary>
-''' FLASHWINFO. A class, so that a new instance already carries its cbSize: sp = hwnd,
-''' sr = dwFlags, b = uCount.
-''' </summary>
+''' <summary>FLASHWINFO. A class, so that a new instance already carries its cbSize.</summary>
 <StructLayout(LayoutKind.Sequential)>
-Public NotInheritable Class kw
-    Public cbSize As Integer = Marshal.SizeOf(GetType(kw))
-    Public sp As IntPtr
-    Public sr As FlashWindowFlags
-    Public b As Integer
+Public NotInheritable Class NativeFlashInfo
+    Public cbSize As Integer = Marshal.SizeOf(GetType(NativeFlashInfo))
+    Public hwnd As IntPtr
+    Public dwFlags As FlashWindowFlags
+    Public uCount As Integer
     Public dwTimeout As Integer
 End Class
 
-''' <summary>TITLEBARINFO: a = cbSize, aax = rgstate (STATE_SYSTEM_* of the bar and its buttons).</summary>
+''' <summary>TITLEBARINFO: rgstate holds the STATE_SYSTEM_* of the bar and its buttons.</summary>
 <StructLayout(LayoutKind.Sequential)>
-Public Structure no
-    Public a As Integer
+Public Structure NativeTitleBarInfo
+    Public cbSize As Integer
     Public rcTitleBar As NativeRect
     <MarshalAs(UnmanagedType.ByValArray, SizeConst:=6)>
-    Public aax As Integer()
+    Public rgstate As Integer()
 End Structure
 
-''' <summary>
-''' SCROLLINFO. A class, so that a new instance already carries its cbSize: yj = fMask.
-''' </summary>
+''' <summary>SCROLLINFO. A class, so that a new instance already carries its cbSize.</summary>
 <StructLayout(LayoutKind.Sequential)>
-Public NotInheritable Class y0
-    Public cbSize As Integer = Marshal.SizeOf(GetType(y0))
-    Public yj As ScrollInfoMask
+Public NotInheritable Class NativeScrollInfo
+    Public cbSize As Integer = Marshal.SizeOf(GetType(NativeScrollInfo))
+    Public fMask As ScrollInfoMask
     Public nMin As Integer
     Public nMax As Integer
     Public nPage As Integer

@@ -145,11 +145,11 @@ Public NotInheritable Class Window2
                 Return SystemInformation.FixedFrameBorderSize
             End If
             Dim borderHeight As Integer
-            Dim info As ea = WindowInfo
+            Dim info As NativeWindowInfo = WindowInfo
             ' The height falls back to the width when the vertical difference is zero or negative.
             ' For example, a width of 8 and a computed height of 0 give 8 x 8.
-            Dim borderWidth As Integer = info.b.xx - info.acj.xx
-            borderHeight = info.acj.ya - info.b.ya
+            Dim borderWidth As Integer = info.rcClient.xx - info.rcWindow.xx
+            borderHeight = info.rcWindow.ya - info.rcClient.ya
             If borderHeight <= 0 Then
                 borderHeight = borderWidth
             End If
@@ -211,14 +211,14 @@ Public NotInheritable Class Window2
         NativeMethods2.EnableWindow(_handle, value)
     End Sub
 
-    Public Property ScrollInfo As y0
+    Public Property ScrollInfo As NativeScrollInfo
         Get
-            Dim info As New y0()
-            info.yj = ScrollInfoMask.All
+            Dim info As New NativeScrollInfo()
+            info.fMask = ScrollInfoMask.All
             NativeMethods2.GetScrollInfo(_handle, Quality.Normal, info)
             Return info
         End Get
-        Set(value As y0)
+        Set(value As NativeScrollInfo)
             NativeMethods2.SetScrollInfo(_handle, Quality.Normal, value, True)
         End Set
     End Property
@@ -230,7 +230,7 @@ Public NotInheritable Class Window2
     End Property
 
     Public Function IsNotToolWindow() As Boolean
-        Return (TitleBarInfo.aax(0) And AttributeFlags.Flag32768) = 0
+        Return (TitleBarInfo.rgstate(0) And AttributeFlags.Flag32768) = 0
     End Function
 
     Public Property Height As Integer
@@ -359,8 +359,8 @@ Public NotInheritable Class Window2
 
     Public ReadOnly Property ClientTopOffset As Integer
         Get
-            Dim info As ea = WindowInfo
-            Return info.b.xy - info.acj.xy
+            Dim info As NativeWindowInfo = WindowInfo
+            Return info.rcClient.xy - info.rcWindow.xy
         End Get
     End Property
 
@@ -595,13 +595,13 @@ Public NotInheritable Class Window2
         End Get
     End Property
 
-    Public ReadOnly Property TitleBarInfo As no
+    Public ReadOnly Property TitleBarInfo As NativeTitleBarInfo
         Get
-            Dim info As no
+            Dim info As NativeTitleBarInfo
             info = Nothing
-            ' The structure's own size goes into info.a before the call, and the same applies in
+            ' The structure's own size goes into info.cbSize before the call, and the same applies in
             ' WindowInfo. A failed call throws Win32Exception.
-            info.a = Marshal.SizeOf(GetType(no))
+            info.cbSize = Marshal.SizeOf(GetType(NativeTitleBarInfo))
             If NativeMethods2.GetTitleBarInfo(_handle, info) Then
                 Return info
             End If
@@ -672,13 +672,13 @@ Public NotInheritable Class Window2
         End If
     End Sub
 
-    Public ReadOnly Property WindowInfo As ea
+    Public ReadOnly Property WindowInfo As NativeWindowInfo
         Get
-            Dim info As ea
+            Dim info As NativeWindowInfo
             info = Nothing
-            info.a = Marshal.SizeOf(GetType(ea))
+            info.cbSize = Marshal.SizeOf(GetType(NativeWindowInfo))
             ' The result of the call is not checked, so a failure returns a zeroed structure with
-            ' only info.a set.
+            ' only info.cbSize set.
             NativeMethods2.GetWindowInfo(_handle, info)
             Return info
         End Get
@@ -791,10 +791,10 @@ Public NotInheritable Class Window2
     End Sub
 
     Public Sub FlashCount(count As Integer)
-        Dim info As New kw()
-        info.sp = _handle
-        info.sr = FlashWindowFlags.All
-        info.b = count
+        Dim info As New NativeFlashInfo()
+        info.hwnd = _handle
+        info.dwFlags = FlashWindowFlags.All
+        info.uCount = count
         NativeMethods2.FlashWindowEx(info)
     End Sub
 
