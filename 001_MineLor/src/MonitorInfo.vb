@@ -7,15 +7,15 @@ Public NotInheritable Class MonitorInfo
     Private _wrkArea As Rectangle
 
     Shared Function GetMonitorFromMouse() As MonitorInfo
-        Return FromHandle(NativeMethods2.MonitorFromPoint(NativePoint.b(Control.MousePosition), MonitorDefaultFlags.a))
+        Return FromHandle(NativeMethods2.MonitorFromPoint(NativePoint.FromPoint(Control.MousePosition), MonitorDefaultFlags.a))
     End Function
 
     Shared Function GetMonitorFromPoint(point As Point, Optional opt As MonitorDefaultFlags = MonitorDefaultFlags.a) As MonitorInfo
-        Return FromHandle(NativeMethods2.MonitorFromPoint(NativePoint.b(point), opt))
+        Return FromHandle(NativeMethods2.MonitorFromPoint(NativePoint.FromPoint(point), opt))
     End Function
 
     Shared Function GetMonitorFromRect(value As Rectangle, Optional opt As MonitorDefaultFlags = MonitorDefaultFlags.a) As MonitorInfo
-        Dim rect As NativeRect = NativeRect.a(value)
+        Dim rect As NativeRect = NativeRect.FromRectangle(value)
         Return FromHandle(NativeMethods2.MonitorFromRect(rect, opt))
     End Function
 
@@ -50,10 +50,10 @@ Public NotInheritable Class MonitorInfo
 
     Sub LoadMonitorInfo()
         NativeMethods2.GetMonitorInfo(GetHandle, _mnfo)
-        _isPrimary = _mnfo.vr = MonitorFlags.b
+        _isPrimary = _mnfo.dwFlags = MonitorFlags.b
 
-        _bounds = _mnfo.vo.bcm()
-        _wrkArea = _mnfo.b.bcm()
+        _bounds = NativeRect.ToRectangle(_mnfo.rcMonitor)
+        _wrkArea = NativeRect.ToRectangle(_mnfo.rcWork)
     End Sub
 
     ReadOnly Property GetHandle As IntPtr

@@ -3,59 +3,50 @@ Imports System.Runtime.InteropServices
 #Region " Records "
 
 ''' <summary>
-''' RECT: xx = left, xy = top, xz = right, ya = bottom. Right and bottom are exclusive, as in
-''' Rectangle.Right and Rectangle.Bottom.
+''' RECT. Right and bottom are exclusive, as in Rectangle.Right and Rectangle.Bottom.
 ''' </summary>
 <StructLayout(LayoutKind.Sequential)>
 Public Structure NativeRect
-    Public xx As Integer
-    Public xy As Integer
-    Public xz As Integer
-    Public ya As Integer
+    Public Left As Integer
+    Public Top As Integer
+    Public Right As Integer
+    Public Bottom As Integer
 
     Public Shared Function FromRectangle(ByVal rect As Rectangle) As NativeRect
         Dim result As NativeRect
-        result.xx = rect.Left
-        result.xy = rect.Top
-        result.xz = rect.Right
-        result.ya = rect.Bottom
+        result.Left = rect.Left
+        result.Top = rect.Top
+        result.Right = rect.Right
+        result.Bottom = rect.Bottom
         Return result
     End Function
 
     Public Shared Function ToRectangle(ByVal rect As NativeRect) As Rectangle
-        Return Rectangle.FromLTRB(rect.xx, rect.xy, rect.xz, rect.ya)
-    End Function
-
-    Public Shared Function a(ByVal rect As Rectangle) As NativeRect
-        Return FromRectangle(rect)
+        Return Rectangle.FromLTRB(rect.Left, rect.Top, rect.Right, rect.Bottom)
     End Function
 
     ''' <summary>Width and height.</summary>
-    Public Function a() As Size
-        Return New Size(d(), b())
+    Public Function Size() As Size
+        Return New Size(Width(), Height())
     End Function
 
     ''' <summary>Height.</summary>
-    Public Function b() As Integer
-        Return ya - xy
+    Public Function Height() As Integer
+        Return Bottom - Top
     End Function
 
     ''' <summary>Width.</summary>
-    Public Function d() As Integer
-        Return xz - xx
+    Public Function Width() As Integer
+        Return Right - Left
     End Function
 
     ''' <summary>Moves the rectangle by the given offset.</summary>
-    Public Sub e(ByVal offset As Point)
-        xx += offset.X
-        xz += offset.X
-        xy += offset.Y
-        ya += offset.Y
+    Public Sub Offset(ByVal offset As Point)
+        Left += offset.X
+        Right += offset.X
+        Top += offset.Y
+        Bottom += offset.Y
     End Sub
-
-    Public Function bcm() As Rectangle
-        Return ToRectangle(Me)
-    End Function
 
     Public Shared Widening Operator CType(ByVal rect As NativeRect) As Rectangle
         Return ToRectangle(rect)
@@ -72,7 +63,7 @@ Public Structure NativePoint
     Public X As Integer
     Public Y As Integer
 
-    Public Shared Function b(ByVal point As Point) As NativePoint
+    Public Shared Function FromPoint(ByVal point As Point) As NativePoint
         Dim result As NativePoint
         result.X = point.X
         result.Y = point.Y
@@ -80,20 +71,17 @@ Public Structure NativePoint
     End Function
 
     Public Shared Widening Operator CType(ByVal point As Point) As NativePoint
-        Return b(point)
+        Return FromPoint(point)
     End Operator
 End Structure
 
-''' <summary>
-''' MONITORINFO. A class, so that a new instance already carries its cbSize: vo = rcMonitor,
-''' b = rcWork, vr = dwFlags.
-''' </summary>
+''' <summary>MONITORINFO. A class, so that a new instance already carries its cbSize.</summary>
 <StructLayout(LayoutKind.Sequential)>
 Public NotInheritable Class NativeMonitorInfo
     Public cbSize As Integer = Marshal.SizeOf(GetType(NativeMonitorInfo))
-    Public vo As NativeRect
-    Public b As NativeRect
-    Public vr As MonitorFlags
+    Public rcMonitor As NativeRect
+    Public rcWork As NativeRect
+    Public dwFlags As MonitorFlags
 End Class
 
 #End Region

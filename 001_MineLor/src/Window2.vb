@@ -130,7 +130,7 @@ Public NotInheritable Class Window2
             Return rect
         End Get
         Set(value As NativeRect)
-            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, value.xx, value.xy, value.d(), value.b(), SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.NoOwnerZOrder Or SetWindowPosFlags.NoSendChanging)
+            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, value.Left, value.Top, value.Width(), value.Height(), SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.NoOwnerZOrder Or SetWindowPosFlags.NoSendChanging)
         End Set
     End Property
 
@@ -148,8 +148,8 @@ Public NotInheritable Class Window2
             Dim info As NativeWindowInfo = WindowInfo
             ' The height falls back to the width when the vertical difference is zero or negative.
             ' For example, a width of 8 and a computed height of 0 give 8 x 8.
-            Dim borderWidth As Integer = info.rcClient.xx - info.rcWindow.xx
-            borderHeight = info.rcWindow.ya - info.rcClient.ya
+            Dim borderWidth As Integer = info.rcClient.Left - info.rcWindow.Left
+            borderHeight = info.rcWindow.Bottom - info.rcClient.Bottom
             If borderHeight <= 0 Then
                 borderHeight = borderWidth
             End If
@@ -237,7 +237,7 @@ Public NotInheritable Class Window2
         Get
             Dim rect As NativeRect
             NativeMethods2.GetWindowRect(Handle, rect)
-            Return rect.ya - rect.xy
+            Return rect.Bottom - rect.Top
         End Get
         Set(value As Integer)
             ' Passes the current Width so only the height changes.
@@ -330,7 +330,7 @@ Public NotInheritable Class Window2
         Get
             Dim rect As NativeRect
             NativeMethods2.GetWindowRect(Handle, rect)
-            Dim result As New Point(rect.xx, rect.xy)
+            Dim result As New Point(rect.Left, rect.Top)
             Return result
         End Get
         Set(value As Point)
@@ -360,7 +360,7 @@ Public NotInheritable Class Window2
     Public ReadOnly Property ClientTopOffset As Integer
         Get
             Dim info As NativeWindowInfo = WindowInfo
-            Return info.rcClient.xy - info.rcWindow.xy
+            Return info.rcClient.Top - info.rcWindow.Top
         End Get
     End Property
 
@@ -522,7 +522,7 @@ Public NotInheritable Class Window2
         Get
             Dim rect As NativeRect
             NativeMethods2.GetWindowRect(Handle, rect)
-            Dim result As New Size(rect.xz - rect.xx, rect.ya - rect.xy)
+            Dim result As New Size(rect.Right - rect.Left, rect.Bottom - rect.Top)
             Return result
         End Get
         Set(value As Size)
@@ -703,7 +703,7 @@ Public NotInheritable Class Window2
         Get
             Dim rect As NativeRect
             NativeMethods2.GetWindowRect(Handle, rect)
-            Return rect.xz - rect.xx
+            Return rect.Right - rect.Left
         End Get
         Set(value As Integer)
             NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, 0, 0, value, Height, SetWindowPosFlags.NoMove Or SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.NoOwnerZOrder Or SetWindowPosFlags.NoSendChanging Or SetWindowPosFlags.DeferErase)
@@ -730,7 +730,7 @@ Public NotInheritable Class Window2
     End Function
 
     Public Function OffsetBounds(rect As NativeRect) As NativeRect
-        rect.e(Location)
+        rect.Offset(Location)
         Return rect
     End Function
 
@@ -745,7 +745,7 @@ Public NotInheritable Class Window2
     Public Function SnapshotClient(client As Boolean) As Bitmap
         Dim imageSize As Size
         If client Then
-            imageSize = ClientBounds.a()
+            imageSize = ClientBounds.Size()
         Else
             imageSize = Size
         End If
@@ -762,7 +762,7 @@ Public NotInheritable Class Window2
         Dim g As Graphics
         Dim hdc As IntPtr
         Dim result As Bitmap
-        Dim sourceSize As Size = If(client, ClientBounds.a(), Size)
+        Dim sourceSize As Size = If(client, ClientBounds.Size(), Size)
         ' A zero width or height makes the Bitmap constructor throw ArgumentException. The 24bpp
         ' format carries no alpha channel.
         image = New Bitmap(sourceSize.Width, sourceSize.Height, PixelFormat.Format24bppRgb)
