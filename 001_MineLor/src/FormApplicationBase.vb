@@ -163,7 +163,7 @@ Public Class FormApplicationBase
             End If
 
             If a.AllowCancel AndAlso ac.IsMinimized() Then
-                ac.SetShowState(ShowCommands.e)
+                ac.SetShowState(ShowCommands.Restore)
             End If
             If a.ShowProgress AndAlso Not ac.IsVisible() Then
                 ac.SetVisible(True)

@@ -7,19 +7,19 @@ Public NotInheritable Class MonitorInfo
     Private _wrkArea As Rectangle
 
     Shared Function GetMonitorFromMouse() As MonitorInfo
-        Return FromHandle(NativeMethods2.MonitorFromPoint(NativePoint.FromPoint(Control.MousePosition), MonitorDefaultFlags.a))
+        Return FromHandle(NativeMethods2.MonitorFromPoint(NativePoint.FromPoint(Control.MousePosition), MonitorDefaultFlags.DefaultToNearest))
     End Function
 
-    Shared Function GetMonitorFromPoint(point As Point, Optional opt As MonitorDefaultFlags = MonitorDefaultFlags.a) As MonitorInfo
+    Shared Function GetMonitorFromPoint(point As Point, Optional opt As MonitorDefaultFlags = MonitorDefaultFlags.DefaultToNearest) As MonitorInfo
         Return FromHandle(NativeMethods2.MonitorFromPoint(NativePoint.FromPoint(point), opt))
     End Function
 
-    Shared Function GetMonitorFromRect(value As Rectangle, Optional opt As MonitorDefaultFlags = MonitorDefaultFlags.a) As MonitorInfo
+    Shared Function GetMonitorFromRect(value As Rectangle, Optional opt As MonitorDefaultFlags = MonitorDefaultFlags.DefaultToNearest) As MonitorInfo
         Dim rect As NativeRect = NativeRect.FromRectangle(value)
         Return FromHandle(NativeMethods2.MonitorFromRect(rect, opt))
     End Function
 
-    Shared Function GetMonitorFromWindow(hwnd As IntPtr, Optional opt As MonitorDefaultFlags = MonitorDefaultFlags.a) As MonitorInfo
+    Shared Function GetMonitorFromWindow(hwnd As IntPtr, Optional opt As MonitorDefaultFlags = MonitorDefaultFlags.DefaultToNearest) As MonitorInfo
         Return FromHandle(NativeMethods2.MonitorFromWindow(hwnd, opt))
     End Function
 
@@ -50,7 +50,7 @@ Public NotInheritable Class MonitorInfo
 
     Sub LoadMonitorInfo()
         NativeMethods2.GetMonitorInfo(GetHandle, _mnfo)
-        _isPrimary = _mnfo.dwFlags = MonitorFlags.b
+        _isPrimary = _mnfo.dwFlags = MonitorFlags.Primary
 
         _bounds = NativeRect.ToRectangle(_mnfo.rcMonitor)
         _wrkArea = NativeRect.ToRectangle(_mnfo.rcWork)

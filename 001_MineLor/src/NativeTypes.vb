@@ -92,11 +92,11 @@ End Class
 Public Enum WindowMessage As Integer
     WM_SETTINGCHANGE = &H1A
     ''' <summary>WM_GETICON.</summary>
-    by = &H7F
+    GetIcon = &H7F
     ''' <summary>WM_SETICON.</summary>
-    fs = &H80
+    SetIcon = &H80
     ''' <summary>WM_NCHITTEST.</summary>
-    d3 = &H84
+    NonClientHitTest = &H84
     ''' <summary>WM_USER.</summary>
     User = &H400
 End Enum
@@ -104,17 +104,15 @@ End Enum
 ''' <summary>ShowWindow commands (SW_*).</summary>
 Public Enum ShowCommands As Integer
     ''' <summary>SW_HIDE.</summary>
-    b = 0
+    Hide = 0
     ''' <summary>SW_SHOWMINIMIZED.</summary>
-    i = 2
+    ShowMinimized = 2
     ''' <summary>SW_SHOWMAXIMIZED.</summary>
-    c = 3
+    ShowMaximized = 3
     ShowNoActivate = 4
     Show = 5
-    ''' <summary>SW_SHOW.</summary>
-    m = 5
     ''' <summary>SW_RESTORE.</summary>
-    e = 9
+    Restore = 9
     ''' <summary>SW_SHOWDEFAULT.</summary>
     [Default] = 10
 End Enum
@@ -122,22 +120,20 @@ End Enum
 ''' <summary>MonitorFrom* fallback.</summary>
 Public Enum MonitorDefaultFlags As Integer
     ''' <summary>MONITOR_DEFAULTTONEAREST.</summary>
-    a = 2
+    DefaultToNearest = 2
 End Enum
 
 ''' <summary>MONITORINFO.dwFlags.</summary>
 <Flags()>
 Public Enum MonitorFlags As Integer
     ''' <summary>MONITORINFOF_PRIMARY.</summary>
-    b = 1
+    Primary = 1
 End Enum
 
 ''' <summary>SetROP2 mix modes (R2_*).</summary>
 Public Enum RasterOperation As Integer
     ''' <summary>R2_NOT: the destination is inverted, whatever the pen.</summary>
     Invert = 6
-    ''' <summary>R2_NOT.</summary>
-    f = 6
 End Enum
 
 ''' <summary>GetDeviceCaps indexes.</summary>
@@ -186,11 +182,11 @@ End Enum
 
 ''' <summary>Window styles (WS_*), read and written through GWL_STYLE.</summary>
 <Flags()>
-Public Enum TooltipOption As Integer
+Public Enum WindowStyles As Integer
     ''' <summary>WS_THICKFRAME.</summary>
-    q = &H40000
+    ThickFrame = &H40000
     ''' <summary>WS_BORDER.</summary>
-    c = &H800000
+    Border = &H800000
 End Enum
 
 ''' <summary>Standard clipboard formats (CF_*).</summary>

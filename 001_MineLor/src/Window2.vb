@@ -138,7 +138,7 @@ Public NotInheritable Class Window2
         Get
             ' The style checks come first. The WindowInfo measurement below is used only when
             ' neither flag is present.
-            If (ExtendedStyle And TooltipOption.q) <> 0 Then
+            If (ExtendedStyle And WindowStyles.ThickFrame) <> 0 Then
                 Return SystemInformation.FrameBorderSize
             End If
             If (Style And ExtendedWindowStyles.ToolWindow) <> 0 Then
@@ -251,7 +251,7 @@ Public NotInheritable Class Window2
     ''' the one SetIconHandle sends.
     ''' </summary>
     Public Function GetIcon(Optional small As Boolean = False) As Icon
-        Dim iconHandle As IntPtr = SendMessage(WindowMessage.by, New IntPtr(If(small, 2, 1)), IntPtr.Zero)
+        Dim iconHandle As IntPtr = SendMessage(WindowMessage.GetIcon, New IntPtr(If(small, 2, 1)), IntPtr.Zero)
         If iconHandle = IntPtr.Zero Then
             iconHandle = NativeMethods2.a(_handle, CType(If(small, -34, -14), ClassLongIndex))
         End If
@@ -284,12 +284,12 @@ Public NotInheritable Class Window2
     End Sub
 
     Public Sub SetIconHandle(small As Boolean, value As IntPtr)
-        SendMessage(WindowMessage.fs, New IntPtr(If(small, 2, 1)), value)
+        SendMessage(WindowMessage.SetIcon, New IntPtr(If(small, 2, 1)), value)
     End Sub
 
     Public ReadOnly Property HasFrameStyle As Boolean
         Get
-            Return HasExtendedStyle(TooltipOption.c)
+            Return HasExtendedStyle(WindowStyles.Border)
         End Get
     End Property
 
@@ -351,7 +351,7 @@ Public NotInheritable Class Window2
     ''' Returns what MonitorInfo.GetMonitorFromWindow reports for this window with the given flags.
     ''' AlignTo uses this as the source monitor.
     ''' </summary>
-    Public ReadOnly Property Capture(Optional flags As MonitorDefaultFlags = MonitorDefaultFlags.a) As MonitorInfo
+    Public ReadOnly Property Capture(Optional flags As MonitorDefaultFlags = MonitorDefaultFlags.DefaultToNearest) As MonitorInfo
         Get
             Return MonitorInfo.GetMonitorFromWindow(_handle, flags)
         End Get
@@ -530,16 +530,16 @@ Public NotInheritable Class Window2
         End Set
     End Property
 
-    Public Property ExtendedStyle As TooltipOption
+    Public Property ExtendedStyle As WindowStyles
         Get
             If SystemHelper.Is64BitOperatingSystem Then
                 ' CInt throws OverflowException if the pointer-sized value does not fit in 32
                 ' bits.
-                Return CType(CInt(NativeMethods2.GetWindowLongPtr(_handle, WindowLongIndex.Style).ToInt64()), TooltipOption)
+                Return CType(CInt(NativeMethods2.GetWindowLongPtr(_handle, WindowLongIndex.Style).ToInt64()), WindowStyles)
             End If
-            Return CType(NativeMethods2.GetWindowLong(_handle, WindowLongIndex.Style), TooltipOption)
+            Return CType(NativeMethods2.GetWindowLong(_handle, WindowLongIndex.Style), WindowStyles)
         End Get
-        Set(value As TooltipOption)
+        Set(value As WindowStyles)
             If SystemHelper.Is64BitOperatingSystem Then
                 NativeMethods2.SetWindowLongPtr(_handle, WindowLongIndex.Style, New IntPtr(CInt(value)))
             Else
@@ -807,7 +807,7 @@ Public NotInheritable Class Window2
         Return NativeMethods2.GetProp(_handle, name)
     End Function
 
-    Public Function HasExtendedStyle(flag As TooltipOption) As Boolean
+    Public Function HasExtendedStyle(flag As WindowStyles) As Boolean
         Return (ExtendedStyle And flag) <> 0
     End Function
 
@@ -828,11 +828,11 @@ Public NotInheritable Class Window2
     End Function
 
     Public Sub Hide()
-        SetShowState(ShowCommands.b)
+        SetShowState(ShowCommands.Hide)
     End Sub
 
     Public Sub Minimize()
-        SetShowState(ShowCommands.i)
+        SetShowState(ShowCommands.ShowMinimized)
     End Sub
 
     Public Sub DrawBorder(borderWidth As Integer)
@@ -852,7 +852,7 @@ Public NotInheritable Class Window2
             g.Dispose()
         Else
             regionHandle = GetRegionHandle()
-            GdiMethods.SetROP2(hdc, RasterOperation.f)
+            GdiMethods.SetROP2(hdc, RasterOperation.Invert)
             ' Draws with the raster operation set on the line above.
             Dim brushHandle As IntPtr = GdiMethods.CreateSolidBrush(0)
             GdiMethods.FrameRgn(hdc, regionHandle, brushHandle, borderWidth, borderWidth)
@@ -863,7 +863,7 @@ Public NotInheritable Class Window2
     End Sub
 
     Public Function HitTest(point As Point) As HitTestResult
-        Return CType(SendMessage(WindowMessage.d3, IntPtr.Zero, PointConverter.a(point.X, point.Y)).ToInt32(), HitTestResult)
+        Return CType(SendMessage(WindowMessage.NonClientHitTest, IntPtr.Zero, PointConverter.a(point.X, point.Y)).ToInt32(), HitTestResult)
     End Function
 
     Public Sub Invalidate()
@@ -898,7 +898,7 @@ Public NotInheritable Class Window2
             rect = CType(nativeBounds, Rectangle)
         Else
             regionHandle = GetRegionHandle()
-            GdiMethods.SetROP2(hdc, RasterOperation.f)
+            GdiMethods.SetROP2(hdc, RasterOperation.Invert)
             GdiMethods.InvertRgn(hdc, regionHandle)
             GdiMethods.DeleteObject(regionHandle)
         End If
@@ -957,7 +957,7 @@ Public NotInheritable Class Window2
         Dim resize As Boolean
         ' The source is the monitor currently holding the window. Relative and Proportional move
         ' the window only, while ProportionalSize also scales its size.
-        Dim source As Rectangle = Capture(MonitorDefaultFlags.a).GetMonitorBounds
+        Dim source As Rectangle = Capture(MonitorDefaultFlags.DefaultToNearest).GetMonitorBounds
         target = monitor.GetMonitorBounds
         Select Case mode
             Case ResizeMode.Absolute
@@ -1012,11 +1012,11 @@ Public NotInheritable Class Window2
         End If
     End Sub
 
-    Public Sub SetExtendedStyleFlag(flag As TooltipOption, enable As Boolean)
+    Public Sub SetExtendedStyleFlag(flag As WindowStyles, enable As Boolean)
         If enable Then
             ExtendedStyle = ExtendedStyle Or flag
         Else
-            ExtendedStyle = CType(CInt(ExtendedStyle) And Not CInt(flag), TooltipOption)
+            ExtendedStyle = CType(CInt(ExtendedStyle) And Not CInt(flag), WindowStyles)
         End If
     End Sub
 
@@ -1038,11 +1038,11 @@ Public NotInheritable Class Window2
 
     Public Sub Show()
         If IsMaximized Then
-            NativeMethods2.ShowWindow(_handle, ShowCommands.c)
+            NativeMethods2.ShowWindow(_handle, ShowCommands.ShowMaximized)
         ElseIf IsMinimized Then
-            NativeMethods2.ShowWindow(_handle, ShowCommands.i)
+            NativeMethods2.ShowWindow(_handle, ShowCommands.ShowMinimized)
         Else
-            NativeMethods2.ShowWindow(_handle, ShowCommands.m)
+            NativeMethods2.ShowWindow(_handle, ShowCommands.Show)
         End If
     End Sub
 
