@@ -19,7 +19,7 @@ Public NotInheritable Class NativeMethods2
     ''' Reads a window long at pointer width. User32 exports GetWindowLongPtrW only in 64-bit
     ''' Windows; a 32-bit process reads GetWindowLongW.
     ''' </summary>
-    Public Shared Function a(ByVal hWnd As IntPtr, ByVal nIndex As WindowLongIndex) As IntPtr
+    Public Shared Function ReadWindowLong(ByVal hWnd As IntPtr, ByVal nIndex As WindowLongIndex) As IntPtr
         If IntPtr.Size = 8 Then
             Return GetWindowLongPtr(hWnd, nIndex)
         End If
@@ -30,7 +30,7 @@ Public NotInheritable Class NativeMethods2
     ''' Reads a class long (for example the class icon) at pointer width: GetClassLongPtrW in a
     ''' 64-bit process, GetClassLongW in a 32-bit one.
     ''' </summary>
-    Public Shared Function a(ByVal hWnd As IntPtr, ByVal nIndex As ClassLongIndex) As IntPtr
+    Public Shared Function ReadClassLong(ByVal hWnd As IntPtr, ByVal nIndex As ClassLongIndex) As IntPtr
         If IntPtr.Size = 8 Then
             Return GetClassLongPtr64(hWnd, nIndex)
         End If

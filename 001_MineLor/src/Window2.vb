@@ -246,14 +246,14 @@ Public NotInheritable Class Window2
     End Property
 
     ''' <summary>
-    ''' Tries three sources in order: the window message, then NativeMethods2.a with a small or
-    ''' large index, then the icon of the owning process's executable. The wParam pair 2/1 matches
-    ''' the one SetIconHandle sends.
+    ''' Tries three sources in order: the window message, then NativeMethods2.ReadClassLong with a
+    ''' small or large index, then the icon of the owning process's executable. The wParam pair 2/1
+    ''' matches the one SetIconHandle sends.
     ''' </summary>
     Public Function GetIcon(Optional small As Boolean = False) As Icon
         Dim iconHandle As IntPtr = SendMessage(WindowMessage.GetIcon, New IntPtr(If(small, 2, 1)), IntPtr.Zero)
         If iconHandle = IntPtr.Zero Then
-            iconHandle = NativeMethods2.a(_handle, CType(If(small, -34, -14), ClassLongIndex))
+            iconHandle = NativeMethods2.ReadClassLong(_handle, CType(If(small, -34, -14), ClassLongIndex))
         End If
         Dim result As Icon
         If iconHandle = IntPtr.Zero Then
@@ -627,7 +627,7 @@ Public NotInheritable Class Window2
 
     Public Property TransparencyKey As Color
         Get
-            If ((Not NativeMethods2.a(_handle, WindowLongIndex.ExtendedStyle).ToInt32()) And 524288) <> 0 Then
+            If ((Not NativeMethods2.ReadWindowLong(_handle, WindowLongIndex.ExtendedStyle).ToInt32()) And 524288) <> 0 Then
                 Return Color.Transparent
             End If
             Dim windowHandle As IntPtr = _handle
@@ -712,7 +712,7 @@ Public NotInheritable Class Window2
 
     Public ReadOnly Property OwnerHandle As IntPtr
         Get
-            Return NativeMethods2.a(_handle, WindowLongIndex.Owner)
+            Return NativeMethods2.ReadWindowLong(_handle, WindowLongIndex.Owner)
         End Get
     End Property
 
