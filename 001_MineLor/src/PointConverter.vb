@@ -8,7 +8,7 @@ Public NotInheritable Class PointConverter
     End Sub
 
     ''' <summary>MAKELPARAM: x in the low word, y in the high word.</summary>
-    Public Shared Function a(ByVal x As Integer, ByVal y As Integer) As IntPtr
+    Public Shared Function MakeLParam(ByVal x As Integer, ByVal y As Integer) As IntPtr
         Return New IntPtr((y << 16) Or (x And &HFFFF))
     End Function
 
@@ -20,14 +20,6 @@ Public NotInheritable Class PointConverter
     ''' <summary>The unsigned high 16 bits.</summary>
     Public Shared Function HiWord(ByVal value As Integer) As Integer
         Return (value >> 16) And &HFFFF
-    End Function
-
-    Public Shared Function GetLoWord(ByVal value As Integer) As Integer
-        Return LoWord(value)
-    End Function
-
-    Public Shared Function GetHiWord(ByVal value As Integer) As Integer
-        Return HiWord(value)
     End Function
 
 End Class

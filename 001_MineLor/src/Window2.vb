@@ -863,7 +863,7 @@ Public NotInheritable Class Window2
     End Sub
 
     Public Function HitTest(point As Point) As HitTestResult
-        Return CType(SendMessage(WindowMessage.NonClientHitTest, IntPtr.Zero, PointConverter.a(point.X, point.Y)).ToInt32(), HitTestResult)
+        Return CType(SendMessage(WindowMessage.NonClientHitTest, IntPtr.Zero, PointConverter.MakeLParam(point.X, point.Y)).ToInt32(), HitTestResult)
     End Function
 
     Public Sub Invalidate()

@@ -594,9 +594,9 @@ Public Structure HotKey
 
     Sub New(ByVal value As Integer)
         ' Reverses the packing: the high word is the modifiers and the low word is the key.
-        _modifiers = CType(PointConverter.GetHiWord(value), HotKeyModifiers)
+        _modifiers = CType(PointConverter.HiWord(value), HotKeyModifiers)
         ' Set through Key so the scan code is computed too. A key of 0 leaves the scan code at 0.
-        Me.Key = CType(CInt(PointConverter.GetLoWord(value)), Keys)
+        Me.Key = CType(CInt(PointConverter.LoWord(value)), Keys)
     End Sub
     Sub New(ByVal modifiers As HotKeyModifiers, ByVal key As Keys)
         _modifiers = modifiers
