@@ -13,9 +13,9 @@ Public NotInheritable Class SoundPlayer
         "Winmm.dll", EntryPoint:="PlaySound",
         CharSet:=System.Runtime.InteropServices.CharSet.Auto,
         SetLastError:=True)>
-    Public Shared Function PlaySound(ByVal A_0 As System.IntPtr,
-                                     ByVal A_1 As System.IntPtr,
-                                     ByVal A_2 As SoundModuleHandle) _
+    Public Shared Function PlaySound(ByVal pszSound As System.IntPtr,
+                                     ByVal hmod As System.IntPtr,
+                                     ByVal fdwSound As SoundModuleHandle) _
     As Boolean
     End Function
 End Class

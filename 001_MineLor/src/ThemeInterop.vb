@@ -12,12 +12,12 @@ Public NotInheritable Class ThemeInterop
         "Uxtheme.dll", EntryPoint:="GetCurrentThemeName",
         CharSet:=System.Runtime.InteropServices.CharSet.Auto,
         SetLastError:=True)>
-    Public Shared Function GetCurrentThemeName(<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef A_0 As String,
-                                               ByVal A_1 As Integer,
-                                               <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef A_2 As String,
-                                               ByVal A_3 As Integer,
-                                               <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef A_4 As String,
-                                               ByVal A_5 As Integer) _
+    Public Shared Function GetCurrentThemeName(<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef pszThemeFileName As String,
+                                               ByVal cchMaxNameChars As Integer,
+                                               <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef pszColorBuff As String,
+                                               ByVal cchMaxColorChars As Integer,
+                                               <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef pszSizeBuff As String,
+                                               ByVal cchMaxSizeChars As Integer) _
     As Integer
     End Function
     ''' <summary>
@@ -28,9 +28,9 @@ Public NotInheritable Class ThemeInterop
        "Uxtheme.dll", EntryPoint:="SetWindowTheme",
        CharSet:=System.Runtime.InteropServices.CharSet.Auto,
        SetLastError:=True)>
-    Public Shared Function SetWindowTheme(ByVal A_0 As System.IntPtr,
-                                               <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef A_1 As String,
-                                               <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef A_2 As String) _
+    Public Shared Function SetWindowTheme(ByVal hwnd As System.IntPtr,
+                                               <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef pszSubAppName As String,
+                                               <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef pszSubIdList As String) _
     As Integer
     End Function
 
