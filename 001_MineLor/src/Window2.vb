@@ -253,7 +253,7 @@ Public NotInheritable Class Window2
     Public Function GetIcon(Optional small As Boolean = False) As Icon
         Dim iconHandle As IntPtr = SendMessage(WindowMessage.GetIcon, New IntPtr(If(small, 2, 1)), IntPtr.Zero)
         If iconHandle = IntPtr.Zero Then
-            iconHandle = NativeMethods2.ReadClassLong(_handle, CType(If(small, -34, -14), ClassLongIndex))
+            iconHandle = NativeMethods2.ReadClassLong(_handle, If(small, ClassLongIndex.GCLP_HICONSM, ClassLongIndex.GCLP_HICON))
         End If
         Dim result As Icon
         If iconHandle = IntPtr.Zero Then
@@ -579,7 +579,7 @@ Public NotInheritable Class Window2
             If _ownerWindow Is Nothing OrElse _ownerWindow.Handle = IntPtr.Zero Then
                 _ownerWindow = New NativeWindow()
                 Dim params As New CreateParams()
-                params.ExStyle = 128
+                params.ExStyle = ExtendedWindowStyles.ToolWindow
                 _ownerWindow.CreateHandle(params)
             End If
             Return _ownerWindow
@@ -627,7 +627,7 @@ Public NotInheritable Class Window2
 
     Public Property TransparencyKey As Color
         Get
-            If ((Not NativeMethods2.ReadWindowLong(_handle, WindowLongIndex.ExtendedStyle).ToInt32()) And 524288) <> 0 Then
+            If ((Not NativeMethods2.ReadWindowLong(_handle, WindowLongIndex.ExtendedStyle).ToInt32()) And ExtendedWindowStyles.Layered) <> 0 Then
                 Return Color.Transparent
             End If
             Dim windowHandle As IntPtr = _handle
