@@ -128,7 +128,7 @@ Public NotInheritable Class ToolTipExtender
             End If
 
             If Me._created Then
-                Me._window.ExtendedStyle = CType(Me._style, WindowStyles)
+                Me._window.Style = CType(Me._style, WindowStyles)
             End If
         End Set
     End Property
@@ -145,7 +145,7 @@ Public NotInheritable Class ToolTipExtender
             End If
 
             If Me._created Then
-                Me._window.ExtendedStyle = CType(Me._style, WindowStyles)
+                Me._window.Style = CType(Me._style, WindowStyles)
             End If
         End Set
     End Property
@@ -162,7 +162,7 @@ Public NotInheritable Class ToolTipExtender
             End If
 
             If Me._created Then
-                Me._window.ExtendedStyle = CType(Me._style, WindowStyles)
+                Me._window.Style = CType(Me._style, WindowStyles)
             End If
         End Set
     End Property

@@ -97,7 +97,7 @@ Public NotInheritable Class Window2
         Get
             Dim alpha As Byte
             Dim flags As LayeredWindowFlags
-            If HasStyle(ExtendedWindowStyles.Layered) Then
+            If HasExtendedStyle(ExtendedWindowStyles.Layered) Then
                 Dim windowHandle As IntPtr = _handle
                 Dim colorKey As Integer = 0
                 If Not NativeMethods2.GetLayeredWindowAttributes(windowHandle, colorKey, alpha, flags) Then
@@ -114,10 +114,10 @@ Public NotInheritable Class Window2
             ' color key survives a return to full opacity.
             If value = 255 Then
                 If TransparencyKey = Color.Transparent Then
-                    SetStyleFlag(ExtendedWindowStyles.Layered, False)
+                    SetExtendedStyleFlag(ExtendedWindowStyles.Layered, False)
                 End If
             Else
-                SetStyleFlag(ExtendedWindowStyles.Layered, True)
+                SetExtendedStyleFlag(ExtendedWindowStyles.Layered, True)
                 NativeMethods2.SetLayeredWindowAttributes(_handle, 0, value, LayeredWindowFlags.Alpha)
             End If
         End Set
@@ -138,10 +138,10 @@ Public NotInheritable Class Window2
         Get
             ' The style checks come first. The WindowInfo measurement below is used only when
             ' neither flag is present.
-            If (ExtendedStyle And WindowStyles.ThickFrame) <> 0 Then
+            If (Style And WindowStyles.ThickFrame) <> 0 Then
                 Return SystemInformation.FrameBorderSize
             End If
-            If (Style And ExtendedWindowStyles.ToolWindow) <> 0 Then
+            If (ExtendedStyle And ExtendedWindowStyles.ToolWindow) <> 0 Then
                 Return SystemInformation.FixedFrameBorderSize
             End If
             Dim borderHeight As Integer
@@ -289,7 +289,7 @@ Public NotInheritable Class Window2
 
     Public ReadOnly Property HasFrameStyle As Boolean
         Get
-            Return HasExtendedStyle(WindowStyles.Border)
+            Return HasStyle(WindowStyles.Border)
         End Get
     End Property
 
@@ -473,7 +473,7 @@ Public NotInheritable Class Window2
         If Owner IsNot Nothing Then
             Return False
         End If
-        Dim windowStyle As ExtendedWindowStyles = Style
+        Dim windowStyle As ExtendedWindowStyles = ExtendedStyle
         If (windowStyle And ExtendedWindowStyles.AppWindow) <> 0 Then
             Return True
         End If
@@ -495,7 +495,7 @@ Public NotInheritable Class Window2
         Dim currentOwner As Window2 = Owner
         If value Then
             If currentOwner Is Nothing Then
-                SetStyleFlag(ExtendedWindowStyles.AppWindow, True)
+                SetExtendedStyleFlag(ExtendedWindowStyles.AppWindow, True)
             ElseIf currentOwner.Handle = HiddenOwner.Handle Then
                 ' Picks the pointer-sized setter on 64-bit. The same split appears in Style and
                 ' ExtendedStyle.
@@ -530,7 +530,7 @@ Public NotInheritable Class Window2
         End Set
     End Property
 
-    Public Property ExtendedStyle As WindowStyles
+    Public Property Style As WindowStyles
         Get
             If SystemHelper.Is64BitOperatingSystem Then
                 ' CInt throws OverflowException if the pointer-sized value does not fit in 32
@@ -548,7 +548,7 @@ Public NotInheritable Class Window2
         End Set
     End Property
 
-    Public Property Style As ExtendedWindowStyles
+    Public Property ExtendedStyle As ExtendedWindowStyles
         Get
             If SystemHelper.Is64BitOperatingSystem Then
                 Return CType(CInt(NativeMethods2.GetWindowLongPtr(_handle, WindowLongIndex.ExtendedStyle).ToInt64()), ExtendedWindowStyles)
@@ -610,7 +610,7 @@ Public NotInheritable Class Window2
     End Property
 
     Public Function IsTopmost() As Boolean
-        Return (Style And ExtendedWindowStyles.Topmost) <> 0
+        Return (ExtendedStyle And ExtendedWindowStyles.Topmost) <> 0
     End Function
 
     Public Sub SetTopmost(value As Boolean)
@@ -645,10 +645,10 @@ Public NotInheritable Class Window2
             ' is dropped only when Opacity is already 255, mirroring the Opacity setter.
             If value.A = 0 Then
                 If Opacity = 255 Then
-                    SetStyleFlag(ExtendedWindowStyles.Layered, False)
+                    SetExtendedStyleFlag(ExtendedWindowStyles.Layered, False)
                 End If
             Else
-                SetStyleFlag(ExtendedWindowStyles.Layered, True)
+                SetExtendedStyleFlag(ExtendedWindowStyles.Layered, True)
                 ' Sends alpha 0 together with the ColorKey flag alone.
                 NativeMethods2.SetLayeredWindowAttributes(_handle, ColorTranslator.ToWin32(value), 0, LayeredWindowFlags.ColorKey)
             End If
@@ -807,12 +807,12 @@ Public NotInheritable Class Window2
         Return NativeMethods2.GetProp(_handle, name)
     End Function
 
-    Public Function HasExtendedStyle(flag As WindowStyles) As Boolean
-        Return (ExtendedStyle And flag) <> 0
+    Public Function HasStyle(flag As WindowStyles) As Boolean
+        Return (Style And flag) <> 0
     End Function
 
-    Public Function HasStyle(flag As ExtendedWindowStyles) As Boolean
-        Return (Style And flag) <> 0
+    Public Function HasExtendedStyle(flag As ExtendedWindowStyles) As Boolean
+        Return (ExtendedStyle And flag) <> 0
     End Function
 
     Public Function GetTopChild() As Window2
@@ -1012,19 +1012,19 @@ Public NotInheritable Class Window2
         End If
     End Sub
 
-    Public Sub SetExtendedStyleFlag(flag As WindowStyles, enable As Boolean)
-        If enable Then
-            ExtendedStyle = ExtendedStyle Or flag
-        Else
-            ExtendedStyle = CType(CInt(ExtendedStyle) And Not CInt(flag), WindowStyles)
-        End If
-    End Sub
-
-    Public Sub SetStyleFlag(flag As ExtendedWindowStyles, enable As Boolean)
+    Public Sub SetStyleFlag(flag As WindowStyles, enable As Boolean)
         If enable Then
             Style = Style Or flag
         Else
-            Style = CType(CInt(Style) And Not CInt(flag), ExtendedWindowStyles)
+            Style = CType(CInt(Style) And Not CInt(flag), WindowStyles)
+        End If
+    End Sub
+
+    Public Sub SetExtendedStyleFlag(flag As ExtendedWindowStyles, enable As Boolean)
+        If enable Then
+            ExtendedStyle = ExtendedStyle Or flag
+        Else
+            ExtendedStyle = CType(CInt(ExtendedStyle) And Not CInt(flag), ExtendedWindowStyles)
         End If
     End Sub
 
