@@ -229,7 +229,7 @@ Public NotInheritable Class Window2
         End Get
     End Property
 
-    Public Function IsNotToolWindow() As Boolean
+    Public Function HasVisibleTitleBar() As Boolean
         Return (TitleBarInfo.rgstate(0) And AttributeFlags.Flag32768) = 0
     End Function
 
@@ -351,7 +351,7 @@ Public NotInheritable Class Window2
     ''' Returns what MonitorInfo.GetMonitorFromWindow reports for this window with the given flags.
     ''' AlignTo uses this as the source monitor.
     ''' </summary>
-    Public ReadOnly Property Capture(Optional flags As MonitorDefaultFlags = MonitorDefaultFlags.DefaultToNearest) As MonitorInfo
+    Public ReadOnly Property CurrentMonitor(Optional flags As MonitorDefaultFlags = MonitorDefaultFlags.DefaultToNearest) As MonitorInfo
         Get
             Return MonitorInfo.GetMonitorFromWindow(_handle, flags)
         End Get
@@ -957,7 +957,7 @@ Public NotInheritable Class Window2
         Dim resize As Boolean
         ' The source is the monitor currently holding the window. Relative and Proportional move
         ' the window only, while ProportionalSize also scales its size.
-        Dim source As Rectangle = Capture(MonitorDefaultFlags.DefaultToNearest).GetMonitorBounds
+        Dim source As Rectangle = CurrentMonitor(MonitorDefaultFlags.DefaultToNearest).GetMonitorBounds
         target = monitor.GetMonitorBounds
         Select Case mode
             Case ResizeMode.Absolute
