@@ -98,9 +98,8 @@ Public NotInheritable Class Window2
             Dim alpha As Byte
             Dim flags As LayeredWindowFlags
             If HasExtendedStyle(ExtendedWindowStyles.Layered) Then
-                Dim windowHandle As IntPtr = _handle
                 Dim colorKey As Integer = 0
-                If Not NativeMethods2.GetLayeredWindowAttributes(windowHandle, colorKey, alpha, flags) Then
+                If Not NativeMethods2.GetLayeredWindowAttributes(_handle, colorKey, alpha, flags) Then
                     Throw New Win32Exception()
                 End If
                 If (flags And LayeredWindowFlags.Alpha) <> 0 Then
@@ -153,8 +152,7 @@ Public NotInheritable Class Window2
             If borderHeight <= 0 Then
                 borderHeight = borderWidth
             End If
-            Dim result As New Size(borderWidth, borderHeight)
-            Return result
+            Return New Size(borderWidth, borderHeight)
         End Get
     End Property
 
@@ -330,8 +328,7 @@ Public NotInheritable Class Window2
         Get
             Dim rect As NativeRect
             NativeMethods2.GetWindowRect(Handle, rect)
-            Dim result As New Point(rect.Left, rect.Top)
-            Return result
+            Return New Point(rect.Left, rect.Top)
         End Get
         Set(value As Point)
             NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, value.X, value.Y, 0, 0, SetWindowPosFlags.NoSize Or SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate)
@@ -522,8 +519,7 @@ Public NotInheritable Class Window2
         Get
             Dim rect As NativeRect
             NativeMethods2.GetWindowRect(Handle, rect)
-            Dim result As New Size(rect.Right - rect.Left, rect.Bottom - rect.Top)
-            Return result
+            Return New Size(rect.Right - rect.Left, rect.Bottom - rect.Top)
         End Get
         Set(value As Size)
             NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, 0, 0, value.Width, value.Height, SetWindowPosFlags.NoMove Or SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.NoOwnerZOrder Or SetWindowPosFlags.NoSendChanging Or SetWindowPosFlags.DeferErase)
@@ -588,10 +584,9 @@ Public NotInheritable Class Window2
 
     Public ReadOnly Property ThreadId As Integer
         Get
-            Dim windowHandle As IntPtr = _handle
             Dim pid As Integer = 0
             ' The thread id is the return value. The process id written to pid is discarded.
-            Return NativeMethods2.GetWindowThreadProcessId(windowHandle, pid)
+            Return NativeMethods2.GetWindowThreadProcessId(_handle, pid)
         End Get
     End Property
 
@@ -630,11 +625,10 @@ Public NotInheritable Class Window2
             If ((Not NativeMethods2.ReadWindowLong(_handle, WindowLongIndex.ExtendedStyle).ToInt32()) And ExtendedWindowStyles.Layered) <> 0 Then
                 Return Color.Transparent
             End If
-            Dim windowHandle As IntPtr = _handle
             Dim flags As LayeredWindowFlags
             Dim colorKey As Integer
             Dim alpha As Byte = 0
-            NativeMethods2.GetLayeredWindowAttributes(windowHandle, colorKey, alpha, flags)
+            NativeMethods2.GetLayeredWindowAttributes(_handle, colorKey, alpha, flags)
             If (flags And LayeredWindowFlags.ColorKey) <> 0 Then
                 Return ColorTranslator.FromWin32(colorKey)
             End If
@@ -871,9 +865,8 @@ Public NotInheritable Class Window2
     End Sub
 
     Public Sub InvalidateRect(rect As Rectangle)
-        Dim windowHandle As IntPtr = _handle
         Dim nativeBounds As NativeRect = CType(rect, NativeRect)
-        NativeMethods2.InvalidateRect(windowHandle, nativeBounds, True)
+        NativeMethods2.InvalidateRect(_handle, nativeBounds, True)
     End Sub
 
     Public Sub InvalidateRegion(regionHandle As IntPtr)
