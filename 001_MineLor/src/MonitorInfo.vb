@@ -40,9 +40,9 @@ Public NotInheritable Class MonitorInfo
         LoadMonitorInfo()
     End Sub
 
-    Sub New(monitorHandle As IntPtr, [associated] As Integer)
+    Sub New(monitorHandle As IntPtr, index As Integer)
         _monitor = monitorHandle
-        _index = [associated]
+        _index = index
         _mnfo = New NativeMonitorInfo
 
         LoadMonitorInfo()
@@ -88,10 +88,10 @@ Public NotInheritable Class MonitorInfo
 
     ReadOnly Property GetRelativeBounds As Rectangle
         Get
-            Dim a = _bounds
-            a.X -= ScreenSnapshot.Monitors.Bounds.Location.X
-            a.Y -= ScreenSnapshot.Monitors.Bounds.Location.Y
-            Return a
+            Dim rect = _bounds
+            rect.X -= ScreenSnapshot.Monitors.Bounds.Location.X
+            rect.Y -= ScreenSnapshot.Monitors.Bounds.Location.Y
+            Return rect
         End Get
     End Property
 

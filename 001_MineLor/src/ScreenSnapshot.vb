@@ -18,14 +18,14 @@ Partial Public NotInheritable Class ScreenSnapshot
     ''' Created by the shared initializer, so the constructor and its monitor enumeration run on
     ''' first use of the type.
     ''' </summary>
-    Private Shared _Empty As New ScreenSnapshot()
+    Private Shared _Monitors As New ScreenSnapshot()
 
     ''' <summary>
     ''' The monitors as enumerated when the type was first used.
     ''' </summary>
     Public Shared ReadOnly Property Monitors() As ScreenSnapshot
         Get
-            Return _Empty
+            Return _Monitors
         End Get
     End Property
 
@@ -79,7 +79,7 @@ Partial Public NotInheritable Class ScreenSnapshot
     Private Function EnumerateMonitorsCallback(ByVal hMonitor As IntPtr, ByVal hdc As IntPtr, ByRef monitorRect As NativeRect, ByVal data As IntPtr) As Boolean
 
         ' The index is the count before adding, so monitors are numbered from 0 in enumeration
-        ' order, the same order WindowAt uses.
+        ' order, the same order MonitorAt uses.
         Dim monitor As New MonitorInfo(hMonitor, _Collection.Count)
 
         ' If no monitor reports itself as primary, _PrimaryMonitor stays Nothing.
@@ -214,7 +214,7 @@ Partial Public NotInheritable Class ScreenSnapshot
     ''' <param name="index"></param>
     ''' <returns></returns>
     ''' <remarks>Indexes items in the order in which the monitors were enumerated.</remarks>
-    Public ReadOnly Property WindowAt(ByVal index As Integer) As MonitorInfo
+    Public ReadOnly Property MonitorAt(ByVal index As Integer) As MonitorInfo
         Get
             ' Throws ArgumentOutOfRangeException for an index outside 0 to Count - 1.
             Return _Collection(index)
