@@ -53,8 +53,8 @@ Public Enum DateFormatFlags As Integer
     LongDate = &H2
 End Enum
 
-''' <summary>wFunc of the file-operation record MenuItemInfo (FO_*).</summary>
-Public Enum MenuItemKind As Integer
+''' <summary>wFunc of the file-operation record FileOperationInfo (FO_*).</summary>
+Public Enum FileOperationKind As Integer
     FO_MOVE = &H1
     FO_DELETE = &H3
 End Enum

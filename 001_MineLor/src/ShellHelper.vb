@@ -76,18 +76,18 @@ Public NotInheritable Class ShellHelper
     ''' <param name="flags">A combination of flags that define how the operation is carried out.</param>
     Public Shared Sub ExecuteFileOperation(ByVal file As String, ByVal flags As WindowStyleFlags)
         ' The operation is always a delete; only the flags vary.
-        Dim fileop As New MenuItemInfo
-        fileop.Kind = MenuItemKind.FO_DELETE
+        Dim fileop As New FileOperationInfo
+        fileop.wFunc = FileOperationKind.FO_DELETE
         ' pFrom is a list ended by an empty entry, so the single path gets one extra terminator
         ' after it.
-        fileop.Text = file & AppEnvironment.NullChar
-        fileop.Description = Nothing
-        fileop.Style = flags
+        fileop.pFrom = file & AppEnvironment.NullChar
+        fileop.pTo = Nothing
+        fileop.fFlags = flags
 
         Dim result As Integer = PathResolver.SHFileOperation(fileop)
         ' The abort flag is checked before the result code, so a cancelled operation raises
         ' OperationCanceledException rather than an I/O error.
-        If fileop.Enabled Then
+        If fileop.fAnyOperationsAborted Then
             Throw New OperationCanceledException
         End If
         If result <> 0 Then
@@ -144,14 +144,14 @@ Public NotInheritable Class ShellHelper
     ''' <param name="files">The paths of the files to be deleted.</param>
     ''' <param name="flags">A combination of flags that define how the operation is carried out.</param>
     Public Shared Sub ExecuteFileOperation(ByVal files() As String, ByVal flags As WindowStyleFlags)
-        Dim fileop As New MenuItemInfo
-        fileop.Kind = MenuItemKind.FO_DELETE
+        Dim fileop As New FileOperationInfo
+        fileop.wFunc = FileOperationKind.FO_DELETE
         ' Paths are separated by null characters and the list ends with one more. A path that
         ' contains a null or is empty ends the list early. Example: {"a","b"} becomes "a\0b\0",
         ' plus the terminator the marshaller adds.
-        fileop.Text = String.Join(Convert.ToChar(0), files) & Convert.ToChar(0)
-        fileop.Description = Nothing
-        fileop.Style = flags
+        fileop.pFrom = String.Join(Convert.ToChar(0), files) & Convert.ToChar(0)
+        fileop.pTo = Nothing
+        fileop.fFlags = flags
 
         Dim result As Integer = PathResolver.SHFileOperation(fileop)
         ' This overload does not read the abort flag. The result is a Win32 error code, not an
@@ -188,11 +188,11 @@ Public NotInheritable Class ShellHelper
     ''' The result of SHFileOperation is not checked, so a failed move does not throw.
     ''' </summary>
     Public Shared Sub MoveFile(ByVal file As String, ByVal destFile As String, ByVal flags As WindowStyleFlags)
-        Dim fileop As New MenuItemInfo
-        fileop.Kind = MenuItemKind.FO_MOVE
-        fileop.Text = file & AppEnvironment.NullChar
-        fileop.Description = destFile & AppEnvironment.NullChar
-        fileop.Style = flags
+        Dim fileop As New FileOperationInfo
+        fileop.wFunc = FileOperationKind.FO_MOVE
+        fileop.pFrom = file & AppEnvironment.NullChar
+        fileop.pTo = destFile & AppEnvironment.NullChar
+        fileop.fFlags = flags
 
         PathResolver.SHFileOperation(fileop)
     End Sub
@@ -209,11 +209,11 @@ Public NotInheritable Class ShellHelper
     ''' throw.
     ''' </summary>
     Public Shared Sub MoveFiles(ByVal files() As String, ByVal destFolder As String, ByVal flags As WindowStyleFlags)
-        Dim fileopstruct As New MenuItemInfo
-        fileopstruct.Kind = MenuItemKind.FO_MOVE
-        fileopstruct.Text = String.Join(Convert.ToChar(0), files) & Convert.ToChar(0)
-        fileopstruct.Description = destFolder & AppEnvironment.NullChar
-        fileopstruct.Style = flags
+        Dim fileopstruct As New FileOperationInfo
+        fileopstruct.wFunc = FileOperationKind.FO_MOVE
+        fileopstruct.pFrom = String.Join(Convert.ToChar(0), files) & Convert.ToChar(0)
+        fileopstruct.pTo = destFolder & AppEnvironment.NullChar
+        fileopstruct.fFlags = flags
 
         PathResolver.SHFileOperation(fileopstruct)
     End Sub

@@ -40,12 +40,11 @@ Public NotInheritable Class PathResolver
     End Function
 
     ''' <summary>
-    ''' lpFileOp is the SHFILEOPSTRUCTW record: Handle is hwnd, Kind is wFunc, Text is pFrom,
-    ''' Description is pTo (both lists end with an extra null), Style is fFlags and Enabled
-    ''' receives fAnyOperationsAborted. Returns zero on success.
+    ''' lpFileOp is the SHFILEOPSTRUCTW record. The pFrom and pTo lists end with an extra null.
+    ''' Returns zero on success.
     ''' </summary>
     <DllImport("shell32.dll", EntryPoint:="SHFileOperationW", CharSet:=CharSet.Unicode, ExactSpelling:=True)>
-    Public Shared Function SHFileOperation(ByRef lpFileOp As MenuItemInfo) As Integer
+    Public Shared Function SHFileOperation(ByRef lpFileOp As FileOperationInfo) As Integer
     End Function
 
     <DllImport("shell32.dll", EntryPoint:="ShellExecuteExW", CharSet:=CharSet.Unicode, ExactSpelling:=True, SetLastError:=True)>

@@ -53,22 +53,22 @@ Public Structure WindowBounds
     Public Handle As IntPtr
 End Structure
 
-Public Structure MenuItemInfo
-    Public Handle As IntPtr
-    Public Kind As MenuItemKind
+Public Structure FileOperationInfo
+    Public hwnd As IntPtr
+    Public wFunc As FileOperationKind
     <MarshalAs(UnmanagedType.LPTStr)>
-    Public Text As String
+    Public pFrom As String
     <MarshalAs(UnmanagedType.LPTStr)>
-    Public Description As String
-    Public Style As WindowStyleFlags
+    Public pTo As String
+    Public fFlags As WindowStyleFlags
     ''' <summary>
     ''' Marshaled as a 4-byte Win32 BOOL, not a 1-byte value.
     ''' </summary>
     <MarshalAs(UnmanagedType.Bool)>
-    Public Enabled As Boolean
-    Public Data As IntPtr
+    Public fAnyOperationsAborted As Boolean
+    Public hNameMappings As IntPtr
     <MarshalAs(UnmanagedType.LPTStr)>
-    Public Tag As String
+    Public lpszProgressTitle As String
 End Structure
 
 Public Structure Dimensions
