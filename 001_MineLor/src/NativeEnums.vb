@@ -70,7 +70,7 @@ End Enum
 
 ''' <summary>The fdwSound flags of PlaySound (SND_*).</summary>
 <Flags()>
-Public Enum SoundModuleHandle As Integer
+Public Enum SoundFlags As Integer
     Sync = &H0
     Async = &H1
     NoDefault = &H2

@@ -15,7 +15,7 @@ Public NotInheritable Class SoundPlayer
         SetLastError:=True)>
     Public Shared Function PlaySound(ByVal pszSound As System.IntPtr,
                                      ByVal hmod As System.IntPtr,
-                                     ByVal fdwSound As SoundModuleHandle) _
+                                     ByVal fdwSound As SoundFlags) _
     As Boolean
     End Function
 End Class
