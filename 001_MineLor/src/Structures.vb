@@ -71,7 +71,7 @@ Public Structure FileOperationInfo
     Public lpszProgressTitle As String
 End Structure
 
-Public Structure Dimensions
-    Public Width As UInteger
-    Public Height As UInteger
+Public Structure FolderSettings
+    Public ViewMode As UInteger
+    Public fFlags As UInteger
 End Structure
