@@ -163,7 +163,7 @@ Public Class FormApplicationBase
             End If
 
             If receivedArgs.AllowCancel AndAlso mainWindow.IsMinimized() Then
-                mainWindow.SetShowState(ShowCommands.e)
+                mainWindow.SetShowState(ShowCommands.Restore)
             End If
             If receivedArgs.ShowProgress AndAlso Not mainWindow.IsVisible() Then
                 mainWindow.SetVisible(True)

@@ -7,19 +7,19 @@ Public NotInheritable Class MonitorInfo
     Private _wrkArea As Rectangle
 
     Shared Function GetMonitorFromMouse() As MonitorInfo
-        Return FromHandle(NativeMethods2.MonitorFromPoint(NativePoint.b(Control.MousePosition), MonitorDefaultFlags.a))
+        Return FromHandle(NativeMethods2.MonitorFromPoint(NativePoint.FromPoint(Control.MousePosition), MonitorDefaultFlags.DefaultToNearest))
     End Function
 
-    Shared Function GetMonitorFromPoint(point As Point, Optional opt As MonitorDefaultFlags = MonitorDefaultFlags.a) As MonitorInfo
-        Return FromHandle(NativeMethods2.MonitorFromPoint(NativePoint.b(point), opt))
+    Shared Function GetMonitorFromPoint(point As Point, Optional opt As MonitorDefaultFlags = MonitorDefaultFlags.DefaultToNearest) As MonitorInfo
+        Return FromHandle(NativeMethods2.MonitorFromPoint(NativePoint.FromPoint(point), opt))
     End Function
 
-    Shared Function GetMonitorFromRect(value As Rectangle, Optional opt As MonitorDefaultFlags = MonitorDefaultFlags.a) As MonitorInfo
-        Dim rect As NativeRect = NativeRect.a(value)
+    Shared Function GetMonitorFromRect(value As Rectangle, Optional opt As MonitorDefaultFlags = MonitorDefaultFlags.DefaultToNearest) As MonitorInfo
+        Dim rect As NativeRect = NativeRect.FromRectangle(value)
         Return FromHandle(NativeMethods2.MonitorFromRect(rect, opt))
     End Function
 
-    Shared Function GetMonitorFromWindow(hwnd As IntPtr, Optional opt As MonitorDefaultFlags = MonitorDefaultFlags.a) As MonitorInfo
+    Shared Function GetMonitorFromWindow(hwnd As IntPtr, Optional opt As MonitorDefaultFlags = MonitorDefaultFlags.DefaultToNearest) As MonitorInfo
         Return FromHandle(NativeMethods2.MonitorFromWindow(hwnd, opt))
     End Function
 
@@ -40,9 +40,9 @@ Public NotInheritable Class MonitorInfo
         LoadMonitorInfo()
     End Sub
 
-    Sub New(monitorHandle As IntPtr, [associated] As Integer)
+    Sub New(monitorHandle As IntPtr, index As Integer)
         _monitor = monitorHandle
-        _index = [associated]
+        _index = index
         _mnfo = New NativeMonitorInfo
 
         LoadMonitorInfo()
@@ -50,10 +50,10 @@ Public NotInheritable Class MonitorInfo
 
     Sub LoadMonitorInfo()
         NativeMethods2.GetMonitorInfo(GetHandle, _mnfo)
-        _isPrimary = _mnfo.vr = MonitorFlags.b
+        _isPrimary = _mnfo.dwFlags = MonitorFlags.Primary
 
-        _bounds = _mnfo.vo.bcm()
-        _wrkArea = _mnfo.b.bcm()
+        _bounds = NativeRect.ToRectangle(_mnfo.rcMonitor)
+        _wrkArea = NativeRect.ToRectangle(_mnfo.rcWork)
     End Sub
 
     ReadOnly Property GetHandle As IntPtr
@@ -88,10 +88,10 @@ Public NotInheritable Class MonitorInfo
 
     ReadOnly Property GetRelativeBounds As Rectangle
         Get
-            Dim a = _bounds
-            a.X -= ScreenSnapshot.Monitors.Bounds.Location.X
-            a.Y -= ScreenSnapshot.Monitors.Bounds.Location.Y
-            Return a
+            Dim rect = _bounds
+            rect.X -= ScreenSnapshot.Monitors.Bounds.Location.X
+            rect.Y -= ScreenSnapshot.Monitors.Bounds.Location.Y
+            Return rect
         End Get
     End Property
 

@@ -11,7 +11,7 @@ Imports System.Runtime.InteropServices
 Public NotInheritable Class Window2
     Implements IWin32Window, IDisposable
 
-    Public Const DefaultRedrawFlags As iq = iq.a Or iq.c Or iq.h Or iq.i Or iq.k
+    Public Const DefaultRedrawFlags As RedrawFlags = RedrawFlags.Invalidate Or RedrawFlags.EraseBackground Or RedrawFlags.AllChildren Or RedrawFlags.UpdateNow Or RedrawFlags.Frame
 
     Private _handle As IntPtr
     Private _process As Process
@@ -90,35 +90,34 @@ Public NotInheritable Class Window2
     End Sub
 
     ''' <summary>
-    ''' Reports 255 when the window lacks dv.h, or when the stored attributes lack the a.b flag (for
-    ''' example, only a color key is set). Throws Win32Exception when the attribute query fails.
+    ''' Reports 255 when the window lacks the Layered style, or when the stored attributes lack the
+    ''' Alpha flag (for example, only a color key is set). Throws Win32Exception when the attribute query fails.
     ''' </summary>
     Public Property Opacity As Byte
         Get
             Dim alpha As Byte
-            Dim flags As a
-            If HasStyle(dv.h) Then
-                Dim windowHandle As IntPtr = _handle
+            Dim flags As LayeredWindowFlags
+            If HasExtendedStyle(ExtendedWindowStyles.Layered) Then
                 Dim colorKey As Integer = 0
-                If Not NativeMethods2.GetLayeredWindowAttributes(windowHandle, colorKey, alpha, flags) Then
+                If Not NativeMethods2.GetLayeredWindowAttributes(_handle, colorKey, alpha, flags) Then
                     Throw New Win32Exception()
                 End If
-                If (flags And a.b) <> 0 Then
+                If (flags And LayeredWindowFlags.Alpha) <> 0 Then
                     Return alpha
                 End If
             End If
             Return 255
         End Get
         Set(value As Byte)
-            ' Returning to 255 drops dv.h only while no TransparencyKey is active, so a color key
-            ' survives a return to full opacity.
+            ' Returning to 255 drops the Layered style only while no TransparencyKey is active, so a
+            ' color key survives a return to full opacity.
             If value = 255 Then
                 If TransparencyKey = Color.Transparent Then
-                    SetStyleFlag(dv.h, False)
+                    SetExtendedStyleFlag(ExtendedWindowStyles.Layered, False)
                 End If
             Else
-                SetStyleFlag(dv.h, True)
-                NativeMethods2.SetLayeredWindowAttributes(_handle, 0, value, a.b)
+                SetExtendedStyleFlag(ExtendedWindowStyles.Layered, True)
+                NativeMethods2.SetLayeredWindowAttributes(_handle, 0, value, LayeredWindowFlags.Alpha)
             End If
         End Set
     End Property
@@ -130,7 +129,7 @@ Public NotInheritable Class Window2
             Return rect
         End Get
         Set(value As NativeRect)
-            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, value.xx, value.xy, value.d(), value.b(), s1.d Or s1.f Or s1.k Or s1.l)
+            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, value.Left, value.Top, value.Width(), value.Height(), SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.NoOwnerZOrder Or SetWindowPosFlags.NoSendChanging)
         End Set
     End Property
 
@@ -138,23 +137,22 @@ Public NotInheritable Class Window2
         Get
             ' The style checks come first. The WindowInfo measurement below is used only when
             ' neither flag is present.
-            If (ExtendedStyle And TooltipOption.q) <> 0 Then
+            If (Style And WindowStyles.ThickFrame) <> 0 Then
                 Return SystemInformation.FrameBorderSize
             End If
-            If (Style And dv.t) <> 0 Then
+            If (ExtendedStyle And ExtendedWindowStyles.ToolWindow) <> 0 Then
                 Return SystemInformation.FixedFrameBorderSize
             End If
             Dim borderHeight As Integer
-            Dim info As ea = WindowInfo
+            Dim info As NativeWindowInfo = WindowInfo
             ' The height falls back to the width when the vertical difference is zero or negative.
             ' For example, a width of 8 and a computed height of 0 give 8 x 8.
-            Dim borderWidth As Integer = info.b.xx - info.acj.xx
-            borderHeight = info.acj.ya - info.b.ya
+            Dim borderWidth As Integer = info.rcClient.Left - info.rcWindow.Left
+            borderHeight = info.rcWindow.Bottom - info.rcClient.Bottom
             If borderHeight <= 0 Then
                 borderHeight = borderWidth
             End If
-            Dim result As New Size(borderWidth, borderHeight)
-            Return result
+            Return New Size(borderWidth, borderHeight)
         End Get
     End Property
 
@@ -211,14 +209,14 @@ Public NotInheritable Class Window2
         NativeMethods2.EnableWindow(_handle, value)
     End Sub
 
-    Public Property ScrollInfo As y0
+    Public Property ScrollInfo As NativeScrollInfo
         Get
-            Dim info As New y0()
-            info.yj = ut.f
+            Dim info As New NativeScrollInfo()
+            info.fMask = ScrollInfoMask.All
             NativeMethods2.GetScrollInfo(_handle, Quality.Normal, info)
             Return info
         End Get
-        Set(value As y0)
+        Set(value As NativeScrollInfo)
             NativeMethods2.SetScrollInfo(_handle, Quality.Normal, value, True)
         End Set
     End Property
@@ -229,31 +227,31 @@ Public NotInheritable Class Window2
         End Get
     End Property
 
-    Public Function IsNotToolWindow() As Boolean
-        Return (TitleBarInfo.aax(0) And AccessibleStates.Invisible) = 0
+    Public Function HasVisibleTitleBar() As Boolean
+        Return (TitleBarInfo.rgstate(0) And AccessibleStates.Invisible) = 0
     End Function
 
     Public Property Height As Integer
         Get
             Dim rect As NativeRect
             NativeMethods2.GetWindowRect(Handle, rect)
-            Return rect.ya - rect.xy
+            Return rect.Bottom - rect.Top
         End Get
         Set(value As Integer)
             ' Passes the current Width so only the height changes.
-            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, 0, 0, Width, value, s1.c Or s1.d Or s1.f Or s1.k Or s1.l Or s1.o)
+            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, 0, 0, Width, value, SetWindowPosFlags.NoMove Or SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.NoOwnerZOrder Or SetWindowPosFlags.NoSendChanging Or SetWindowPosFlags.DeferErase)
         End Set
     End Property
 
     ''' <summary>
-    ''' Tries three sources in order: the window message, then NativeMethods2.a with a small or
-    ''' large index, then the icon of the owning process's executable. The wParam pair 2/1 matches
-    ''' the one SetIconHandle sends.
+    ''' Tries three sources in order: the window message, then NativeMethods2.ReadClassLong with a
+    ''' small or large index, then the icon of the owning process's executable. The wParam pair 2/1
+    ''' matches the one SetIconHandle sends.
     ''' </summary>
     Public Function GetIcon(Optional small As Boolean = False) As Icon
-        Dim iconHandle As IntPtr = SendMessage(WindowMessage.by, New IntPtr(If(small, 2, 1)), IntPtr.Zero)
+        Dim iconHandle As IntPtr = SendMessage(WindowMessage.GetIcon, New IntPtr(If(small, 2, 1)), IntPtr.Zero)
         If iconHandle = IntPtr.Zero Then
-            iconHandle = NativeMethods2.a(_handle, CType(If(small, -34, -14), dm))
+            iconHandle = NativeMethods2.ReadClassLong(_handle, If(small, ClassLongIndex.GCLP_HICONSM, ClassLongIndex.GCLP_HICON))
         End If
         Dim result As Icon
         If iconHandle = IntPtr.Zero Then
@@ -284,12 +282,12 @@ Public NotInheritable Class Window2
     End Sub
 
     Public Sub SetIconHandle(small As Boolean, value As IntPtr)
-        SendMessage(WindowMessage.fs, New IntPtr(If(small, 2, 1)), value)
+        SendMessage(WindowMessage.SetIcon, New IntPtr(If(small, 2, 1)), value)
     End Sub
 
     Public ReadOnly Property HasFrameStyle As Boolean
         Get
-            Return HasExtendedStyle(TooltipOption.c)
+            Return HasStyle(WindowStyles.Border)
         End Get
     End Property
 
@@ -330,11 +328,10 @@ Public NotInheritable Class Window2
         Get
             Dim rect As NativeRect
             NativeMethods2.GetWindowRect(Handle, rect)
-            Dim result As New Point(rect.xx, rect.xy)
-            Return result
+            Return New Point(rect.Left, rect.Top)
         End Get
         Set(value As Point)
-            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, value.X, value.Y, 0, 0, s1.b Or s1.d Or s1.f)
+            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, value.X, value.Y, 0, 0, SetWindowPosFlags.NoSize Or SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate)
         End Set
     End Property
 
@@ -351,7 +348,7 @@ Public NotInheritable Class Window2
     ''' Returns what MonitorInfo.GetMonitorFromWindow reports for this window with the given flags.
     ''' AlignTo uses this as the source monitor.
     ''' </summary>
-    Public ReadOnly Property Capture(Optional flags As MonitorDefaultFlags = MonitorDefaultFlags.a) As MonitorInfo
+    Public ReadOnly Property CurrentMonitor(Optional flags As MonitorDefaultFlags = MonitorDefaultFlags.DefaultToNearest) As MonitorInfo
         Get
             Return MonitorInfo.GetMonitorFromWindow(_handle, flags)
         End Get
@@ -359,8 +356,8 @@ Public NotInheritable Class Window2
 
     Public ReadOnly Property ClientTopOffset As Integer
         Get
-            Dim info As ea = WindowInfo
-            Return info.b.xy - info.acj.xy
+            Dim info As NativeWindowInfo = WindowInfo
+            Return info.rcClient.Top - info.rcWindow.Top
         End Get
     End Property
 
@@ -380,12 +377,12 @@ Public NotInheritable Class Window2
 
     Public ReadOnly Property Owner As Window2
         Get
-            Return FromHandle(NativeMethods2.GetWindow(_handle, q0.e))
+            Return FromHandle(NativeMethods2.GetWindow(_handle, WindowRelation.Owner))
         End Get
     End Property
 
     Public Function GetParent() As Window2
-        Return FromHandle(NativeMethods2.GetAncestor(_handle, sj.a))
+        Return FromHandle(NativeMethods2.GetAncestor(_handle, AncestorRelation.Parent))
     End Function
 
     Public Sub SetParent(parent As Window2)
@@ -393,7 +390,7 @@ Public NotInheritable Class Window2
     End Sub
 
     Public Function GetParentHandle() As IntPtr
-        Return NativeMethods2.GetAncestor(_handle, sj.a)
+        Return NativeMethods2.GetAncestor(_handle, AncestorRelation.Parent)
     End Function
 
     Public Sub SetParentHandle(parentHandle As IntPtr)
@@ -455,38 +452,38 @@ Public NotInheritable Class Window2
 
     Public ReadOnly Property RootOwner As Window2
         Get
-            Return FromHandle(NativeMethods2.GetAncestor(_handle, sj.c))
+            Return FromHandle(NativeMethods2.GetAncestor(_handle, AncestorRelation.RootOwner))
         End Get
     End Property
 
     Public ReadOnly Property Root As Window2
         Get
-            Return FromHandle(NativeMethods2.GetAncestor(_handle, sj.b))
+            Return FromHandle(NativeMethods2.GetAncestor(_handle, AncestorRelation.Root))
         End Get
     End Property
 
     ''' <summary>
-    ''' The order of the tests matters: any owner hides the window, then dv.b shows it, then dv.t
-    ''' hides it. Everything else is shown.
+    ''' The order of the tests matters: any owner hides the window, then AppWindow shows it, then
+    ''' ToolWindow hides it. Everything else is shown.
     ''' </summary>
     Public Function IsShownInTaskbar() As Boolean
         If Owner IsNot Nothing Then
             Return False
         End If
-        Dim windowStyle As dv = Style
-        If (windowStyle And dv.b) <> 0 Then
+        Dim windowStyle As ExtendedWindowStyles = ExtendedStyle
+        If (windowStyle And ExtendedWindowStyles.AppWindow) <> 0 Then
             Return True
         End If
-        If (windowStyle And dv.t) <> 0 Then
+        If (windowStyle And ExtendedWindowStyles.ToolWindow) <> 0 Then
             Return False
         End If
         Return True
     End Function
 
     ''' <summary>
-    ''' Hiding assigns this wrapper's hidden owner through aa7.c, because an owned window reports
-    ''' False above. Showing undoes only that owner. A window owned by some other window is left as
-    ''' it is.
+    ''' Hiding assigns this wrapper's hidden owner through WindowLongIndex.Owner, because an owned
+    ''' window reports False above. Showing undoes only that owner. A window owned by some other
+    ''' window is left as it is.
     ''' </summary>
     Public Sub SetShownInTaskbar(value As Boolean)
         If IsShownInTaskbar() = value Then
@@ -495,14 +492,14 @@ Public NotInheritable Class Window2
         Dim currentOwner As Window2 = Owner
         If value Then
             If currentOwner Is Nothing Then
-                SetStyleFlag(dv.b, True)
+                SetExtendedStyleFlag(ExtendedWindowStyles.AppWindow, True)
             ElseIf currentOwner.Handle = HiddenOwner.Handle Then
                 ' Picks the pointer-sized setter on 64-bit. The same split appears in Style and
                 ' ExtendedStyle.
                 If SystemHelper.Is64BitOperatingSystem Then
-                    NativeMethods2.SetWindowLongPtr(_handle, aa7.c, IntPtr.Zero)
+                    NativeMethods2.SetWindowLongPtr(_handle, WindowLongIndex.Owner, IntPtr.Zero)
                 Else
-                    NativeMethods2.SetWindowLong(_handle, aa7.c, 0)
+                    NativeMethods2.SetWindowLong(_handle, WindowLongIndex.Owner, 0)
                 End If
                 ' Visibility is cycled only for a window that is already visible. A hidden window
                 ' stays hidden.
@@ -512,9 +509,9 @@ Public NotInheritable Class Window2
                 End If
             End If
         ElseIf SystemHelper.Is64BitOperatingSystem Then
-            NativeMethods2.SetWindowLongPtr(_handle, aa7.c, HiddenOwner.Handle)
+            NativeMethods2.SetWindowLongPtr(_handle, WindowLongIndex.Owner, HiddenOwner.Handle)
         Else
-            NativeMethods2.SetWindowLong(_handle, aa7.c, HiddenOwner.Handle.ToInt32())
+            NativeMethods2.SetWindowLong(_handle, WindowLongIndex.Owner, HiddenOwner.Handle.ToInt32())
         End If
     End Sub
 
@@ -522,44 +519,43 @@ Public NotInheritable Class Window2
         Get
             Dim rect As NativeRect
             NativeMethods2.GetWindowRect(Handle, rect)
-            Dim result As New Size(rect.xz - rect.xx, rect.ya - rect.xy)
-            Return result
+            Return New Size(rect.Right - rect.Left, rect.Bottom - rect.Top)
         End Get
         Set(value As Size)
-            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, 0, 0, value.Width, value.Height, s1.c Or s1.d Or s1.f Or s1.k Or s1.l Or s1.o)
+            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, 0, 0, value.Width, value.Height, SetWindowPosFlags.NoMove Or SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.NoOwnerZOrder Or SetWindowPosFlags.NoSendChanging Or SetWindowPosFlags.DeferErase)
         End Set
     End Property
 
-    Public Property ExtendedStyle As TooltipOption
+    Public Property Style As WindowStyles
         Get
             If SystemHelper.Is64BitOperatingSystem Then
                 ' CInt throws OverflowException if the pointer-sized value does not fit in 32
                 ' bits.
-                Return CType(CInt(NativeMethods2.GetWindowLongPtr(_handle, aa7.e).ToInt64()), TooltipOption)
+                Return CType(CInt(NativeMethods2.GetWindowLongPtr(_handle, WindowLongIndex.Style).ToInt64()), WindowStyles)
             End If
-            Return CType(NativeMethods2.GetWindowLong(_handle, aa7.e), TooltipOption)
+            Return CType(NativeMethods2.GetWindowLong(_handle, WindowLongIndex.Style), WindowStyles)
         End Get
-        Set(value As TooltipOption)
+        Set(value As WindowStyles)
             If SystemHelper.Is64BitOperatingSystem Then
-                NativeMethods2.SetWindowLongPtr(_handle, aa7.e, New IntPtr(CInt(value)))
+                NativeMethods2.SetWindowLongPtr(_handle, WindowLongIndex.Style, New IntPtr(CInt(value)))
             Else
-                NativeMethods2.SetWindowLong(_handle, aa7.e, CInt(value))
+                NativeMethods2.SetWindowLong(_handle, WindowLongIndex.Style, CInt(value))
             End If
         End Set
     End Property
 
-    Public Property Style As dv
+    Public Property ExtendedStyle As ExtendedWindowStyles
         Get
             If SystemHelper.Is64BitOperatingSystem Then
-                Return CType(CInt(NativeMethods2.GetWindowLongPtr(_handle, aa7.a).ToInt64()), dv)
+                Return CType(CInt(NativeMethods2.GetWindowLongPtr(_handle, WindowLongIndex.ExtendedStyle).ToInt64()), ExtendedWindowStyles)
             End If
-            Return CType(NativeMethods2.GetWindowLong(_handle, aa7.a), dv)
+            Return CType(NativeMethods2.GetWindowLong(_handle, WindowLongIndex.ExtendedStyle), ExtendedWindowStyles)
         End Get
-        Set(value As dv)
+        Set(value As ExtendedWindowStyles)
             If SystemHelper.Is64BitOperatingSystem Then
-                NativeMethods2.SetWindowLongPtr(_handle, aa7.a, New IntPtr(CInt(value)))
+                NativeMethods2.SetWindowLongPtr(_handle, WindowLongIndex.ExtendedStyle, New IntPtr(CInt(value)))
             Else
-                NativeMethods2.SetWindowLong(_handle, aa7.a, CInt(value))
+                NativeMethods2.SetWindowLong(_handle, WindowLongIndex.ExtendedStyle, CInt(value))
             End If
         End Set
     End Property
@@ -579,7 +575,7 @@ Public NotInheritable Class Window2
             If _ownerWindow Is Nothing OrElse _ownerWindow.Handle = IntPtr.Zero Then
                 _ownerWindow = New NativeWindow()
                 Dim params As New CreateParams()
-                params.ExStyle = 128
+                params.ExStyle = ExtendedWindowStyles.ToolWindow
                 _ownerWindow.CreateHandle(params)
             End If
             Return _ownerWindow
@@ -588,20 +584,19 @@ Public NotInheritable Class Window2
 
     Public ReadOnly Property ThreadId As Integer
         Get
-            Dim windowHandle As IntPtr = _handle
             Dim pid As Integer = 0
             ' The thread id is the return value. The process id written to pid is discarded.
-            Return NativeMethods2.GetWindowThreadProcessId(windowHandle, pid)
+            Return NativeMethods2.GetWindowThreadProcessId(_handle, pid)
         End Get
     End Property
 
-    Public ReadOnly Property TitleBarInfo As no
+    Public ReadOnly Property TitleBarInfo As NativeTitleBarInfo
         Get
-            Dim info As no
+            Dim info As NativeTitleBarInfo
             info = Nothing
-            ' The structure's own size goes into info.a before the call, and the same applies in
+            ' The structure's own size goes into info.cbSize before the call, and the same applies in
             ' WindowInfo. A failed call throws Win32Exception.
-            info.a = Marshal.SizeOf(GetType(no))
+            info.cbSize = Marshal.SizeOf(GetType(NativeTitleBarInfo))
             If NativeMethods2.GetTitleBarInfo(_handle, info) Then
                 Return info
             End If
@@ -610,7 +605,7 @@ Public NotInheritable Class Window2
     End Property
 
     Public Function IsTopmost() As Boolean
-        Return (Style And dv.u) <> 0
+        Return (ExtendedStyle And ExtendedWindowStyles.Topmost) <> 0
     End Function
 
     Public Sub SetTopmost(value As Boolean)
@@ -619,38 +614,37 @@ Public NotInheritable Class Window2
             Return
         End If
         If value Then
-            NativeMethods2.SetWindowPos(_handle, New IntPtr(-1), 0, 0, 0, 0, s1.b Or s1.c)
+            NativeMethods2.SetWindowPos(_handle, New IntPtr(-1), 0, 0, 0, 0, SetWindowPosFlags.NoSize Or SetWindowPosFlags.NoMove)
         Else
-            NativeMethods2.SetWindowPos(_handle, New IntPtr(-2), 0, 0, 0, 0, s1.b Or s1.c)
+            NativeMethods2.SetWindowPos(_handle, New IntPtr(-2), 0, 0, 0, 0, SetWindowPosFlags.NoSize Or SetWindowPosFlags.NoMove)
         End If
     End Sub
 
     Public Property TransparencyKey As Color
         Get
-            If ((Not NativeMethods2.a(_handle, aa7.a).ToInt32()) And 524288) <> 0 Then
+            If ((Not NativeMethods2.ReadWindowLong(_handle, WindowLongIndex.ExtendedStyle).ToInt32()) And ExtendedWindowStyles.Layered) <> 0 Then
                 Return Color.Transparent
             End If
-            Dim windowHandle As IntPtr = _handle
-            Dim flags As a
+            Dim flags As LayeredWindowFlags
             Dim colorKey As Integer
             Dim alpha As Byte = 0
-            NativeMethods2.GetLayeredWindowAttributes(windowHandle, colorKey, alpha, flags)
-            If (flags And a.a) <> 0 Then
+            NativeMethods2.GetLayeredWindowAttributes(_handle, colorKey, alpha, flags)
+            If (flags And LayeredWindowFlags.ColorKey) <> 0 Then
                 Return ColorTranslator.FromWin32(colorKey)
             End If
             Return Color.Transparent
         End Get
         Set(value As Color)
-            ' A value with alpha 0 (Color.Transparent, Color.Empty) clears the key. dv.h is dropped
-            ' only when Opacity is already 255, mirroring the Opacity setter.
+            ' A value with alpha 0 (Color.Transparent, Color.Empty) clears the key. The Layered style
+            ' is dropped only when Opacity is already 255, mirroring the Opacity setter.
             If value.A = 0 Then
                 If Opacity = 255 Then
-                    SetStyleFlag(dv.h, False)
+                    SetExtendedStyleFlag(ExtendedWindowStyles.Layered, False)
                 End If
             Else
-                SetStyleFlag(dv.h, True)
-                ' Sends alpha 0 together with the a.a flag alone.
-                NativeMethods2.SetLayeredWindowAttributes(_handle, ColorTranslator.ToWin32(value), 0, a.a)
+                SetExtendedStyleFlag(ExtendedWindowStyles.Layered, True)
+                ' Sends alpha 0 together with the ColorKey flag alone.
+                NativeMethods2.SetLayeredWindowAttributes(_handle, ColorTranslator.ToWin32(value), 0, LayeredWindowFlags.ColorKey)
             End If
         End Set
     End Property
@@ -672,13 +666,13 @@ Public NotInheritable Class Window2
         End If
     End Sub
 
-    Public ReadOnly Property WindowInfo As ea
+    Public ReadOnly Property WindowInfo As NativeWindowInfo
         Get
-            Dim info As ea
+            Dim info As NativeWindowInfo
             info = Nothing
-            info.a = Marshal.SizeOf(GetType(ea))
+            info.cbSize = Marshal.SizeOf(GetType(NativeWindowInfo))
             ' The result of the call is not checked, so a failure returns a zeroed structure with
-            ' only info.a set.
+            ' only info.cbSize set.
             NativeMethods2.GetWindowInfo(_handle, info)
             Return info
         End Get
@@ -703,16 +697,16 @@ Public NotInheritable Class Window2
         Get
             Dim rect As NativeRect
             NativeMethods2.GetWindowRect(Handle, rect)
-            Return rect.xz - rect.xx
+            Return rect.Right - rect.Left
         End Get
         Set(value As Integer)
-            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, 0, 0, value, Height, s1.c Or s1.d Or s1.f Or s1.k Or s1.l Or s1.o)
+            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, 0, 0, value, Height, SetWindowPosFlags.NoMove Or SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.NoOwnerZOrder Or SetWindowPosFlags.NoSendChanging Or SetWindowPosFlags.DeferErase)
         End Set
     End Property
 
     Public ReadOnly Property OwnerHandle As IntPtr
         Get
-            Return NativeMethods2.a(_handle, aa7.g)
+            Return NativeMethods2.ReadWindowLong(_handle, WindowLongIndex.Owner)
         End Get
     End Property
 
@@ -730,7 +724,7 @@ Public NotInheritable Class Window2
     End Function
 
     Public Function OffsetBounds(rect As NativeRect) As NativeRect
-        rect.e(Location)
+        rect.Offset(Location)
         Return rect
     End Function
 
@@ -745,7 +739,7 @@ Public NotInheritable Class Window2
     Public Function SnapshotClient(client As Boolean) As Bitmap
         Dim imageSize As Size
         If client Then
-            imageSize = ClientBounds.a()
+            imageSize = ClientBounds.Size()
         Else
             imageSize = Size
         End If
@@ -762,7 +756,7 @@ Public NotInheritable Class Window2
         Dim g As Graphics
         Dim hdc As IntPtr
         Dim result As Bitmap
-        Dim sourceSize As Size = If(client, ClientBounds.a(), Size)
+        Dim sourceSize As Size = If(client, ClientBounds.Size(), Size)
         ' A zero width or height makes the Bitmap constructor throw ArgumentException. The 24bpp
         ' format carries no alpha channel.
         image = New Bitmap(sourceSize.Width, sourceSize.Height, PixelFormat.Format24bppRgb)
@@ -791,10 +785,10 @@ Public NotInheritable Class Window2
     End Sub
 
     Public Sub FlashCount(count As Integer)
-        Dim info As New kw()
-        info.sp = _handle
-        info.sr = s6.d
-        info.b = count
+        Dim info As New NativeFlashInfo()
+        info.hwnd = _handle
+        info.dwFlags = FlashWindowFlags.All
+        info.uCount = count
         NativeMethods2.FlashWindowEx(info)
     End Sub
 
@@ -807,12 +801,12 @@ Public NotInheritable Class Window2
         Return NativeMethods2.GetProp(_handle, name)
     End Function
 
-    Public Function HasExtendedStyle(flag As TooltipOption) As Boolean
-        Return (ExtendedStyle And flag) <> 0
+    Public Function HasStyle(flag As WindowStyles) As Boolean
+        Return (Style And flag) <> 0
     End Function
 
-    Public Function HasStyle(flag As dv) As Boolean
-        Return (Style And flag) <> 0
+    Public Function HasExtendedStyle(flag As ExtendedWindowStyles) As Boolean
+        Return (ExtendedStyle And flag) <> 0
     End Function
 
     Public Function GetTopChild() As Window2
@@ -828,11 +822,11 @@ Public NotInheritable Class Window2
     End Function
 
     Public Sub Hide()
-        SetShowState(ShowCommands.b)
+        SetShowState(ShowCommands.Hide)
     End Sub
 
     Public Sub Minimize()
-        SetShowState(ShowCommands.i)
+        SetShowState(ShowCommands.ShowMinimized)
     End Sub
 
     Public Sub DrawBorder(borderWidth As Integer)
@@ -852,7 +846,7 @@ Public NotInheritable Class Window2
             g.Dispose()
         Else
             regionHandle = GetRegionHandle()
-            GdiMethods.SetROP2(hdc, RasterOperation.f)
+            GdiMethods.SetROP2(hdc, RasterOperation.Invert)
             ' Draws with the raster operation set on the line above.
             Dim brushHandle As IntPtr = GdiMethods.CreateSolidBrush(0)
             GdiMethods.FrameRgn(hdc, regionHandle, brushHandle, borderWidth, borderWidth)
@@ -862,8 +856,8 @@ Public NotInheritable Class Window2
         ReleaseDeviceContext(hdc)
     End Sub
 
-    Public Function HitTest(point As Point) As p2
-        Return CType(SendMessage(WindowMessage.d3, IntPtr.Zero, PointConverter.a(point.X, point.Y)).ToInt32(), p2)
+    Public Function HitTest(point As Point) As HitTestResult
+        Return CType(SendMessage(WindowMessage.NonClientHitTest, IntPtr.Zero, PointConverter.MakeLParam(point.X, point.Y)).ToInt32(), HitTestResult)
     End Function
 
     Public Sub Invalidate()
@@ -871,9 +865,8 @@ Public NotInheritable Class Window2
     End Sub
 
     Public Sub InvalidateRect(rect As Rectangle)
-        Dim windowHandle As IntPtr = _handle
         Dim nativeBounds As NativeRect = CType(rect, NativeRect)
-        NativeMethods2.InvalidateRect(windowHandle, nativeBounds, True)
+        NativeMethods2.InvalidateRect(_handle, nativeBounds, True)
     End Sub
 
     Public Sub InvalidateRegion(regionHandle As IntPtr)
@@ -884,7 +877,7 @@ Public NotInheritable Class Window2
         If redrawFirst Then
             ' Redrawing first means the inversion applies to current contents. Inverting the same
             ' rectangle twice restores the original pixels.
-            Redraw(iq.a Or iq.i Or iq.k)
+            Redraw(RedrawFlags.Invalidate Or RedrawFlags.UpdateNow Or RedrawFlags.Frame)
         End If
         Dim hdc As IntPtr = GetWindowDeviceContext()
         Dim rect As Rectangle
@@ -898,7 +891,7 @@ Public NotInheritable Class Window2
             rect = CType(nativeBounds, Rectangle)
         Else
             regionHandle = GetRegionHandle()
-            GdiMethods.SetROP2(hdc, RasterOperation.f)
+            GdiMethods.SetROP2(hdc, RasterOperation.Invert)
             GdiMethods.InvertRgn(hdc, regionHandle)
             GdiMethods.DeleteObject(regionHandle)
         End If
@@ -931,11 +924,11 @@ Public NotInheritable Class Window2
         Redraw(regionHandle, DefaultRedrawFlags)
     End Sub
 
-    Public Sub Redraw(flags As iq)
+    Public Sub Redraw(flags As RedrawFlags)
         Redraw(IntPtr.Zero, flags)
     End Sub
 
-    Public Sub Redraw(regionHandle As IntPtr, flags As iq)
+    Public Sub Redraw(regionHandle As IntPtr, flags As RedrawFlags)
         NativeMethods2.RedrawWindow(_handle, IntPtr.Zero, regionHandle, flags)
     End Sub
 
@@ -948,7 +941,7 @@ Public NotInheritable Class Window2
     End Sub
 
     Public Sub SendToBottom()
-        NativeMethods2.SetWindowPos(_handle, New IntPtr(1), 0, 0, 0, 0, s1.b Or s1.c Or s1.f Or s1.k)
+        NativeMethods2.SetWindowPos(_handle, New IntPtr(1), 0, 0, 0, 0, SetWindowPosFlags.NoSize Or SetWindowPosFlags.NoMove Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.NoOwnerZOrder)
     End Sub
 
     Public Sub AlignTo(monitor As MonitorInfo, Optional mode As ResizeMode = ResizeMode.Absolute)
@@ -957,7 +950,7 @@ Public NotInheritable Class Window2
         Dim resize As Boolean
         ' The source is the monitor currently holding the window. Relative and Proportional move
         ' the window only, while ProportionalSize also scales its size.
-        Dim source As Rectangle = Capture(MonitorDefaultFlags.a).GetMonitorBounds
+        Dim source As Rectangle = CurrentMonitor(MonitorDefaultFlags.DefaultToNearest).GetMonitorBounds
         target = monitor.GetMonitorBounds
         Select Case mode
             Case ResizeMode.Absolute
@@ -982,11 +975,11 @@ Public NotInheritable Class Window2
                 windowBounds.Height = CInt(windowBounds.Height * scale)
                 resize = True
         End Select
-        ' Without resize, s1.b is added and the zero width and height are passed.
+        ' Without resize, NoSize is added and the zero width and height are passed.
         If resize Then
-            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, windowBounds.X, windowBounds.Y, windowBounds.Width, windowBounds.Height, s1.d Or s1.f Or s1.k)
+            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, windowBounds.X, windowBounds.Y, windowBounds.Width, windowBounds.Height, SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.NoOwnerZOrder)
         Else
-            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, windowBounds.X, windowBounds.Y, 0, 0, s1.b Or s1.d Or s1.f Or s1.k)
+            NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, windowBounds.X, windowBounds.Y, 0, 0, SetWindowPosFlags.NoSize Or SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.NoOwnerZOrder)
         End If
     End Sub
 
@@ -1002,7 +995,7 @@ Public NotInheritable Class Window2
         NativeMethods2.SetFocus(_handle)
     End Sub
 
-    Public Function SetLayeredAttributes(colorKey As Integer, alpha As Byte, flags As a) As Boolean
+    Public Function SetLayeredAttributes(colorKey As Integer, alpha As Byte, flags As LayeredWindowFlags) As Boolean
         Return NativeMethods2.SetLayeredWindowAttributes(_handle, colorKey, alpha, flags)
     End Function
 
@@ -1012,19 +1005,19 @@ Public NotInheritable Class Window2
         End If
     End Sub
 
-    Public Sub SetExtendedStyleFlag(flag As TooltipOption, enable As Boolean)
-        If enable Then
-            ExtendedStyle = ExtendedStyle Or flag
-        Else
-            ExtendedStyle = CType(CInt(ExtendedStyle) And Not CInt(flag), TooltipOption)
-        End If
-    End Sub
-
-    Public Sub SetStyleFlag(flag As dv, enable As Boolean)
+    Public Sub SetStyleFlag(flag As WindowStyles, enable As Boolean)
         If enable Then
             Style = Style Or flag
         Else
-            Style = CType(CInt(Style) And Not CInt(flag), dv)
+            Style = CType(CInt(Style) And Not CInt(flag), WindowStyles)
+        End If
+    End Sub
+
+    Public Sub SetExtendedStyleFlag(flag As ExtendedWindowStyles, enable As Boolean)
+        If enable Then
+            ExtendedStyle = ExtendedStyle Or flag
+        Else
+            ExtendedStyle = CType(CInt(ExtendedStyle) And Not CInt(flag), ExtendedWindowStyles)
         End If
     End Sub
 
@@ -1038,11 +1031,11 @@ Public NotInheritable Class Window2
 
     Public Sub Show()
         If IsMaximized Then
-            NativeMethods2.ShowWindow(_handle, ShowCommands.c)
+            NativeMethods2.ShowWindow(_handle, ShowCommands.ShowMaximized)
         ElseIf IsMinimized Then
-            NativeMethods2.ShowWindow(_handle, ShowCommands.i)
+            NativeMethods2.ShowWindow(_handle, ShowCommands.ShowMinimized)
         Else
-            NativeMethods2.ShowWindow(_handle, ShowCommands.m)
+            NativeMethods2.ShowWindow(_handle, ShowCommands.Show)
         End If
     End Sub
 
@@ -1051,7 +1044,7 @@ Public NotInheritable Class Window2
     End Sub
 
     Public Sub ShowInactive()
-        NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, 0, 0, 0, 0, s1.b Or s1.c Or s1.d Or s1.f Or s1.g Or s1.k)
+        NativeMethods2.SetWindowPos(_handle, IntPtr.Zero, 0, 0, 0, 0, SetWindowPosFlags.NoSize Or SetWindowPosFlags.NoMove Or SetWindowPosFlags.NoZOrder Or SetWindowPosFlags.NoActivate Or SetWindowPosFlags.ShowWindow Or SetWindowPosFlags.NoOwnerZOrder)
     End Sub
 
     Public Sub Update()
