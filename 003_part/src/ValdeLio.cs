@@ -107,7 +107,7 @@ public sealed class SystemParameters
     // Reads a null-terminated string from a native pointer
     public static unsafe string PtrToString(nint pointer)
     {
-        return new string((char*)(void*)pointer);
+        return new string((char*)pointer);
     }
 } // SystemParameters
 
@@ -132,9 +132,9 @@ public class BitmapColorReplacer
         // Each pixel is read as one int because the lock asks for Format32bppArgb, so it lines up
         // with Color.ToArgb. The match is exact, alpha included: a pixel with the same RGB but
         // different alpha is left as it is.
-        int* iter_Replace = (int*)bitmapData.Scan0;
-        for (int pixelIterator = 0; pixelIterator < numPixels; pixelIterator++)
-          if (iter_Replace[pixelIterator] == replacedPixel) iter_Replace[pixelIterator] = replacementPixel;
+        int* pixels = (int*)bitmapData.Scan0;
+        for (int pixelIndex = 0; pixelIndex < numPixels; pixelIndex++)
+          if (pixels[pixelIndex] == replacedPixel) pixels[pixelIndex] = replacementPixel;
 
         // Unlock it, preventing memory leaks
         bitmap.UnlockBits(bitmapData);
@@ -146,13 +146,13 @@ public class BitmapColorReplacer
         // The transparentizer will set the bitmap locking mode to ReadWrite.
         BitmapData bitmapData = bitmap.LockBits(new Rectangle(0, 0, bitmap.Width, bitmap.Height), ImageLockMode.ReadWrite, PixelFormat.Format32bppArgb);
 
-        int byteReplaced = oldColor.ToArgb();
-        int byteReplacement = newColor.ToArgb();
+        int replacedPixel = oldColor.ToArgb();
+        int replacementPixel = newColor.ToArgb();
         int numPixels = bitmap.Width * bitmap.Height;
 
-        int* iter_Replace = (int*)bitmapData.Scan0;
-        for (int pixelIterator = 0; pixelIterator < numPixels; pixelIterator++)
-          if (iter_Replace[pixelIterator] == byteReplaced) iter_Replace[pixelIterator] = byteReplacement;
+        int* pixels = (int*)bitmapData.Scan0;
+        for (int pixelIndex = 0; pixelIndex < numPixels; pixelIndex++)
+          if (pixels[pixelIndex] == replacedPixel) pixels[pixelIndex] = replacementPixel;
 
         // Unlock it, preventing memory leaks
         bitmap.UnlockBits(bitmapData);
