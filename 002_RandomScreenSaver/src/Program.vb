@@ -2,7 +2,7 @@ Imports MineLor.RegToy
 
 Friend NotInheritable Class ScreenSaverLauncher
 
-    Private Shared l As LauncherApp
+    Private Shared _host As LauncherApp
 
     Public Sub New()
     End Sub
@@ -11,7 +11,7 @@ Friend NotInheritable Class ScreenSaverLauncher
     ''' Returns Nothing until Main has created the host.
     ''' </summary>
     Public Shared Function GetHost() As LauncherApp
-        Return l
+        Return _host
     End Function
 
     <STAThread()>
@@ -33,13 +33,13 @@ Friend NotInheritable Class ScreenSaverLauncher
             End If
         End If
 
-        l = New LauncherApp(args, formType, ApplicationName.RandomScreenSaver)
+        _host = New LauncherApp(args, formType, ApplicationName.RandomScreenSaver)
 
-        l.DisplayMode = DisplayMode.Maximized
-        l.ShowInTaskbar = showTaskbar
+        _host.DisplayMode = DisplayMode.Maximized
+        _host.ShowInTaskbar = showTaskbar
         ' The rotator opens the settings form when nothing is selected: that form then carries on.
-        l.ExitBehavior = YesNo.Yes
-        l.Run()
+        _host.ExitBehavior = YesNo.Yes
+        _host.Run()
 
     End Sub
 
