@@ -33,7 +33,7 @@ Public Class ProgramTests
                 Assert.False(form.ShowInTaskbar)
                 Assert.Equal(Screen.PrimaryScreen.Bounds.Size, form.Size)
                 ' An Interval below 1 counts as one minute.
-                Assert.Equal(60000.0, CType(ProgramRun.Field(form, "_MainTiming"), Timers.Timer).Interval)
+                Assert.Equal(60000.0, CType(ProgramRun.Field(form, "_MainTimer"), Timers.Timer).Interval)
 
                 ' Each interval stops the running saver and starts the next; a new cycle follows the last.
                 run.NextSaver()

@@ -7,8 +7,8 @@ Friend Partial Class ScreenSaverForm
     Private drawList As New List(Of String)
     Private IsRandom As Boolean
     Private Interval As Integer
-    Private Const OneBlock As Integer = 1000
-    Private WithEvents MainTiming As New System.Timers.Timer With {.SynchronizingObject = Me}
+    Private Const OneSecond As Integer = 1000
+    Private WithEvents MainTimer As New System.Timers.Timer With {.SynchronizingObject = Me}
     Private _lockChangeScreen As Boolean
 
     Public Sub New()
@@ -35,8 +35,8 @@ Friend Partial Class ScreenSaverForm
 
         Me.DrawScreenSavers()
         ' Minutes to milliseconds, e.g. 5 gives 5 * 60 * 1000 = 300000.
-        MainTiming.Interval = Me.Interval * 60 * OneBlock
-        MainTiming.Start()
+        MainTimer.Interval = Me.Interval * 60 * OneSecond
+        MainTimer.Start()
         MyBase.OnLoad(e)
     End Sub
 
@@ -45,7 +45,7 @@ Friend Partial Class ScreenSaverForm
 
         If RegistryHelper2.HasValueOfKind(SettingKey, RandomScreenSaver.Setting.SelectedScreenSavers.ToString, Microsoft.Win32.RegistryValueKind.MultiString) Then
             Dim tempList As New List(Of String)
-            For Each value As String In CType(SettingKey.GetValue(RandomScreenSaver.Setting.SelectedScreenSavers.ToString.ToString), String())
+            For Each value As String In CType(SettingKey.GetValue(RandomScreenSaver.Setting.SelectedScreenSavers.ToString), String())
                 ' Paths whose file no longer exists are dropped.
                 If IO.File.Exists(value) Then
                     tempList.Add(value)
@@ -57,8 +57,8 @@ Friend Partial Class ScreenSaverForm
         ' With nothing usable selected, the settings form opens and loading stops.
         If Me.screenSavers.Length = 0 Then
             MessageBox.Show("Please select some ScreenSavers to circle", "RegToy - Random ScreenSaver", MessageBoxButtons.OK, MessageBoxIcon.Information)
-            Dim showFrom As New ScreenSaverForm2
-            showFrom.Show()
+            Dim settingsForm As New ScreenSaverForm2
+            settingsForm.Show()
             Return False
         Else
             If RegistryHelper2.HasValueOfKind(SettingKey, RandomScreenSaver.Setting.NextScreenSavers.ToString, Microsoft.Win32.RegistryValueKind.MultiString) Then
@@ -93,7 +93,7 @@ Friend Partial Class ScreenSaverForm
             Me.Close()
         End Try
     End Sub
-    Private Sub MainTimer_Elapsed(sender As Object, e As System.Timers.ElapsedEventArgs) Handles MainTiming.Elapsed
+    Private Sub MainTimer_Elapsed(sender As Object, e As System.Timers.ElapsedEventArgs) Handles MainTimer.Elapsed
         Me.DrawScreenSavers()
     End Sub
 
@@ -122,16 +122,16 @@ Friend Partial Class ScreenSaverForm
         Try
             ' True means still running; escalate from Esc to closing the window to killing,
             ' waiting a second between.
-            Dim IsExited As Boolean = Me.IsProcessIsExited
-            If IsExited Then
+            Dim IsRunning As Boolean = Me.IsProcessRunning
+            If IsRunning Then
                 SendKeys.SendWait("{ESC}")
-                Me.randomProcess.WaitForExit(OneBlock)
-                IsExited = Me.IsProcessIsExited
-                If IsExited Then
+                Me.randomProcess.WaitForExit(OneSecond)
+                IsRunning = Me.IsProcessRunning
+                If IsRunning Then
                     Me.randomProcess.CloseMainWindow()
-                    Me.randomProcess.WaitForExit(OneBlock)
-                    IsExited = Me.IsProcessIsExited
-                    If IsExited Then
+                    Me.randomProcess.WaitForExit(OneSecond)
+                    IsRunning = Me.IsProcessRunning
+                    If IsRunning Then
                         Me.randomProcess.Kill()
                         Me.randomProcess.WaitForExit()
                     End If
@@ -145,7 +145,7 @@ Friend Partial Class ScreenSaverForm
         End Try
 
     End Sub
-    Private Function IsProcessIsExited() As Boolean
+    Private Function IsProcessRunning() As Boolean
         Try
             ' Also False when HasExited throws, such as before any start.
             Return Not (Me.randomProcess Is Nothing OrElse Me.randomProcess.HasExited)
