@@ -8,19 +8,19 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits CommonForm
     ''' <summary>
     ''' Registry string for ScreenSavers
     ''' </summary>
-    Private Const RsSSviaR$ = "HKEY_CURRENT_USER\Control Panel\Desktop"
+    Private Const DesktopKeyPath$ = "HKEY_CURRENT_USER\Control Panel\Desktop"
     ''' <summary>
     ''' ScreenSaver key
     ''' </summary>
-    Private Const RsSSKey$ = "SCRNSAVE.EXE"
+    Private Const ScreenSaverValueName$ = "SCRNSAVE.EXE"
     ''' <summary>
-    ''' Array of available screensavers
+    ''' Array of hand-added screensavers
     ''' </summary>
-    Private Aas$()
+    Private AddedScreenSavers$()
     ''' <summary>
     ''' Array of selected screensavers
     ''' </summary>
-    Private Sss$()
+    Private SelectedScreenSavers$()
     ''' <summary>
     ''' List view item checker
     ''' </summary>
@@ -64,11 +64,11 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits CommonForm
         ' file path.
         Me.LV.Items.Clear()
         Me.IML.Images.Clear()
-        ' Folder items come first and the hand-added paths from Aas come last, so the numbering
-        ' follows this order.
+        ' Folder items come first and the hand-added paths from AddedScreenSavers come last, so the
+        ' numbering follows this order.
         Me.PopulateScreenSaversIn(AppEnvironment.WindowsDirectory)
         Me.PopulateScreenSaversIn(ShellHelper.GetSpecialFolderPath(MineLor.Interop.Enums.CSIDL.System))
-        Me.LoadItems(Me.Aas, False)
+        Me.LoadItems(Me.AddedScreenSavers, False)
     End Sub
 
     ''' <summary>
@@ -77,16 +77,16 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits CommonForm
     Private Sub ReadSettings()
         ' BEGIN >> Read from registry
         Me.CBInstall.Checked = String.Compare(CStr(RegistryHelper.GetRawValue(
-            ScreenSaverForm2.RsSSviaR,
-            ScreenSaverForm2.RsSSKey
+            ScreenSaverForm2.DesktopKeyPath,
+            ScreenSaverForm2.ScreenSaverValueName
             )), AppEnvironment.ExecutablePath, True) = 0
         ' END >> Read from registry
 
         ' BEGIN >> Validate settings
-        Me.Aas = {}
+        Me.AddedScreenSavers = {}
         ' Both arrays are reset so that a missing setting leaves an empty list instead of values
         ' from an earlier Reload.
-        Me.Sss = {}
+        Me.SelectedScreenSavers = {}
 
         With ScreenSaverLauncher.GetHost().Settings.GetUserRegistryKey
             ' BEGIN >> Validate existence for screen savers
@@ -103,7 +103,7 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits CommonForm
                     ' out the next time OK saves.
                     If File.Exists(ss) Then s.Add(ss)
                 Next
-                Me.Aas = s.ToArray
+                Me.AddedScreenSavers = s.ToArray
             End If
             ' END >> Validate existence for screen savers
 
@@ -121,7 +121,7 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits CommonForm
                     ' therefore loads unchecked or not at all.
                     If File.Exists(ss) Then s.Add(ss)
                 Next
-                Me.Sss = s.ToArray
+                Me.SelectedScreenSavers = s.ToArray
             End If
             ' END >> Validate existence for selected screen savers
 
@@ -198,7 +198,7 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits CommonForm
             End If
             I.Tag = cI
             ' The item is ticked only if its path is in the saved selection.
-            I.Checked = StringListUtils.ContainsIgnoreCase(Me.Sss, File)
+            I.Checked = StringListUtils.ContainsIgnoreCase(Me.SelectedScreenSavers, File)
             ' END >> Add items
         Next
     End Sub
@@ -210,18 +210,6 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits CommonForm
         Dim IsDefault As Boolean
     End Structure
 
-    ''' <summary>
-    ''' Labels
-    ''' </summary>
-    ''' <remarks>Labels are named under a convention
-    ''' [Index]_[Type]_[Action]_[Object]</remarks>
-    Private Enum Slot
-        _0_LV_Add_File
-        _1_LV_Add_Files
-        _2_LV_Load_Files
-        _3_LV_Remove_Files
-        _4_LV_UpdateIndex
-    End Enum
 #End Region
 
 #Region " Event Handlers "
@@ -276,9 +264,9 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits CommonForm
                 Dim CI = CType(Item.Tag, ItemTag)
                 If Not CI.IsDefault Then SSs.Add(Item.SubItems(3).Text)
             Next
-            Me.Aas = SSs.ToArray
+            Me.AddedScreenSavers = SSs.ToArray
 
-            .SetValue(RandomScreenSaver.Setting.ScreenSavers.ToString, Me.Aas)
+            .SetValue(RandomScreenSaver.Setting.ScreenSavers.ToString, Me.AddedScreenSavers)
             .SetValue(RandomScreenSaver.Setting.Interval.ToString, Me.NUD.Value)
             .SetValue(RandomScreenSaver.Setting.Random.ToString, Me.CBRandom.Checked)
         End With
@@ -323,10 +311,10 @@ Friend NotInheritable Partial Class ScreenSaverForm2 : Inherits CommonForm
         ' This takes effect as soon as the box is toggled, not on OK. ReadSettings also fires it
         ' whenever the loaded state differs from the current one.
         If Me.CBInstall.Checked Then
-            Registry.SetValue(ScreenSaverForm2.RsSSviaR, ScreenSaverForm2.RsSSKey, AppEnvironment.ExecutablePath)
+            Registry.SetValue(ScreenSaverForm2.DesktopKeyPath, ScreenSaverForm2.ScreenSaverValueName, AppEnvironment.ExecutablePath)
         Else
             ' Unticking does not restore an earlier choice. It always writes scrnsave.scr.
-            Registry.SetValue(ScreenSaverForm2.RsSSviaR, ScreenSaverForm2.RsSSKey, "scrnsave.scr")
+            Registry.SetValue(ScreenSaverForm2.DesktopKeyPath, ScreenSaverForm2.ScreenSaverValueName, "scrnsave.scr")
         End If
         ' WM_SETTINGCHANGE is broadcast so that running windows pick up the new screen saver
         ' value.
