@@ -196,6 +196,10 @@ Public Class FormTests
                     textWidth = TextRenderer.MeasureText("Body", tip.Font).Width
                     Cursor.Position = New Point(500, 400)
                     tip.ShowNearCursor(owner)
+                    ' Mono sets a window's Bounds from the X server's reports of it, and one from
+                    ' before the move can come in while Show runs: each check waits until the tip's
+                    ' Bounds hold the place it was put.
+                    UiThread.PumpUntil(Function() tip.Location = New Point(484, 416), 500)
                     visible = tip.Visible
                     frameless = tip.ClientSize = tip.Size
                     inTaskbar = tip.ShowInTaskbar
@@ -203,9 +207,11 @@ Public Class FormTests
                     below = tip.Bounds
                     Cursor.Position = New Point(500, area.Bottom - 5)
                     tip.ShowNearCursor(owner)
+                    UiThread.PumpUntil(Function() tip.Location = New Point(484, area.Bottom - 5 - below.Height - 8), 500)
                     above = tip.Bounds
                     Cursor.Position = New Point(area.Right - 5, 400)
                     tip.ShowNearCursor(owner)
+                    UiThread.PumpUntil(Function() tip.Location = New Point(area.Right - below.Width, 416), 500)
                     pulledBack = tip.Bounds
                     tip.ToolTipInfo.Contents = String.Join(" ", Enumerable.Repeat("words", 80))
                     wide = tip.Size

@@ -131,8 +131,9 @@ Public Class FormApplicationBase
 
     Private Sub MainForm_Shown(sender As Object, e As EventArgs)
         RemoveHandler DirectCast(sender, Form).Shown, AddressOf MainForm_Shown
-        ' The second thread may still be building its form: wait until that form has its window.
-        SpinWait.SpinUntil(Function() _backgroundForm IsNot Nothing AndAlso _backgroundForm.IsHandleCreated)
+        ' The second thread may still be building its form: wait until its window is made there, so
+        ' that Invoke runs Dispose on that thread (Mono shows the handle before it knows the thread).
+        SpinWait.SpinUntil(Function() _backgroundForm IsNot Nothing AndAlso _backgroundForm.InvokeRequired)
         BackgroundForm.Invoke(New Action(AddressOf _backgroundForm.Dispose))
         _backgroundForm = Nothing
         GetMainForm.Activate()
